@@ -1,0 +1,11 @@
+namespace NorreLio.Integration
+{
+    /// <summary>
+    /// The ledger side, either receivables or payables.
+    /// </summary>
+    internal enum Module
+    {
+        AR,
+        AP
+    }
+}
