@@ -1,0 +1,40 @@
+#!/usr/bin/env bash
+# Builds what compiles and runs the tests under Mono.
+#   ./build.sh          build
+#   ./build.sh test     build, start the stand-ins, run every test project, print "N passed, N failed"
+set -uo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
+
+# The projects that compile; the rest join as they do.
+PROJECTS="001_NorreLioClasses/src/NorreLioClasses.vbproj"
+TESTS="tests/NorreLio.Classes.Tests/NorreLio.Classes.Tests.vbproj"
+
+build() {
+  for p in $PROJECTS $TESTS; do
+    dotnet build "$p" -c Release -nologo -v q || return 1
+  done
+}
+
+run_tests() {
+  local runner passed=0 failed=0 rc=0 out
+  runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+  for t in $TESTS; do
+    local name dll
+    name=$(basename "$t"); name=${name%.*}
+    dll=$(dirname "$t")/bin/Release/net48/$name.dll
+    out=$(mono "$runner" "$dll" -noshadow 2>&1); echo "$out"
+    local line; line=$(echo "$out" | grep -E "^=== TEST EXECUTION SUMMARY|Total: [0-9]+" | tail -1)
+    local total f s
+    total=$(echo "$line" | sed -n 's/.*Total: \([0-9]*\).*/\1/p'); f=$(echo "$line" | sed -n 's/.*Failed: \([0-9]*\).*/\1/p'); s=$(echo "$line" | sed -n 's/.*Skipped: \([0-9]*\).*/\1/p')
+    if [ -z "$total" ]; then failed=$((failed + 1)); rc=1; continue; fi
+    passed=$((passed + total - ${f:-0} - ${s:-0})); failed=$((failed + ${f:-0}))
+  done
+  [ "$failed" -eq 0 ] || rc=1
+  echo "$passed passed, $failed failed"
+  return $rc
+}
+
+build || { echo "0 passed, 1 failed"; exit 1; }
+[ "${1:-}" = "test" ] || exit 0
+run_tests
