@@ -29,6 +29,12 @@ namespace NorreLio.Services
         /// service differently.
         /// </summary>
         [OperationContract]
+        String GetPurchaseOrdersBy(String settingName, String xmlString);
+
+        [OperationContract]
+        String GetPurchaseOrders(String settingName, DateTime dateFrom, DateTime dateTo);
+
+        [OperationContract]
         String GetPurchaseInvoices(String settingName, DateTime dateFrom, DateTime dateTo);
 
         [OperationContract]
@@ -47,7 +53,7 @@ namespace NorreLio.Services
         String GetSalesOrders(String settingName, DateTime dateFrom, DateTime dateTo);
 
         [OperationContract]
-        String GetSalesInvoices(String settingName, DateTime dateFrom, DateTime dateTo);
+        String GetSalesInvoices(String settingName, DateTime dateFrom, DateTime dateTo, String strCustomer);
 
         [OperationContract]
         String GetSalesInvoicesBy(String settingName, String xmlString);

@@ -25,6 +25,16 @@ namespace NorreLio.Services
             return new Enquiries().GetVendors(settingName, xmlString);
         }
 
+        public String GetPurchaseOrdersBy(String settingName, String xmlString)
+        {
+            return new Enquiries().GetPurchaseOrders(settingName, xmlString);
+        }
+
+        public String GetPurchaseOrders(String settingName, DateTime dateFrom, DateTime dateTo)
+        {
+            return new Enquiries().GetPurchaseOrders(settingName, dateFrom, dateTo);
+        }
+
         /// <summary>
         /// The date range is handed on as received, with no check here that dateFrom is not later
         /// than dateTo, and no time-of-day adjustment.
@@ -67,9 +77,9 @@ namespace NorreLio.Services
             return new Enquiries().GetSalesOrders(settingName, dateFrom, dateTo);
         }
 
-        public String GetSalesInvoices(String settingName, DateTime dateFrom, DateTime dateTo)
+        public String GetSalesInvoices(String settingName, DateTime dateFrom, DateTime dateTo, String strCustomer)
         {
-            return new Enquiries().GetSalesInvoices(settingName, dateFrom, dateTo);
+            return new Enquiries().GetSalesInvoices(settingName, dateFrom, dateTo, strCustomer);
         }
 
         public String GetSalesInvoicesBy(String settingName, String xmlString)
