@@ -23,7 +23,7 @@ run_tests() {
     local name dll
     name=$(basename "$t"); name=${name%.*}
     dll=$(dirname "$t")/bin/Release/net48/$name.dll
-    out=$(mono "$runner" "$dll" -noshadow 2>&1); echo "$out"
+    out=$(xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1); echo "$out"
     local line; line=$(echo "$out" | grep -E "^=== TEST EXECUTION SUMMARY|Total: [0-9]+" | tail -1)
     local total f s
     total=$(echo "$line" | sed -n 's/.*Total: \([0-9]*\).*/\1/p'); f=$(echo "$line" | sed -n 's/.*Failed: \([0-9]*\).*/\1/p'); s=$(echo "$line" | sed -n 's/.*Skipped: \([0-9]*\).*/\1/p')
@@ -37,4 +37,10 @@ run_tests() {
 
 build || { echo "0 passed, 1 failed"; exit 1; }
 [ "${1:-}" = "test" ] || exit 0
-run_tests
+# The licence service stand-in (refuses every call) at the URL of WelteLin_ObberenWeb_CalneroWebWPF.
+dotnet build stubs/LicenceServer/LicenceServer.csproj -c Release -nologo -v q >/dev/null || { echo "0 passed, 1 failed"; exit 1; }
+dotnet stubs/LicenceServer/bin/Release/net10.0/LicenceServer.dll --port 8090 & LICENCE_PID=$!
+for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/8090) 2>/dev/null && break; sleep 0.1; done
+run_tests; rc=$?
+kill $LICENCE_PID
+exit $rc
