@@ -1851,7 +1851,7 @@ INSERT INTO tblVersion (intVersion, intEdition, intRelease) VALUES (1435, 3, 1);
 -- Financial year March to February: the current year 2026-03-01 to 2027-02-28 and the last
 -- year before it. clLinkedAccounts refuses transaction dates outside these two years.
 INSERT INTO tblCompany (strName, strCountry, dteEarliestTran, dteYearStarts, dteYearEnds, dteLYStarted, dteLYEnded)
-VALUES ('NorreLio Company', '', '2025-03-01', '2026-03-01', '2027-02-28 23:59:59', '2025-03-01', '2026-02-28 23:59:59');
+VALUES ('NorreLio Company', '', '2025-03-01 00:00:00.000', '2026-03-01 00:00:00.000', '2027-02-28 23:59:59.997', '2025-03-01 00:00:00.000', '2026-02-28 23:59:59.997');
 
 -- Options: everything off, payments allowed, manual codes (0), no days added to required dates.
 INSERT INTO tblCoOpts (decBlockOverCreditLimitINV, intBlockOverCreditLimitINV, intBlockOnOverdueINV, intBlockOnOverdueORD, bitBlockOnOverdueORDConvert, decCreditBlockSILimit,
