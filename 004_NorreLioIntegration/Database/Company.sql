@@ -1376,7 +1376,14 @@ CREATE TABLE tblOrderDocP (
     dteRequired datetime,
     strTerm nvarchar(100),
     strOrdPDocID nvarchar(100),
-    intDocType int
+    intDocType int,
+    dteJournalDate datetime, decSubTotal money DEFAULT 0, decVAT money DEFAULT 0, decTotal money DEFAULT 0, bitPrinted bit DEFAULT 0, bitEmailed bit DEFAULT 0,
+    strCurrency nvarchar(100), decSubTotalF money DEFAULT 0, decVATF money DEFAULT 0, decTotalF money DEFAULT 0, decExchange decimal(19,6) DEFAULT 0, intDept int,
+    strField1 nvarchar(100), strField2 nvarchar(100), strField3 nvarchar(100), strField4 nvarchar(100), strField5 nvarchar(100), strField6 nvarchar(100),
+    strField7 nvarchar(100), strField8 nvarchar(100), strField9 nvarchar(100), strField10 nvarchar(100), strField11 nvarchar(100), strField12 nvarchar(100),
+    strSubFormated nvarchar(100), strVATFormatted nvarchar(100), strTotFormatted nvarchar(100), decDiscPerc decimal(19,6) DEFAULT 0, decDiscAmt money DEFAULT 0,
+    decDiscAmtF money DEFAULT 0, strDiscFormatted nvarchar(100), strOrdFQDocID nvarchar(100), bitFQConvert bit DEFAULT 0, strStatusTypeCode nvarchar(100),
+    bitBookmark bit DEFAULT 0, decTotalWeight decimal(19,6) DEFAULT 0, decTotalVolWeight decimal(19,6) DEFAULT 0, strBuyerName nvarchar(50)
 );
 
 CREATE TABLE tblOrderDocPDT (
@@ -1407,7 +1414,11 @@ CREATE TABLE tblOrderDocPDT (
     decLineTaxAmtF money DEFAULT 0,
     strOrdPDocID nvarchar(100),
     decLineTotExc money DEFAULT 0,
-    decLineTotExcF money DEFAULT 0
+    decLineTotExcF money DEFAULT 0,
+    strPartDesc nvarchar(500), strInvField1 nvarchar(100), strInvField2 nvarchar(100), strInvField3 nvarchar(100), strInvField4 nvarchar(100), strInvField5 nvarchar(100),
+    strInvField6 nvarchar(100), strLineField1 nvarchar(100), strLineField2 nvarchar(100), strLineField3 nvarchar(100), strLineField4 nvarchar(100), strLineField5 nvarchar(100),
+    strLineField6 nvarchar(100), strLineField7 nvarchar(100), strLineField8 nvarchar(100), strLineField9 nvarchar(100), strLineField10 nvarchar(100), strLineField11 nvarchar(100),
+    strLineField12 nvarchar(100), decLineDiscAmt money DEFAULT 0, decLineDiscAmtF money DEFAULT 0, bitDiscountTax bit DEFAULT 0
 );
 
 CREATE TABLE tblOrderDocPG (
