@@ -303,12 +303,16 @@ Public Class clGLEntry
         Payments = 5
         Receipts = 6
         Adjustments = 7
+        APAccountsPayable = Purchases
+        Invoice = Purchases
     End Enum
     Public Enum BankReconTransModuleTypes
         General = 0
         Vendor = 1
         Customer = 2
         Inventory = 3
+        MCAP = Vendor
+        AccountsPayable = Vendor
     End Enum
 
     Public Enum BankReconJETypes
@@ -326,12 +330,16 @@ Public Class clGLEntry
         aecjet_Receipts = 5
         aecjet_Payments = 6
         aecjet_ReceiptPaymentJournal = 8
+        cjet_APGeneralInvoice = aecjet_PurchaseInvoices
+        DoubleEntry = aecjet_PurchaseInvoices
     End Enum
     Public Enum JournalEntryPayType
         Unclassifed = 0
         InvoicePayment = 1
         MiscBillPayment = 2
         CreditCardPayment = 3
+        PayNow = Unclassifed
+        Amount = Unclassifed
     End Enum
     Public Enum JournalModule
         aecjm_GeneralJournal = 0
@@ -339,6 +347,9 @@ Public Class clGLEntry
         aecjm_CustomersAndSales = 2
         aecjm_InventoryAndServices = 3
         aecjm_BankReconciliation = 4
+        Main = aecjm_GeneralJournal
+        Purchasing = aecjm_VendorsAndPurchases
+        AccountsPayable = aecjm_VendorsAndPurchases
     End Enum
 #End Region
 

@@ -133,6 +133,7 @@ Public Module mSystemVariables
   EnableBoth = 0
   CashBookOnly = 1
   CashBookDisabled = 2
+  PL_CashBookActive = EnableBoth
  End Enum
 
  Public PL_CashBookEnabled As PL_CashBookStatus

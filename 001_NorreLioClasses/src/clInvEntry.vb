@@ -6,6 +6,8 @@ Public Class clInvEntry
         Sales
         Adjustments
         SalesDeliveryAdvice
+        GRV = Purchases
+        TwoEntry = Purchases
     End Enum
 
     Private TRANS As SqlClient.SqlTransaction

@@ -3,12 +3,17 @@ using System;
 namespace NorreLio.Integration
 {
     /// <summary>
-    /// Selects the statement that Save runs.
+    /// Selects the statement that Save runs. Add, New and Save are other names for Insert, and Edit
+    /// for Update: callers pass one name and the Save methods test the other.
     /// </summary>
     internal enum Action
     {
         Insert = 0,
-        Update = 1
+        Update = 1,
+        Add = Insert,
+        New = Insert,
+        Save = Insert,
+        Edit = Update
     }
 
     internal enum DocumentTypes
@@ -36,7 +41,8 @@ namespace NorreLio.Integration
     internal enum DeliveryMethods
     {
         PRINT,
-        EMAIL
+        EMAIL,
+        POST
     }
 
     /// <summary>
@@ -51,10 +57,20 @@ namespace NorreLio.Integration
         PRE = 9
     }
 
+    /// <summary>
+    /// Common reads Update_1 or Update_2 from tblVersion. GoldMaster is Update_1 (its refusal names
+    /// Update 1); the other members are older releases that Common never reads.
+    /// </summary>
     public enum Release
     {
         Update_1,
-        Update_2
+        Update_2,
+        GoldMaster = Update_1,
+        Compact = 2,
+        Debug,
+        ESK,
+        Evolution_6,
+        Version_5
     }
 
     internal enum JournalUpdateMethod

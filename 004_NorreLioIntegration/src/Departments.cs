@@ -3,7 +3,6 @@ using System.Data;
 using System.Data.SqlClient;
 using NorreLio.Classes;
 using Microsoft.VisualBasic;
-using NorreLio.Integration.Orders;
 
 namespace NorreLio.Integration
 {

@@ -6,7 +6,6 @@ using System.Data.SqlClient;
 using System.Xml;
 
 using NorreLio.Classes;
-using Module = NorreLio.Classes.@__CLModuleCode;
 using NorreLio.Integration.AP;
 using NorreLio.Integration;
 
@@ -731,7 +730,7 @@ public partial class Documents : BaseClass
                 decimal linesTotal = decimal.Zero;
                 for (int b = 0; b <= documentNode.ChildNodes[linesIndex].ChildNodes.Count - 1; b++) {
                     XmlNode lineNode = documentNode.ChildNodes[linesIndex].ChildNodes[b];
-                    Integration.AP.DocumentLine documentLine = new Integration.AP.DocumentLine();
+                    Integration.AR.DocumentLine documentLine = new Integration.AR.DocumentLine();
 
                     documentLine.CurrencyCode = purchaseDocument.CurrencyCode;
 

@@ -11,16 +11,7 @@ using System.Data;
 
 using System.Web.Services;
 
-using NorreLio.PrintDocuments;
-using NorreLio.BusinessObjects.Invoices.SalesOrder;
-using NorreLio.Finance;
 using Microsoft.VisualBasic;
-using NorreLio.BusinessObjects;
-using NorreLio.BusinessObjects.Invoices.DebtorsInvoice;
-using NorreLio.BusinessObjects.CreditControl.DebtorsTransaction;
-using NorreLio.BusinessObjects.CreditControl.CreditorsTransaction;
-using NorreLio.BusinessObjects.Invoices.CreditorsInvoice;
-using NorreLio.BusinessObjects.Invoices.Payment;
 using System.Xml.XPath;
 using System.Xml.Serialization;
 using System.Data.Common;

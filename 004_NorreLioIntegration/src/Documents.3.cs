@@ -16,7 +16,7 @@ namespace NorreLio.Integration
     /// Validates incoming XML documents against the ledger database; all lookups share the
     /// connection and transaction fields, so they run inside one database session.
     /// </summary>
-    public class Documents : BaseClass
+    public partial class Documents : BaseClass
     {
         #region Private Methods
 
@@ -451,8 +451,8 @@ namespace NorreLio.Integration
                         Decimal DebitsTotalCheck = 0, CreditTotalCheck = 0;
 
                         NorreLio.Integration.GL.Account glAccount = null;
-                        NorreLio.Integration.GL.Customer arAccount = null;
-                        NorreLio.Integration.GL.Vendor apAccount = null;
+                        NorreLio.Integration.AR.Customer arAccount = null;
+                        NorreLio.Integration.AP.Vendor apAccount = null;
 
                         for (int j = 0; j < node.ChildNodes[lineNodeIndex].ChildNodes.Count; j++)
                         {
@@ -521,7 +521,7 @@ namespace NorreLio.Integration
                                             }
                                             else if (journalEntryLine.Module != string.Empty && journalEntryLine.Module.Length > 0 && journalEntryLine.Module == "AR")
                                             {
-                                                arAccount = NorreLio.Integration.GL.Customers.GetDetails(accountNumber, ref connection, ref transaction);
+                                                arAccount = NorreLio.Integration.AR.Customers.GetDetails(accountNumber, ref connection, ref transaction);
 
                                                 if (!arAccount.Exists)
                                                     throw new InvalidUserOperationException("The specified account number does not exist.");
@@ -535,7 +535,7 @@ namespace NorreLio.Integration
                                             }
                                             else if (journalEntryLine.Module != string.Empty && journalEntryLine.Module.Length > 0 && journalEntryLine.Module == "AP")
                                             {
-                                                apAccount = NorreLio.Integration.GL.Vendors.GetDetails(accountNumber, ref connection, ref transaction);
+                                                apAccount = NorreLio.Integration.AP.Vendors.GetDetails(accountNumber, ref connection, ref transaction);
 
                                                 if (!apAccount.Exists)
                                                     throw new InvalidUserOperationException("The specified account number does not exist.");

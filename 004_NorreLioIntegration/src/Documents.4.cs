@@ -238,8 +238,8 @@ namespace NorreLio.Integration
 						decimal linesTotalDebits = 0;
 						decimal linesTotalCredits = 0;
 						GL.Account glAccountNumber = null;
-						GL.Customer cust = null;
-						GL.Vendor vend = null;
+						AR.Customer cust = null;
+						AP.Vendor vend = null;
 
 
 						// If more than one lines element is present, only the last one is read,
@@ -316,7 +316,7 @@ namespace NorreLio.Integration
 											}
 											else if (journalLine.Module != string.Empty && journalLine.Module.Length > 0 && journalLine.Module == "AR")
 											{
-												cust = NorreLio.Integration.GL.Customers.GetDetails(strJELineAccountNumber, ref connection, ref transaction);
+												cust = NorreLio.Integration.AR.Customers.GetDetails(strJELineAccountNumber, ref connection, ref transaction);
 												if (!cust.Exists)
 												{
 													throw new InvalidUserOperationException("The specified account number does not exist.");
@@ -331,7 +331,7 @@ namespace NorreLio.Integration
 											}
 											else if (journalLine.Module != string.Empty && journalLine.Module.Length > 0 && journalLine.Module == "AP")
 											{
-												vend = NorreLio.Integration.GL.Vendors.GetDetails(strJELineAccountNumber, ref connection, ref transaction);
+												vend = NorreLio.Integration.AP.Vendors.GetDetails(strJELineAccountNumber, ref connection, ref transaction);
 												if (!vend.Exists)
 												{
 													throw new InvalidUserOperationException("The specified account number does not exist.");

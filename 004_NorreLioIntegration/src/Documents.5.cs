@@ -8,11 +8,9 @@ using NorreLio.Classes;
 
 namespace NorreLio.Integration
 {
-    public class Documents : BaseClass
+    public partial class Documents : BaseClass
     {
-        private SqlConnection connection = null;
-        private SqlTransaction transaction = null;
-        private clCurrencyFormat _currencyFormat;
+        private clTaxCodes _taxCodes;
         private clTaxCodes _taxCodesAP;
         private clTaxCodes _taxCodesAR;
 

@@ -4,7 +4,7 @@ using System.Data;
 using System.Data.SqlClient;
 using System.Xml.Serialization;
 using NorreLio.Integration.AP;
-using NorreLio.Integration.SP;
+using DocumentLine = NorreLio.Integration.AR.DocumentLine;
 
 namespace NorreLio.Integration
 {
@@ -165,9 +165,9 @@ namespace NorreLio.Integration
                             // stock units, with 1 box put in this bin, gives 24 / 2 * 1 = 12. The
                             // line Quantity is the divisor, so it must not be zero for a line that
                             // carries bins.
-                            tBinT.Quantity = l.StockQuantity / l.Quantity * l.BinIds.get_BinIds(index).Quantity;
+                            tBinT.Quantity = l.StockQuantity / l.Quantity * l.BinIds[index].Quantity;
                             tBinT.LineNumber = l.LineNumber;
-                            tBinT.BinID = l.BinIds.get_BinIds(index).BinID;
+                            tBinT.BinID = l.BinIds[index].BinID;
                             binList.Add(tBinT);
                         }
                     }
@@ -181,7 +181,7 @@ namespace NorreLio.Integration
                     {
                         for (int index = 0; index < binList.Count; index++)
                         {
-                            invEnt.AddBinEntries(binList.get_BinIds(index).PartNumber, binList.get_BinIds(index).Location, binList.get_BinIds(index).Quantity, binList.get_BinIds(index).LineNumber, binList.get_BinIds(index).BinID, null);
+                            invEnt.AddBinEntries(binList[index].PartNumber, binList[index].Location, binList[index].Quantity, binList[index].LineNumber, binList[index].BinID, null);
                         }
                     }
                 }
@@ -208,12 +208,12 @@ namespace NorreLio.Integration
                 // is added only when stock is integrated with the ledger.
                 for (int i = 0; i < invEnt.EntriesCount; i++)
                 {
-                    GLEnt.AddEntry(invEnt.get_Entries(i).RevenueAccount, invEnt.get_Entries(i).AmountRevenue, invEnt.get_Entries(i).AmountRevenueIsCredit, document.DocumentNumber, document.Department);
-                    GLEnt.AddEntry(invEnt.get_Entries(i).ExpenseAccount, invEnt.get_Entries(i).AmountExp, invEnt.get_Entries(i).AmountExpIsCredit, document.DocumentNumber, document.Department);
-                    GLEnt.AddEntry(invEnt.get_Entries(i).VarianceAccount, invEnt.get_Entries(i).AmountVariance, invEnt.get_Entries(i).AmountVarianceIsCredit, document.DocumentNumber, document.Department);
+                    GLEnt.AddEntry(invEnt[i].RevenueAccount, invEnt[i].AmountRevenue, invEnt[i].AmountRevenueIsCredit, document.DocumentNumber, document.Department);
+                    GLEnt.AddEntry(invEnt[i].ExpenseAccount, invEnt[i].AmountExp, invEnt[i].AmountExpIsCredit, document.DocumentNumber, document.Department);
+                    GLEnt.AddEntry(invEnt[i].VarianceAccount, invEnt[i].AmountVariance, invEnt[i].AmountVarianceIsCredit, document.DocumentNumber, document.Department);
 
                     if (!Classes.mSystemVariables.PL_NonIntegratedStock)
-                        GLEnt.AddEntry(invEnt.get_Entries(i).AssetAccount, invEnt.get_Entries(i).AmountAsset, invEnt.get_Entries(i).AmountAssetIsCredit, document.DocumentNumber, document.Department);
+                        GLEnt.AddEntry(invEnt[i].AssetAccount, invEnt[i].AmountAsset, invEnt[i].AmountAssetIsCredit, document.DocumentNumber, document.Department);
                 }
 
                 // Posts the balancing amount to the linked goods-received account. A positive
@@ -585,8 +585,8 @@ namespace NorreLio.Integration
                                 SqlCommand binCmd = new SqlCommand("insert into tblOrderDocPGDTBin values (@strOrdPGDocID, @intLineNo, @lngBinID, @decQty)", connection, transaction);
                                 binCmd.Parameters.AddWithValue("@strOrdPGDocID", document.DocumentNumber);
                                 binCmd.Parameters.AddWithValue("@intLineNo", lineNo);
-                                binCmd.Parameters.AddWithValue("@lngBinID", l.BinIds.get_BinIds(index).BinID);
-                                binCmd.Parameters.AddWithValue("@decQty", l.BinIds.get_BinIds(index).Quantity);
+                                binCmd.Parameters.AddWithValue("@lngBinID", l.BinIds[index].BinID);
+                                binCmd.Parameters.AddWithValue("@decQty", l.BinIds[index].Quantity);
 
                                 binCmd.ExecuteNonQuery();
                             }
@@ -594,7 +594,7 @@ namespace NorreLio.Integration
 
                         for (int index = 0; index < l.BinIds.Count; index++)
                         {
-                            TrackSerials("tblOrderDocPGDTSerial", "strOrdPGDocID", lineNo, document.DocumentNumber, l.Part.Number, Convert.ToInt32(Classes.mEntEnums.PL_SerialNumberTypes.GRV), l.Location, l.BinIds.get_BinIds(index).BinID, l.BinIds.get_BinIds(index).SerialNumbers, ref transaction);
+                            TrackSerials("tblOrderDocPGDTSerial", "strOrdPGDocID", lineNo, document.DocumentNumber, l.Part.Number, Convert.ToInt32(Classes.mEntEnums.PL_SerialNumberTypes.GRV), l.Location, l.BinIds[index].BinID, l.BinIds[index].SerialNumbers, ref transaction);
                         }
                     }
 

@@ -41,7 +41,7 @@ namespace NorreLio.Integration
 
                 // Loads the document counters before any number is generated. The same loaded
                 // state is read again near the end to decide whether the counter should advance.
-                Classes.Common.GetLastIDs(connection);
+                Common.GetLastIDs(connection);
 
                 // An empty document number means the caller wants the next generated number. The
                 // lastID output is not used here; the counter is only saved after the posting
@@ -49,25 +49,25 @@ namespace NorreLio.Integration
                 if (document.DocumentNumber.Length == 0)
                 {
                     long lastID = 0;
-                    document.DocumentNumber = Classes.Common.LastIDs.GenerateDocumentNumber(document.DocumentType, out lastID);
+                    document.DocumentNumber = Common.LastIDs.GenerateDocumentNumber(document.DocumentType, out lastID);
                 }
                 
                 // Only documents that do not convert another document get the company's standard
                 // purchase-invoice notes, placed above the caller's own notes.
                 if (document.ConvertingDocNumber.Length == 0)
                 {
-                    document.Notes = Classes.Common.CompanyOptions.Notes_PI + Environment.NewLine + document.Notes;
+                    document.Notes = Common.CompanyOptions.Notes_PI + Environment.NewLine + document.Notes;
                 }
 
                 // The type prefix is added only when the number lacks it, and the check ignores
                 // case. For example "123" becomes "PI-123", while "pi-123" is kept as it is. For a
                 // debit note, "77" becomes "DN-77". This must run before the number is written to
                 // any table, because every later row uses document.DocumentNumber as its key.
-                if (document.DocumentType == Classes.DocumentTypes.PI && !document.DocumentNumber.ToUpper().StartsWith("PI-"))
+                if (document.DocumentType == DocumentTypes.PI && !document.DocumentNumber.ToUpper().StartsWith("PI-"))
                 {
                     document.DocumentNumber = string.Format("PI-{0}", document.DocumentNumber);
                 }
-                else if (document.DocumentType == Classes.DocumentTypes.DN && !document.DocumentNumber.ToUpper().StartsWith("DN-"))
+                else if (document.DocumentType == DocumentTypes.DN && !document.DocumentNumber.ToUpper().StartsWith("DN-"))
                 {
                     document.DocumentNumber = string.Format("DN-{0}", document.DocumentNumber);                    
                 }
@@ -118,8 +118,8 @@ namespace NorreLio.Integration
 
                 // Builds a new line list so that items created below replace the caller's part
                 // objects on the lines.
-                List<AP.DocumentLine> docLines = new List<AP.DocumentLine>();
-                foreach (AP.DocumentLine line in document.Lines)
+                List<AR.DocumentLine> docLines = new List<AR.DocumentLine>();
+                foreach (AR.DocumentLine line in document.Lines)
                 {
                     if (line.Part.Exists == true)
                     {
@@ -186,13 +186,13 @@ namespace NorreLio.Integration
                 clInvEntry clInv = new clInvEntry(ref transaction, clInvEntry.InvEntryType.TwoEntry, document.DocumentDate, connection);
                 clInvExtBinList _clInvExtBinList = new clInvExtBinList();
 
-                foreach (AP.DocumentLine line in document.Lines)
+                foreach (AR.DocumentLine line in document.Lines)
                 {                    
                     clInv.Add(line.Part.Number, line.Location, line.StockQuantity, line.LineNumber, true, line.LineTotalExcl, line.UnitPriceExcl, decimal.Zero, line.IsVATDiscount, decimal.Zero, decimal.Zero, false, decimal.Zero, false, false, false, null, false);
 
                     // Bin allocations apply only to the Update_2 release on database version 1298
                     // or later, and only when the line has bins.
-                    if (Classes.Common.Release == Release.Update_2 && Classes.Common.DatabaseVersion >= 1298 && line.BinIds != null)
+                    if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1298 && line.BinIds != null)
                     {
                         for (int i = 0; i < line.BinIds.Count; i++)
                         {
@@ -214,7 +214,7 @@ namespace NorreLio.Integration
 
                 // Bin entries are added only after every line has been added to the journal, so
                 // each one can refer to a journal line that already exists.
-                if (Classes.Common.Release == Release.Update_2 && Classes.Common.DatabaseVersion >= 1298 && _clInvExtBinList != null && _clInvExtBinList.Count > 0)
+                if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1298 && _clInvExtBinList != null && _clInvExtBinList.Count > 0)
                 {
                     for (int i = 0; i < _clInvExtBinList.Count; i++)
                     {
@@ -229,7 +229,7 @@ namespace NorreLio.Integration
                 #region Create General Ledger Entries
                 // The ledger journal uses the document's currency and exchange rate, and carries
                 // the supplier number as the party for bank reconciliation.
-                clGLEntry clGL = new clGLEntry(ref transaction, document.DocumentDate, document.CurrencyCode, document.ExchangeRate, false, connection, (Int32)Classes.Common.Edition, Classes.Common.Release == Release.Update_2);
+                clGLEntry clGL = new clGLEntry(ref transaction, document.DocumentDate, document.CurrencyCode, document.ExchangeRate, false, connection, (Int32)Common.Edition, Common.Release == Release.Update_2);
                 clGL.CallingModule = clGLEntry.JournalModule.AccountsPayable;
                 clGL.BankReconTransType = clGLEntry.BankReconTransTransactionTypes.Invoice;
                 clGL.BankReconType = clGLEntry.BankReconTransModuleTypes.AccountsPayable;
@@ -240,12 +240,12 @@ namespace NorreLio.Integration
                 // supplier invoice in the ledger.
                 clGL.Comment = string.Format("{0} - {1}, {2}", document.Vendor.Number, document.Vendor.Name, document.VendInvNumber);
                 clGL.Source = document.DocumentNumber;
-                clGL.DBVersion = Classes.Common.DatabaseVersion;
+                clGL.DBVersion = Common.DatabaseVersion;
 
                 // Each inventory entry can produce up to four ledger lines: revenue, expense,
                 // variance and, when stock is integrated, asset. Each line's debit or credit
                 // direction comes from the inventory journal.
-                if (document.DocumentType == Classes.DocumentTypes.DN)
+                if (document.DocumentType == DocumentTypes.DN)
                 {
                     for (int i = 0; i < clInv.EntriesCount; i++)
                     {
@@ -304,7 +304,7 @@ namespace NorreLio.Integration
                 if (_taxCodes.TaxNotSetup == false)
                 {
                     clTaxExemptions docTaxExemptions = document.Vendor.TaxExemptions;
-                    foreach (AP.DocumentLine line in document.Lines)
+                    foreach (AR.DocumentLine line in document.Lines)
                     {
                         clTaxExemptions itemTaxExmptions = line.Part.TaxExemptions;
                         clTaxLine taxLine = new clTaxLine(ref _taxCodes, ref docTaxExemptions, ref itemTaxExmptions);
@@ -369,7 +369,7 @@ namespace NorreLio.Integration
                 #region Inventory Tracking
                 // Must follow the ledger commit, because inventory tracking is stamped with the
                 // ledger journal number.
-                clInv.uCommitInvTrans(journalNumber, Classes.mEnums.PL_InvTrackingModuleTypes.AccountsPayable, document.DocumentNumber, document.VendInvNumber, document.UserName, Classes.Common.DatabaseVersion);
+                clInv.uCommitInvTrans(journalNumber, Classes.mEnums.PL_InvTrackingModuleTypes.AccountsPayable, document.DocumentNumber, document.VendInvNumber, document.UserName, Common.DatabaseVersion);
                 #endregion
                 #endregion
 
@@ -379,19 +379,19 @@ namespace NorreLio.Integration
                 // later schema adds trailing values. The literal 1s and @strBuyerName fill columns
                 // added in those versions.
                 SqlCommand command = new SqlCommand("insert into tblInvoiceDocP values (@strInvPDocID, @lngInvTrackID, @lngJourID, @dteSystemDate, @dteJournalDate, @dteRequired, @strUserName, @strVendName, @strShipTo, @strVendInvNo, @decSubTotal, @decVAT, @decTotal, @bitFromPO, @strOrdPDocID, @strSourceMOP, @bitHistoryTrans, @strNotes, @bitPrinted, @bitEmailed, @intPaidBy, @intAccount, @strCurrency, @bitIsForeign, @decSubTotalF, @decVATF, @decTotalF, @decExchange, @strTerm, @intDept, @strField1, @strField2, @strField3, @strField4, @strField5, @strField6, @strField7, @strField8, @strField9, @strField10, @strField11, @strField12, @strSubFormated, @strVATFormatted, @strTotFormatted, @decDiscPerc, @decDiscAmt, @decDiscAmtF, @strDiscFormatted, @strOrdFQDocID, @bitFQConvert, @bitSOCopy, @bitSOCopyMulti, @strStatusTypeCode, @bitBookmark, @strAddInfo, @strReference, @strPaidBy)", connection, transaction);
-                if (Classes.Common.DatabaseVersion >= 1212 && Classes.Common.DatabaseVersion < 1273)
+                if (Common.DatabaseVersion >= 1212 && Common.DatabaseVersion < 1273)
                 {
                     command = new SqlCommand("insert into tblInvoiceDocP values (@strInvPDocID, @lngInvTrackID, @lngJourID, @dteSystemDate, @dteJournalDate, @dteRequired, @strUserName, @strVendName, @strShipTo, @strVendInvNo, @decSubTotal, @decVAT, @decTotal, @bitFromPO, @strOrdPDocID, @strSourceMOP, @bitHistoryTrans, @strNotes, @bitPrinted, @bitEmailed, @intPaidBy, @intAccount, @strCurrency, @bitIsForeign, @decSubTotalF, @decVATF, @decTotalF, @decExchange, @strTerm, @intDept, @strField1, @strField2, @strField3, @strField4, @strField5, @strField6, @strField7, @strField8, @strField9, @strField10, @strField11, @strField12, @strSubFormated, @strVATFormatted, @strTotFormatted, @decDiscPerc, @decDiscAmt, @decDiscAmtF, @strDiscFormatted, @strOrdFQDocID, @bitFQConvert, @bitSOCopy, @bitSOCopyMulti, @strStatusTypeCode, @bitBookmark, @strAddInfo, @strReference, @strPaidBy,@decNetItemWeight,@decNetVolumetricWeight)", connection, transaction);
                 }
-                else if (Classes.Common.DatabaseVersion >= 1273 && Classes.Common.DatabaseVersion < 1287)
+                else if (Common.DatabaseVersion >= 1273 && Common.DatabaseVersion < 1287)
                 {
                     command = new SqlCommand("insert into tblInvoiceDocP values (@strInvPDocID, @lngInvTrackID, @lngJourID, @dteSystemDate, @dteJournalDate, @dteRequired, @strUserName, @strVendName, @strShipTo, @strVendInvNo, @decSubTotal, @decVAT, @decTotal, @bitFromPO, @strOrdPDocID, @strSourceMOP, @bitHistoryTrans, @strNotes, @bitPrinted, @bitEmailed, @intPaidBy, @intAccount, @strCurrency, @bitIsForeign, @decSubTotalF, @decVATF, @decTotalF, @decExchange, @strTerm, @intDept, @strField1, @strField2, @strField3, @strField4, @strField5, @strField6, @strField7, @strField8, @strField9, @strField10, @strField11, @strField12, @strSubFormated, @strVATFormatted, @strTotFormatted, @decDiscPerc, @decDiscAmt, @decDiscAmtF, @strDiscFormatted, @strOrdFQDocID, @bitFQConvert, @bitSOCopy, @bitSOCopyMulti, @strStatusTypeCode, @bitBookmark, @strAddInfo, @strReference, @strPaidBy,@decNetItemWeight,@decNetVolumetricWeight, 1)", connection, transaction);
                 }
-                else if (Classes.Common.DatabaseVersion >= 1287 && Classes.Common.DatabaseVersion < 1319)
+                else if (Common.DatabaseVersion >= 1287 && Common.DatabaseVersion < 1319)
                 {
                     command = new SqlCommand("insert into tblInvoiceDocP values (@strInvPDocID, @lngInvTrackID, @lngJourID, @dteSystemDate, @dteJournalDate, @dteRequired, @strUserName, @strVendName, @strShipTo, @strVendInvNo, @decSubTotal, @decVAT, @decTotal, @bitFromPO, @strOrdPDocID, @strSourceMOP, @bitHistoryTrans, @strNotes, @bitPrinted, @bitEmailed, @intPaidBy, @intAccount, @strCurrency, @bitIsForeign, @decSubTotalF, @decVATF, @decTotalF, @decExchange, @strTerm, @intDept, @strField1, @strField2, @strField3, @strField4, @strField5, @strField6, @strField7, @strField8, @strField9, @strField10, @strField11, @strField12, @strSubFormated, @strVATFormatted, @strTotFormatted, @decDiscPerc, @decDiscAmt, @decDiscAmtF, @strDiscFormatted, @strOrdFQDocID, @bitFQConvert, @bitSOCopy, @bitSOCopyMulti, @strStatusTypeCode, @bitBookmark, @strAddInfo, @strReference, @strPaidBy,@decNetItemWeight,@decNetVolumetricWeight, 1, 1)", connection, transaction);
                 }
-                else if (Classes.Common.DatabaseVersion >= 1319)
+                else if (Common.DatabaseVersion >= 1319)
                 {
                     command = new SqlCommand("insert into tblInvoiceDocP values (@strInvPDocID, @lngInvTrackID, @lngJourID, @dteSystemDate, @dteJournalDate, @dteRequired, @strUserName, @strVendName, @strShipTo, @strVendInvNo, @decSubTotal, @decVAT, @decTotal, @bitFromPO, @strOrdPDocID, @strSourceMOP, @bitHistoryTrans, @strNotes, @bitPrinted, @bitEmailed, @intPaidBy, @intAccount, @strCurrency, @bitIsForeign, @decSubTotalF, @decVATF, @decTotalF, @decExchange, @strTerm, @intDept, @strField1, @strField2, @strField3, @strField4, @strField5, @strField6, @strField7, @strField8, @strField9, @strField10, @strField11, @strField12, @strSubFormated, @strVATFormatted, @strTotFormatted, @decDiscPerc, @decDiscAmt, @decDiscAmtF, @strDiscFormatted, @strOrdFQDocID, @bitFQConvert, @bitSOCopy, @bitSOCopyMulti, @strStatusTypeCode, @bitBookmark, @strAddInfo, @strReference, @strPaidBy,@decNetItemWeight,@decNetVolumetricWeight, 1, 1, @strBuyerName)", connection, transaction);
                 }
@@ -491,13 +491,13 @@ namespace NorreLio.Integration
 
                 // The weight parameters are added only for versions whose insert text references
                 // them.
-                if (Classes.Common.DatabaseVersion >= 1212)
+                if (Common.DatabaseVersion >= 1212)
                 {
                     command.Parameters.AddWithValue("@decNetItemWeight", document.NetItemWeight);
                     command.Parameters.AddWithValue("@decNetVolumetricWeight", document.NetVolumetricWeight);
                 }
 
-                if (Classes.Common.DatabaseVersion >= 1319)
+                if (Common.DatabaseVersion >= 1319)
                 {
                     command.Parameters.AddWithValue("@strBuyerName", DBNull.Value);
                 }
@@ -506,7 +506,7 @@ namespace NorreLio.Integration
 
                 SaveAPOptionalFields(ref document, ref connection, ref transaction);
 
-                foreach (AP.DocumentLine line in document.Lines)
+                foreach (AR.DocumentLine line in document.Lines)
                 {
                     // A blank description is filled from the stored item, so the line row never
                     // depends on the caller supplying one.
@@ -515,23 +515,23 @@ namespace NorreLio.Integration
                     // order for each version. The ranges in the checks below do not overlap, so at
                     // most one of them replaces this base statement, which is used below 1165.
                     SqlCommand commandpdt = new SqlCommand("insert into tblInvoiceDocPDT values (@strInvPDocID, @intLineNo, @strPartNumber, @strLocation, @strPartDesc, @decBuyQty, @strBuyUnit, @decStockQty, @strStockUnit, @intType, @decPriceEaExc, @decLineTotExc, @decLineTaxAmt, @strTaxCode, @decEaIncTax, @decTotIncTax, @imgTaxObj, @strCurrency, @bitIsForeign, @decPriceEaExcF, @decLineTotExcF, @decLineTaxAmtF, @decEaIncTaxF, @decTotIncTaxF, @strInvField1, @strInvField2, @strInvField3, @strInvField4, @strInvField5, @strInvField6, @strLineField1, @strLineField2, @strLineField3, @strLineField4, @strLineField5, @strLineField6, @strLineField7, @strLineField8, @strLineField9, @strLineField10, @strLineField11, @strLineField12, @decLineDiscPerc, @decLineDiscAmt, @decLineDiscAmtF, @bitDiscountTax, @strOrdSODocID)", connection, transaction);
-                    if (Classes.Common.DatabaseVersion >= 1165 && Classes.Common.DatabaseVersion < 1212)
+                    if (Common.DatabaseVersion >= 1165 && Common.DatabaseVersion < 1212)
                     {
                         commandpdt = new SqlCommand("insert into tblInvoiceDocPDT values (@strInvPDocID, @intLineNo, @strPartNumber, @strLocation, @strPartDesc, @decBuyQty, @strBuyUnit, @decStockQty, @strStockUnit, @intType, @decPriceEaExc, @decLineTotExc, @decLineTaxAmt, @strTaxCode, @decEaIncTax, @decTotIncTax, @imgTaxObj, @strCurrency, @bitIsForeign, @decPriceEaExcF, @decLineTotExcF, @decLineTaxAmtF, @decEaIncTaxF, @decTotIncTaxF, @strInvField1, @strInvField2, @strInvField3, @strInvField4, @strInvField5, @strInvField6, @strLineField1, @strLineField2, @strLineField3, @strLineField4, @strLineField5, @strLineField6, @strLineField7, @strLineField8, @strLineField9, @strLineField10, @strLineField11, @strLineField12, @decLineDiscPerc, @decLineDiscAmt, @decLineDiscAmtF, @bitDiscountTax, @strOrdSODocID, @strPartExtendedDesc)", connection, transaction);
                     }
-                    if (Classes.Common.DatabaseVersion >= 1212 && Classes.Common.DatabaseVersion < 1273)
+                    if (Common.DatabaseVersion >= 1212 && Common.DatabaseVersion < 1273)
                     {
                         commandpdt = new SqlCommand("insert into tblInvoiceDocPDT values (@strInvPDocID, @intLineNo, @strPartNumber, @strLocation, @strPartDesc, @decBuyQty, @strBuyUnit, @decStockQty, @strStockUnit, @intType, @decPriceEaExc, @decLineTotExc, @decLineTaxAmt, @strTaxCode, @decEaIncTax, @decTotIncTax, @imgTaxObj, @strCurrency, @bitIsForeign, @decPriceEaExcF, @decLineTotExcF, @decLineTaxAmtF, @decEaIncTaxF, @decTotIncTaxF, @strInvField1, @strInvField2, @strInvField3, @strInvField4, @strInvField5, @strInvField6, @strLineField1, @strLineField2, @strLineField3, @strLineField4, @strLineField5, @strLineField6, @strLineField7, @strLineField8, @strLineField9, @strLineField10, @strLineField11, @strLineField12, @decLineDiscPerc, @decLineDiscAmt, @decLineDiscAmtF, @bitDiscountTax, @strOrdSODocID, @strPartExtendedDesc,@decItemWeight,@decVolumetricWeight)", connection, transaction);
                     }
-                    if (Classes.Common.DatabaseVersion >= 1273 && Classes.Common.DatabaseVersion < 1287)
+                    if (Common.DatabaseVersion >= 1273 && Common.DatabaseVersion < 1287)
                     {
                         commandpdt = new SqlCommand("insert into tblInvoiceDocPDT values (@strInvPDocID, @intLineNo, @strPartNumber, @strLocation, @strPartDesc, @decBuyQty, @strBuyUnit, @decStockQty, @strStockUnit, @intType, @decPriceEaExc, @decLineTotExc, @decLineTaxAmt, @strTaxCode, @decEaIncTax, @decTotIncTax, @imgTaxObj, @strCurrency, @bitIsForeign, @decPriceEaExcF, @decLineTotExcF, @decLineTaxAmtF, @decEaIncTaxF, @decTotIncTaxF, @strInvField1, @strInvField2, @strInvField3, @strInvField4, @strInvField5, @strInvField6, @strLineField1, @strLineField2, @strLineField3, @strLineField4, @strLineField5, @strLineField6, @strLineField7, @strLineField8, @strLineField9, @strLineField10, @strLineField11, @strLineField12, @decLineDiscPerc, @decLineDiscAmt, @decLineDiscAmtF, @bitDiscountTax, @strOrdSODocID, @strPartExtendedDesc,@decItemWeight,@decVolumetricWeight, @uidTransactionFieldID)", connection, transaction);
                     }
-                    if (Classes.Common.DatabaseVersion >= 1287 && Classes.Common.DatabaseVersion < 1424)
+                    if (Common.DatabaseVersion >= 1287 && Common.DatabaseVersion < 1424)
                     {
                         commandpdt = new SqlCommand("insert into tblInvoiceDocPDT values (@strInvPDocID, @intLineNo, @strPartNumber, @strLocation, @strPartDesc, @decBuyQty, @strBuyUnit, @decStockQty, @strStockUnit, @intType, @decPriceEaExc, @decLineTotExc, @decLineTaxAmt, @strTaxCode, @decEaIncTax, @decTotIncTax, @imgTaxObj, @strCurrency, @bitIsForeign, @decPriceEaExcF, @decLineTotExcF, @decLineTaxAmtF, @decEaIncTaxF, @decTotIncTaxF, @strInvField1, @strInvField2, @strInvField3, @strInvField4, @strInvField5, @strInvField6, @strLineField1, @strLineField2, @strLineField3, @strLineField4, @strLineField5, @strLineField6, @strLineField7, @strLineField8, @strLineField9, @strLineField10, @strLineField11, @strLineField12, @decLineDiscPerc, @decLineDiscAmt, @decLineDiscAmtF, @bitDiscountTax, @strOrdSODocID, @strPartExtendedDesc,@decItemWeight,@decVolumetricWeight, @uidTransactionFieldID,0, NULL)", connection, transaction);
                     }
-                    if (Classes.Common.DatabaseVersion >= 1424)
+                    if (Common.DatabaseVersion >= 1424)
                     {
                         commandpdt = new SqlCommand("insert into tblInvoiceDocPDT values (@strInvPDocID, @intLineNo, @strPartNumber, @strLocation, @strPartDesc, @decBuyQty, @strBuyUnit, @decStockQty, @strStockUnit, @intType, @decPriceEaExc, @decLineTotExc, @decLineTaxAmt, @strTaxCode, @decEaIncTax, @decTotIncTax, @imgTaxObj, @strCurrency, @bitIsForeign, @decPriceEaExcF, @decLineTotExcF, @decLineTaxAmtF, @decEaIncTaxF, @decTotIncTaxF, @strInvField1, @strInvField2, @strInvField3, @strInvField4, @strInvField5, @strInvField6, @strLineField1, @strLineField2, @strLineField3, @strLineField4, @strLineField5, @strLineField6, @strLineField7, @strLineField8, @strLineField9, @strLineField10, @strLineField11, @strLineField12, @decLineDiscPerc, @decLineDiscAmt, @decLineDiscAmtF, @bitDiscountTax, @strOrdSODocID, @strPartExtendedDesc,@decItemWeight,@decVolumetricWeight, @uidTransactionFieldID,0, NULL, NULL)", connection, transaction);
                     }
@@ -607,18 +607,18 @@ namespace NorreLio.Integration
                     commandpdt.Parameters.AddWithValue("@bitDiscountTax", line.IsVATDiscount);
                     commandpdt.Parameters.AddWithValue("@strOrdSODocID", DBNull.Value);
 
-                    if (Classes.Common.DatabaseVersion >= 1165)
+                    if (Common.DatabaseVersion >= 1165)
                     {
                         commandpdt.Parameters.AddWithValue("@strPartExtendedDesc", line.Part.ExtendedDesc);
                     }
 
-                    if (Classes.Common.DatabaseVersion >= 1212)
+                    if (Common.DatabaseVersion >= 1212)
                     {
                         commandpdt.Parameters.AddWithValue("@decItemWeight", line.ItemWeight);
                         commandpdt.Parameters.AddWithValue("@decVolumetricWeight", line.VolumetricWeight);
                     }
 
-                    if (Classes.Common.DatabaseVersion >= 1273)
+                    if (Common.DatabaseVersion >= 1273)
                     {
                         // The transaction field link is always stored as an empty GUID.
                         commandpdt.Parameters.AddWithValue("@uidTransactionFieldID", Guid.Empty);
@@ -627,12 +627,12 @@ namespace NorreLio.Integration
                     commandpdt.ExecuteNonQuery();                    
 
                     #region 'Process Inventory Items
-                    if (Classes.Common.Release == Release.Update_2)
+                    if (Common.Release == Release.Update_2)
                     {
                         #region Save Bin Items
                         // line.BinIds must not be null on Update_2 with database version 1298 or
                         // later, because it is read here without a null check.
-                        if (Classes.Common.DatabaseVersion >= 1298)
+                        if (Common.DatabaseVersion >= 1298)
                         {
                             for (int i = 0; i < line.BinIds.Count; i++)
                             {
@@ -755,7 +755,7 @@ namespace NorreLio.Integration
                             commandupdate.Parameters.AddWithValue("@decSelling", i.PriceTo);
                             commandupdate.ExecuteNonQuery();
 
-                            if (Classes.Common.DatabaseVersion >= 1220)
+                            if (Common.DatabaseVersion >= 1220)
                             {
                                 // Each price change is recorded under its own new batch id.
                                 string batchId = Guid.NewGuid().ToString();
@@ -815,7 +815,7 @@ namespace NorreLio.Integration
 
                     commandtax.ExecuteNonQuery();
 
-                    foreach (AP.DocumentLine line in document.Lines)
+                    foreach (AR.DocumentLine line in document.Lines)
                     {
                         // TaxLine was set for every line in the tax block above, under the same
                         // TaxNotSetup condition.
@@ -866,7 +866,7 @@ namespace NorreLio.Integration
                 // Positional insert. @strJEDocID exists only from version 1220, so the value list
                 // grows with the schema.
                 String SQLCommandText = "insert into tblVendTrans values (@lngVendTrID, @strVendName, @dteSystemDate, @dteJournalDate, @strUserName, @strInvPDocID, @strInvDepNumber, @strPoNumber, @intTransType, @decInvAmount, @decInvAmountF, @strCurrency, @bitIsForeign, @decExchange, @bitDocReRated, @dteReRated, @decReRateCumltveValue, @bitSettled, @decDiscAvail, @decDiscAvailF, @dteDiscExpires, @dteDueDate";
-                if (Classes.Common.DatabaseVersion >= 1220)
+                if (Common.DatabaseVersion >= 1220)
                 {
                     SQLCommandText += ",@strJEDocID";
                 }
@@ -897,7 +897,7 @@ namespace NorreLio.Integration
                 commandsl.Parameters.AddWithValue("@decDiscAvail", 0d);
                 commandsl.Parameters.AddWithValue("@decDiscAvailF", 0d);
 
-                if (Classes.Common.DatabaseVersion >= 1220)
+                if (Common.DatabaseVersion >= 1220)
                 {
                     commandsl.Parameters.AddWithValue("@strJEDocID", DBNull.Value);
                 }
@@ -993,7 +993,7 @@ namespace NorreLio.Integration
                 commandup.Connection = connection;
                 commandup.Transaction = transaction;
                 // From version 1335 the same update also stamps dteLastUpdated.
-                if (Classes.Common.DatabaseVersion >= 1335)
+                if (Common.DatabaseVersion >= 1335)
                 {
                     commandup.CommandText = "update tblVendors set decBalDue = (select isnull(sum(tblVendTransDT.decAmount), 0) from tblVendTrans inner join tblVendTransDT on tblVendTrans.lngVendTrID = tblVendTransDT.lngVendTrID where tblVendTrans.strVendName = @Vendor and tblVendTransDT.bitReversed = 0), decYTDPurch = (select isnull(sum(decTotal), 0) from tblInvoiceDocP where strVendName = @Vendor and bitHistoryTrans = 0 and dteJournalDate >= @CurrentYrStarts), decBalDueF = (select isnull(sum(tblVendTransDT.decAmountF), 0) from tblVendTrans inner join tblVendTransDT on tblVendTrans.lngVendTrID = tblVendTransDT.lngVendTrID where tblVendTrans.strVendName = @Vendor and tblVendTransDT.bitReversed = 0), decYTDPurchF = (select isnull(sum(decTotalF), 0) from tblInvoiceDocP where strVendName = @Vendor and bitHistoryTrans = 0 and dteJournalDate >= @CurrentYrStarts), dteLastUpdated = GetDate() where strVendName = @Vendor";
                 }                
@@ -1046,7 +1046,7 @@ namespace NorreLio.Integration
                                 reader.Close();
                             }
 
-                            foreach (AP.DocumentLine line in document.Lines)
+                            foreach (AR.DocumentLine line in document.Lines)
                             {
                                 // Invoice lines are matched to order lines by line number, not by
                                 // part number, so line numbers must match between the order and
@@ -1075,7 +1075,7 @@ namespace NorreLio.Integration
                             if (oc.IsCompleted())
                             {
                                 SqlCommand command5 = new SqlCommand("update tblOrderDocP set strUserName = @strUserName, dteSystemDate = @dteSystemDate, bitCleared = 1 where strOrdPDocID = @strOrdPDocID", connection, transaction);
-                                command5.Parameters.AddWithValue("@strUserName", Classes.Common.Username);
+                                command5.Parameters.AddWithValue("@strUserName", Common.Username);
                                 command5.Parameters.AddWithValue("@dteSystemDate", DateTime.Today);
                                 command5.Parameters.AddWithValue("@strOrdPDocID", document.ConvertingDocNumber);
                                 command5.ExecuteNonQuery();
@@ -1084,7 +1084,7 @@ namespace NorreLio.Integration
                             clInvOnOrder clOnOrder = new clInvOnOrder();
                             // Brings the on-order stock quantities in line with the order's new
                             // remaining quantities.
-                            clOnOrder.SyncOnorder(ref connection, ref transaction, false, document.ConvertingDocNumber, null, false, Classes.Common.DatabaseVersion);
+                            clOnOrder.SyncOnorder(ref connection, ref transaction, false, document.ConvertingDocNumber, null, false, Common.DatabaseVersion);
 
                             // Open-order totals are recalculated from uncleared type-1 orders as
                             // the unit price multiplied by the remaining quantity, rounded to 2
@@ -1101,7 +1101,7 @@ namespace NorreLio.Integration
                             // Documents that are not orders are cleared fully on any conversion,
                             // with no line quantities adjusted.
                             SqlCommand command4 = new SqlCommand("update tblOrderDocP set strUserName = @strUserName, dteSystemDate = @dteSystemDate, bitCleared = 1 where strOrdPDocID = @strOrdPDocID", connection, transaction);
-                            command4.Parameters.AddWithValue("@strUserName", Classes.Common.Username);
+                            command4.Parameters.AddWithValue("@strUserName", Common.Username);
                             command4.Parameters.AddWithValue("@dteSystemDate", DateTime.Today);
                             command4.Parameters.AddWithValue("@strOrdPDocID", document.ConvertingDocNumber);
                             command4.ExecuteNonQuery();
@@ -1115,10 +1115,10 @@ namespace NorreLio.Integration
                 // Generates the next number again. The counter is saved only when this document
                 // used exactly that number, so a number the caller supplied does not advance the
                 // counter.
-                String lastDocNumber = Classes.Common.LastIDs.GenerateDocumentNumber(document.DocumentType, out lastIDInv);
+                String lastDocNumber = Common.LastIDs.GenerateDocumentNumber(document.DocumentType, out lastIDInv);
                 if (lastDocNumber == document.DocumentNumber)
                 {
-                    Classes.Common.LastIDs.Save(lastIDInv, ref connection, ref transaction, document.DocumentType);
+                    Common.LastIDs.Save(lastIDInv, ref connection, ref transaction, document.DocumentType);
                 }                
                 #endregion
 

@@ -5,7 +5,6 @@ using System.Web.Services;
 using System.Data.SqlClient;
 using System.Xml;
 using System.Xml.Serialization;
-using NorreLio.Dal;
 using NorreLio.Classes;
 using System.Data;
 

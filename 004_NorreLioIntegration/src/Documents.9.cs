@@ -2,13 +2,12 @@ using System;
 using System.Xml;
 using NorreLio.Integration.AR;
 using NorreLio.Integration.AP;
-using NorreLio.Classes.mHelpers;
+using Document = NorreLio.Integration.AR.Document;
 using System.Collections.Generic;
 using System.Data.SqlClient;
 using System.Data;
 using NorreLio.Classes;
 using System.Globalization;
-using NorreLio.Classes.Classes.mClasses;
 
 namespace NorreLio.Integration
 {

@@ -6,7 +6,6 @@ using System.Data.SqlClient;
 using NorreLio.Integration.AP;
 using NorreLio.Integration.AR;
 using NorreLio.Integration.Inv;
-using NorreLio.Climsdk;
 
 namespace NorreLio.Integration
 {
@@ -126,7 +125,7 @@ namespace NorreLio.Integration
                     {
                         while (reader.Read())
                         {
-                            NorreLio.Integration.AP.DocumentLine dl = new NorreLio.Integration.AP.DocumentLine();
+                            NorreLio.Integration.AR.DocumentLine dl = new NorreLio.Integration.AR.DocumentLine();
 
                             dl.LineNumber = Convert.ToInt32(reader[1]);
                             dl.Part = new NorreLio.Integration.InventoryItem(Convert.ToString(reader[2]));
@@ -176,7 +175,7 @@ namespace NorreLio.Integration
                         reader.Close();
                     }
 
-                    foreach (NorreLio.Integration.AP.DocumentLine dl in d.Lines)
+                    foreach (NorreLio.Integration.AR.DocumentLine dl in d.Lines)
                     {
                         NorreLio.Integration.InventoryItem item = NorreLio.Integration.InventoryItems.GetDetails(dl.Part.Number, ref connection, ref transaction);
                         item.Description = dl.Part.Description;

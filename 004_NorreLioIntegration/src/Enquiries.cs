@@ -2108,7 +2108,7 @@ namespace NorreLio.Integration
 						textWriter.WriteEndElement();
 					}
 					textWriter.WriteStartElement("lines");
-					foreach (NorreLio.Integration.AP.DocumentLine line in document.Lines)
+					foreach (NorreLio.Integration.AR.DocumentLine line in document.Lines)
 					{
 						textWriter.WriteStartElement("line");
 						textWriter.WriteStartElement("lineNo");
@@ -2268,14 +2268,14 @@ namespace NorreLio.Integration
 							{
 								textWriter.WriteStartElement("bin");
 								textWriter.WriteStartElement("bincode");
-								textWriter.WriteValue(line.BinIds.get_BinIds(i).BinCode);
+								textWriter.WriteValue(line.BinIds[i].BinCode);
 								textWriter.WriteEndElement();
 								textWriter.WriteStartElement("quantity");
-								textWriter.WriteValue(line.BinIds.get_BinIds(i).Quantity);
+								textWriter.WriteValue(line.BinIds[i].Quantity);
 								textWriter.WriteEndElement();
 								//individual serials
 								textWriter.WriteStartElement("lineSerialNumbers");
-								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds.get_BinIds(i).SerialNumbers)
+								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds[i].SerialNumbers)
 								{
 									textWriter.WriteStartElement("lineSerialNumber");
 									textWriter.WriteStartElement("serialNumber");
@@ -2311,7 +2311,7 @@ namespace NorreLio.Integration
 							for (int i = 0; i < line.BinIds.Count; i++)
 							{
 								textWriter.WriteStartElement("lineSerialNumbers");
-								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds.get_BinIds(i).SerialNumbers)
+								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds[i].SerialNumbers)
 								{
 									textWriter.WriteStartElement("lineSerialNumber");
 									textWriter.WriteStartElement("serialNumber");
@@ -3598,14 +3598,14 @@ namespace NorreLio.Integration
 							{
 								textWriter.WriteStartElement("bin");
 								textWriter.WriteStartElement("bincode");
-								textWriter.WriteValue(line.BinIds.get_BinIds(i).BinCode);
+								textWriter.WriteValue(line.BinIds[i].BinCode);
 								textWriter.WriteEndElement();
 								textWriter.WriteStartElement("quantity");
-								textWriter.WriteValue(line.BinIds.get_BinIds(i).Quantity);
+								textWriter.WriteValue(line.BinIds[i].Quantity);
 								textWriter.WriteEndElement();
 								//individual serials
 								textWriter.WriteStartElement("lineSerialNumbers");
-								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds.get_BinIds(i).SerialNumbers)
+								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds[i].SerialNumbers)
 								{
 									textWriter.WriteStartElement("lineSerialNumber");
 									textWriter.WriteStartElement("serialNumber");
@@ -3641,7 +3641,7 @@ namespace NorreLio.Integration
 							for (int i = 0; i < line.BinIds.Count; i++)
 							{
 								textWriter.WriteStartElement("lineSerialNumbers");
-								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds.get_BinIds(i).SerialNumbers)
+								foreach (NorreLio.Classes.clSerialNumber clspair in line.BinIds[i].SerialNumbers)
 								{
 									textWriter.WriteStartElement("lineSerialNumber");
 									textWriter.WriteStartElement("serialNumber");

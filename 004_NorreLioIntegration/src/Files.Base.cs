@@ -6,7 +6,8 @@ using System.Linq;
 using NorreLio.Integration.GL;
 using NorreLio.Integration.AR;
 using NorreLio.Integration.AP;
-using NorreLio.Integration.INV;
+using Document = NorreLio.Integration.AR.Document;
+using NorreLio.Integration.Inv;
 using NorreLio.Classes;
 
 namespace NorreLio.Integration

@@ -7,7 +7,7 @@ using System.Data.SqlTypes;
 using NorreLio.Integration;
 namespace NorreLio.Integration
 {
-    class InventoryItems
+    partial class InventoryItems
     {
         /// <summary>
         /// This method allows the user to get the stock item details.

@@ -12,7 +12,7 @@ namespace NorreLio.Integration
     /// a connection that may be open or closed and an optional transaction. It only closes a
     /// connection it opened itself, so a caller's open connection stays open afterwards.
     /// </summary>
-    class InventoryItems
+    partial class InventoryItems
     {
         /// <summary>
         /// Builds one item from tblInv, its first joined price row, its category, its serial or lot

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data;
 using System.Data.SqlClient;
-using NorreLio.Classes.mEnums;
+using static NorreLio.Classes.mEnums;
 
 namespace NorreLio.Integration
 {

@@ -2252,9 +2252,9 @@ namespace NorreLio.Integration
 
                                 case "type":
                                     // The text is upper-cased before Enum.Parse. Empty text gives
-                                    // Inventory. The accountset case reads this value, so <type>
+                                    // an inventory item (ITEM). The accountset case reads this value, so <type>
                                     // should come before <accountSet>.
-                                    invItem.Type = childNode.InnerText.ToUpper().Length > 0 ? (ItemTypes)Enum.Parse(typeof(ItemTypes), childNode.InnerText.ToUpper()) : ItemTypes.Inventory;
+                                    invItem.Type = childNode.InnerText.ToUpper().Length > 0 ? (ItemTypes)Enum.Parse(typeof(ItemTypes), childNode.InnerText.ToUpper()) : ItemTypes.ITEM;
                                     break;
 
                                 case "expaccount":

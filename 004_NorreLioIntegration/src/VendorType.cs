@@ -6,6 +6,7 @@ namespace NorreLio.Integration
     internal enum VendorType
     {
         INVENTORY,
-        EXPENSE
+        EXPENSE,
+        NONE
     }
 }

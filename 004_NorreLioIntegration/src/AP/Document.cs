@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using NorreLio.Classes;
+using DocumentLine = NorreLio.Integration.AR.DocumentLine;
 
 namespace NorreLio.Integration.AP
 {

@@ -7,7 +7,7 @@ using System.Data;
 using NorreLio.Integration;
 using NorreLio.Integration.Configuration;
 using NorreLio.Classes;
-using NorreLio.Classes.mEnums;
+using static NorreLio.Classes.mEnums;
 
 namespace NorreLio.Integration.AR
 {

@@ -1,4 +1,4 @@
-using NorreLio.Classes.mEnums;
+using static NorreLio.Classes.mEnums;
 
 namespace NorreLio.Integration.GL
 {

@@ -1,7 +1,7 @@
 using System;
 using System.Data;
 using System.Data.SqlClient;
-using NorreLio.Classes.mEnums;
+using static NorreLio.Classes.mEnums;
 
 namespace NorreLio.Integration.GL
 {

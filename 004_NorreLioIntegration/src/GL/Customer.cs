@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
 
-namespace NorreLio.Integration.GL
+namespace NorreLio.Integration.AR
 {
 	/// <summary>
 	/// Summary description for Customer.

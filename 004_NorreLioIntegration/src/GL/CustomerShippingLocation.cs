@@ -1,4 +1,4 @@
-namespace NorreLio.Integration.GL
+namespace NorreLio.Integration.AR
 {
 	/// <summary>
 	/// Summary description for CustomerShippingLocation.

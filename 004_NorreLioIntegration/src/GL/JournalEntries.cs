@@ -6,15 +6,6 @@ using System.Linq;
 using NorreLio.Classes;
 using NorreLio.Integration.AP;
 using NorreLio.Integration.AR;
-using NorreLio.Integration.Alerts;
-using NorreLio.Integration.IC;
-using NorreLio.Integration.MF;
-using NorreLio.Integration.PO;
-using NorreLio.Integration.PM;
-using NorreLio.Integration.OT;
-using NorreLio.Integration.SA;
-using NorreLio.Integration.SC;
-using NorreLio.Integration.ServerMode;
 
 namespace NorreLio.Integration.GL
 {

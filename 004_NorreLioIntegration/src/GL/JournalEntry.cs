@@ -4,14 +4,6 @@ using System.Collections.Generic;
 using NorreLio.Integration;
 using NorreLio.Integration.AR;
 using NorreLio.Integration.AP;
-using NorreLio.Integration.PO;
-using NorreLio.Integration.PM;
-using NorreLio.Integration.OT;
-using NorreLio.Integration.SA;
-using NorreLio.Integration.SC;
-using NorreLio.Integration.Alerts;
-using NorreLio.Integration.IC;
-using NorreLio.Integration.MF;
 using NorreLio.Classes;
 using System.Windows.Forms;
 

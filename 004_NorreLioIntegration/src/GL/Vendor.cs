@@ -3,7 +3,7 @@ using System.Linq;
 using System.Data;
 using NorreLio.Classes;
 
-namespace NorreLio.Integration.GL
+namespace NorreLio.Integration.AP
 {
     /// <summary>
     /// Defin the basics of vendors 
@@ -453,6 +453,11 @@ namespace NorreLio.Integration.GL
         }
         #endregion
     }
+}
+
+namespace NorreLio.Integration.GL
+{
+    using NorreLio.Integration.AP;
 
     internal class Vendors
     {
