@@ -1351,7 +1351,8 @@ CREATE TABLE tblOrderDocDT (
     strPartExtendedDesc nvarchar(4000),
     strOrdDocID nvarchar(100),
     decLineTotExc money DEFAULT 0,
-    decLineTotExcF money DEFAULT 0
+    decLineTotExcF money DEFAULT 0,
+    decQtyPicked decimal(19,6) DEFAULT 0
 );
 
 CREATE TABLE tblOrderDocDTBOM (

@@ -367,22 +367,17 @@ namespace NorreLio.Integration
 
                 foreach (JournalEntryLine line in journalEntry.Lines)
                 {
-                    string account = line.Module == "AR" ? line.ARAccount.CustName : line.Module == "AP" ? line.APAccount.CustName : line.Account.GLNumber;
-                    string description = line.Module == "GL" ? line.Account.Description : string.Empty;
-
-                    SqlCommand lineCommand = new SqlCommand("INSERT INTO tblJournalEntryDocDT (strJEDocID, intLineNo, strModule, intGLNumber, intGLContraNumber, strDesc, strLineReference, strComment, strTaxCode, decDebit, decCredit, decTaxAmount, intDept) VALUES (@strJEDocID, @intLineNo, @strModule, @intGLNumber, @intGLContraNumber, @strDesc, @strLineReference, @strComment, @strTaxCode, @decDebit, @decCredit, @decTaxAmount, @intDept)", connection, transaction);
+                    // Customer and vendor lines are stored against the control account they posted to.
+                    SqlCommand lineCommand = new SqlCommand("INSERT INTO tblJournalEntryDocDT (strJEDocID, intLineNo, dteJournalDate, intGLNumber, strDesc, strLineReference, strComment, decDebits, decCredits, intDept) VALUES (@strJEDocID, @intLineNo, @dteJournalDate, @intGLNumber, @strDesc, @strLineReference, @strComment, @decDebits, @decCredits, @intDept)", connection, transaction);
                     lineCommand.Parameters.AddWithValue("@strJEDocID", journalEntry.DocumentNumber);
                     lineCommand.Parameters.AddWithValue("@intLineNo", line.LineNumber);
-                    lineCommand.Parameters.AddWithValue("@strModule", line.Module);
-                    lineCommand.Parameters.AddWithValue("@intGLNumber", account);
-                    lineCommand.Parameters.AddWithValue("@intGLContraNumber", line.GLAccountNumber == null ? string.Empty : line.GLAccountNumber.GLNumber);
-                    lineCommand.Parameters.AddWithValue("@strDesc", description);
+                    lineCommand.Parameters.AddWithValue("@dteJournalDate", journalEntry.DocumentDate);
+                    lineCommand.Parameters.AddWithValue("@intGLNumber", line.Module == "AR" ? glEntry.LinkedAccounts.AR : line.Module == "AP" ? glEntry.LinkedAccounts.AP : line.Account.GLNumber);
+                    lineCommand.Parameters.AddWithValue("@strDesc", line.Module == "GL" ? line.Account.Description : line.Module == "AR" ? line.ARAccount.CustName : line.APAccount.CustName);
                     lineCommand.Parameters.AddWithValue("@strLineReference", line.Reference);
                     lineCommand.Parameters.AddWithValue("@strComment", line.LineComment);
-                    lineCommand.Parameters.AddWithValue("@strTaxCode", line.TaxCode);
-                    lineCommand.Parameters.AddWithValue("@decDebit", line.Debit);
-                    lineCommand.Parameters.AddWithValue("@decCredit", line.Credit);
-                    lineCommand.Parameters.AddWithValue("@decTaxAmount", line.LineTaxAmount);
+                    lineCommand.Parameters.AddWithValue("@decDebits", line.Debit);
+                    lineCommand.Parameters.AddWithValue("@decCredits", line.Credit);
                     // Stores NULL for the department when none is set.
                     lineCommand.Parameters.AddWithValue("@intDept", line.Department == 0 ? (object)DBNull.Value : line.Department);
                     lineCommand.ExecuteNonQuery();
@@ -532,8 +527,8 @@ namespace NorreLio.Integration
 
         /// <summary>
         /// Each department element gives a department number (dpt, 1000 to 9999, as the ledger
-        /// accepts them), a description and optionally active (true by default). Departments that
-        /// fail a check go to invalidDepartments with the reason.
+        /// accepts them) and a description. Departments that fail a check go to invalidDepartments
+        /// with the reason.
         /// </summary>
         private List<Department> MapDepartments(string xmlString, out List<Department> invalidDepartments)
         {
@@ -546,7 +541,6 @@ namespace NorreLio.Integration
             foreach (XmlNode node in xmlDoc.GetElementsByTagName("department"))
             {
                 Department department = new Department();
-                department.Active = true;
                 try
                 {
                     foreach (XmlNode child in node.ChildNodes)
@@ -571,9 +565,6 @@ namespace NorreLio.Integration
                                     throw new InvalidUserOperationException("The max length for department is 50.");
                                 }
                                 department.Description = child.InnerText;
-                                break;
-                            case "active":
-                                department.Active = Common.GetBooleanValue(child.InnerText, true);
                                 break;
                         }
                     }
@@ -600,7 +591,7 @@ namespace NorreLio.Integration
         }
 
         /// <summary>
-        /// Adds the department, or updates the description and active flag of an existing one.
+        /// Adds the department, or updates the description of an existing one.
         /// </summary>
         private bool ProcessDepartment(Department department, out string errorMessage)
         {
@@ -628,11 +619,10 @@ namespace NorreLio.Integration
                 }
 
                 SqlCommand command = new SqlCommand(department.Exists
-                    ? "UPDATE tblDepartments SET strDesc = @SQstrDesc, bitActive = @SQbitActive WHERE intDept = @SQintDept"
-                    : "INSERT INTO tblDepartments (intDept, strDesc, bitActive) VALUES (@SQintDept, @SQstrDesc, @SQbitActive)", connection);
+                    ? "UPDATE tblDepartments SET strDesc = @SQstrDesc WHERE intDept = @SQintDept"
+                    : "INSERT INTO tblDepartments (intDept, strDesc) VALUES (@SQintDept, @SQstrDesc)", connection);
                 command.Parameters.AddWithValue("@SQintDept", department.Dpt);
                 command.Parameters.AddWithValue("@SQstrDesc", department.Description);
-                command.Parameters.AddWithValue("@SQbitActive", department.Active);
                 command.ExecuteNonQuery();
 
                 success = true;

@@ -468,11 +468,8 @@ namespace NorreLio.Integration
                     adjustment.Total += line.Amount;
                 }
 
-                SqlCommand command = new SqlCommand("INSERT INTO tblInvAdjDoc (strAdjDocID, lngInvTrackID, lngJourID, dteSystemDate, dteJournalDate, strUserName, strLocName, strComment, intAccount, decTotal, intDept) VALUES (@SQDocNumber, @SQInvTrackID, @SQJourID, @SQSystemDate, @SQJournalDate, @SQUserName, @SQLocName, @SQComment, @SQAccount, @SQTotal, @SQDept)", connection, transaction);
+                SqlCommand command = new SqlCommand("INSERT INTO tblInvAdjDoc (strAdjDocID, dteJournalDate, strUserName, strLocName, strComment, intAccount, decTotal, intDept) VALUES (@SQDocNumber, @SQJournalDate, @SQUserName, @SQLocName, @SQComment, @SQAccount, @SQTotal, @SQDept)", connection, transaction);
                 command.Parameters.AddWithValue("@SQDocNumber", adjustment.DocNumber);
-                command.Parameters.AddWithValue("@SQInvTrackID", invEntry.InvTrackingID);
-                command.Parameters.AddWithValue("@SQJourID", journalNumber);
-                command.Parameters.AddWithValue("@SQSystemDate", DateTime.Today);
                 command.Parameters.AddWithValue("@SQJournalDate", adjustment.JournalDate);
                 command.Parameters.AddWithValue("@SQUserName", adjustment.UserName);
                 command.Parameters.AddWithValue("@SQLocName", adjustment.Location);
@@ -569,11 +566,8 @@ namespace NorreLio.Integration
                 long journalNumber = glEntry.RETURNTransJournalNumber;
                 invEntry.uCommitInvTrans(journalNumber, mEnums.PL_InvTrackingModuleTypes.Inventory, transfer.DocNumber, transfer.Comment, transfer.UserName, Common.DatabaseVersion);
 
-                SqlCommand command = new SqlCommand("INSERT INTO tblInvTrfDoc (strTrfDocID, lngInvTrackID, lngJourID, dteSystemDate, dteJournalDate, strUserName, strFromLoc, strToLoc, strComment, decTotal, intDept) VALUES (@SQDocNumber, @SQInvTrackID, @SQJourID, @SQSystemDate, @SQJournalDate, @SQUserName, @SQFromLoc, @SQToLoc, @SQComment, @SQTotal, @SQDept)", connection, transaction);
+                SqlCommand command = new SqlCommand("INSERT INTO tblInvTrfDoc (strTrfDocID, dteJournalDate, strUserName, strFromLoc, strToLoc, strComment, decTotal, intDept) VALUES (@SQDocNumber, @SQJournalDate, @SQUserName, @SQFromLoc, @SQToLoc, @SQComment, @SQTotal, @SQDept)", connection, transaction);
                 command.Parameters.AddWithValue("@SQDocNumber", transfer.DocNumber);
-                command.Parameters.AddWithValue("@SQInvTrackID", invEntry.InvTrackingID);
-                command.Parameters.AddWithValue("@SQJourID", journalNumber);
-                command.Parameters.AddWithValue("@SQSystemDate", DateTime.Today);
                 command.Parameters.AddWithValue("@SQJournalDate", transfer.JournalDate);
                 command.Parameters.AddWithValue("@SQUserName", transfer.UserName);
                 command.Parameters.AddWithValue("@SQFromLoc", transfer.FromLocation);
