@@ -145,6 +145,7 @@ Public Module mEnums
     ''' </summary>
     Public Enum PL_CustTransType
         Invoice = 0
+        Receipt = 2
     End Enum
 
     ''' <summary>
@@ -153,6 +154,10 @@ Public Module mEnums
     Public Enum PL_CustTransDTType
         SI = 0
         CustomerInvoice = SI
+        Receipt = 2
+        Discount = 3
+        Deposit = 4
+        CreditNote = 5
     End Enum
 
     Public Enum PL_VendTransType
@@ -171,6 +176,7 @@ Public Module mEnums
     ''' tblOrderDoc.intDocType and tblOrderDocP.intDocType: 1 is an order (the open order sums read 1).
     ''' </summary>
     Public Enum PL_OrderDocType
+        Quote = 0
         Sales = 1
     End Enum
 
