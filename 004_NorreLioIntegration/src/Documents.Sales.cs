@@ -740,13 +740,13 @@ namespace NorreLio.Integration
         {
             foreach (InvBOM bomItem in salesBom)
             {
-                SqlCommand command = new SqlCommand("insert into tblInvoiceDocDTBOM (strInvDocID, strDocType, intLineNo, intMainLineNo, strPartNumber, strLocName, decQty, decBOMQty, decSelling, lngBinID) " +
-                                                    "values (@strInvDocID, @strDocType, @intLineNo, @intMainLineNo, @strPartNumber, @strLocName, @decQty, @decBOMQty, @decSelling, @lngBinID)", connection, transaction);
+                SqlCommand command = new SqlCommand("insert into tblInvoiceDocDTBOM (strInvDocID, strDocType, intLineNo, intMainLineNo, strPartItemNumber, strLocName, decQty, decBOMQty, decSelling, lngBinID) " +
+                                                    "values (@strInvDocID, @strDocType, @intLineNo, @intMainLineNo, @strPartItemNumber, @strLocName, @decQty, @decBOMQty, @decSelling, @lngBinID)", connection, transaction);
                 command.Parameters.AddWithValue("@strInvDocID", bomItem.strDocId);
                 command.Parameters.AddWithValue("@strDocType", docType);
                 command.Parameters.AddWithValue("@intLineNo", bomItem.intLineNo);
                 command.Parameters.AddWithValue("@intMainLineNo", bomItem.intMainLineNo);
-                command.Parameters.AddWithValue("@strPartNumber", bomItem.strItemPartNumber);
+                command.Parameters.AddWithValue("@strPartItemNumber", bomItem.strItemPartNumber);
                 command.Parameters.AddWithValue("@strLocName", bomItem.strLocName);
                 command.Parameters.AddWithValue("@decQty", bomItem.decQty.HasValue ? (object)bomItem.decQty.Value : DBNull.Value);
                 command.Parameters.AddWithValue("@decBOMQty", bomItem.decBOMQty.HasValue ? (object)bomItem.decBOMQty.Value : DBNull.Value);
@@ -932,7 +932,7 @@ namespace NorreLio.Integration
                     expiry = expiryDate;
                 }
 
-                SqlCommand command = new SqlCommand(string.Format("insert into {0} ({1}, intLineNo, strSerialNumber, decQty, strUnit, lngID, bitExpiryDate, dteExpiry, intSerialLotType, lngBinID) " +
+                SqlCommand command = new SqlCommand(string.Format("insert into {0} ({1}, intLineNo, strSerialNumber, decQty, strUnit, lngID, bitExpiryDate, dteExpiryDate, intSerialLotType, lngBinID) " +
                                                                   "values (@strDocID, @intLineNo, @strSerialNumber, @decQty, @strUnit, @lngID, @bitExpiryDate, @dteExpiry, @intSerialLotType, @lngBinID)", tableName, documentIDColumn), transaction.Connection, transaction);
                 command.Parameters.AddWithValue("@strDocID", documentNumber);
                 command.Parameters.AddWithValue("@intLineNo", lineNumber);
@@ -957,7 +957,7 @@ namespace NorreLio.Integration
                 update.Parameters.AddWithValue("@strSerialNumber", serial.SerialNumber);
                 if (update.ExecuteNonQuery() == 0)
                 {
-                    SqlCommand insert = new SqlCommand("insert into tblInvSerialExt (strPartNumber, strSerialNumber, strLocName, lngBinID, decQty, intSerialLotType, intStatus, strDocID, bitExpiryDate, dteExpiry, bitDimensionExist, strDimension) " +
+                    SqlCommand insert = new SqlCommand("insert into tblInvSerialExt (strPartNumber, strSerialNumber, strLocName, lngBinID, decQty, intSerialLotType, intStatus, strDocID, bitExpiryDate, dteExpiryDate, bitDimensionExist, strDimension) " +
                                                        "values (@strPartNumber, @strSerialNumber, @strLocName, @lngBinID, @decQty, @intSerialLotType, @intStatus, @strDocID, @bitExpiryDate, @dteExpiry, 0, '')", transaction.Connection, transaction);
                     insert.Parameters.AddWithValue("@strPartNumber", partNumber);
                     insert.Parameters.AddWithValue("@strSerialNumber", serial.SerialNumber);
