@@ -871,6 +871,113 @@ namespace NorreLio.Integration
         }
     }
     /// <summary>
+    /// The stock of an item at one location, as held in tblInvExt. It is held in
+    /// InventoryItem.ItemLocations.
+    /// </summary>
+    internal class ItemLocation
+    {
+        private string name = string.Empty;
+        private decimal quantityAvailable;
+        private decimal quantityAllocated;
+        private decimal onHandQuantity;
+        private decimal onHandValue;
+        private decimal quantityOnPurchaseOrder;
+        private decimal openingQuantity;
+        private decimal openingValue;
+        private int reorderQuantity;
+        private decimal maxLevel;
+        private decimal minLevel;
+
+        public string Name
+        {
+            get { return name; }
+            set { name = value; }
+        }
+
+        public decimal QuantityAvailable
+        {
+            get { return quantityAvailable; }
+            set { quantityAvailable = value; }
+        }
+
+        public decimal QuantityAllocated
+        {
+            get { return quantityAllocated; }
+            set { quantityAllocated = value; }
+        }
+
+        public decimal OnHandQuantity
+        {
+            get { return onHandQuantity; }
+            set { onHandQuantity = value; }
+        }
+
+        public decimal OnHandValue
+        {
+            get { return onHandValue; }
+            set { onHandValue = value; }
+        }
+
+        public decimal QuantityOnPurchaseOrder
+        {
+            get { return quantityOnPurchaseOrder; }
+            set { quantityOnPurchaseOrder = value; }
+        }
+
+        public decimal OpeningQuantity
+        {
+            get { return openingQuantity; }
+            set { openingQuantity = value; }
+        }
+
+        public decimal OpeningValue
+        {
+            get { return openingValue; }
+            set { openingValue = value; }
+        }
+
+        public int ReorderQuantity
+        {
+            get { return reorderQuantity; }
+            set { reorderQuantity = value; }
+        }
+
+        public decimal MaxLevel
+        {
+            get { return maxLevel; }
+            set { maxLevel = value; }
+        }
+
+        public decimal MinLevel
+        {
+            get { return minLevel; }
+            set { minLevel = value; }
+        }
+    }
+
+    /// <summary>
+    /// The selling price of an item on one pricelist, as held in tblInvPrice. It is held in
+    /// InventoryItem.ItemPricelists.
+    /// </summary>
+    internal class ItemPricelist
+    {
+        private string name = string.Empty;
+        private decimal sellingPrice;
+
+        public string Name
+        {
+            get { return name; }
+            set { name = value; }
+        }
+
+        public decimal SellingPrice
+        {
+            get { return sellingPrice; }
+            set { sellingPrice = value; }
+        }
+    }
+
+    /// <summary>
     /// A stock location by name, with its account set, a default flag and its bins.
     /// </summary>
     internal class InvLoc
