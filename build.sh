@@ -11,6 +11,7 @@ PROJECTS="001_NorreLioClasses/src/NorreLioClasses.vbproj"
 TESTS="tests/NorreLio.Classes.Tests/NorreLio.Classes.Tests.vbproj"
 
 build() {
+  dotnet build stubs/SqlServer/SqlServer.csproj -c Release -nologo -v q >/dev/null || return 1
   for p in $PROJECTS $TESTS; do
     dotnet build "$p" -c Release -nologo -v q || return 1
   done
@@ -41,6 +42,12 @@ build || { echo "0 passed, 1 failed"; exit 1; }
 dotnet build stubs/LicenceServer/LicenceServer.csproj -c Release -nologo -v q >/dev/null || { echo "0 passed, 1 failed"; exit 1; }
 dotnet stubs/LicenceServer/bin/Release/net10.0/LicenceServer.dll --port 8090 & LICENCE_PID=$!
 for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/8090) 2>/dev/null && break; sleep 0.1; done
+# The SQL Server stand-in on a free port with a fresh data folder; each new database name gets the company schema.
+SQL_DATA=$(mktemp -d); SQL_SCHEMA=004_NorreLioIntegration/Database/Company.sql
+dotnet stubs/SqlServer/bin/Release/net10.0/SqlServer.dll --port 0 --data "$SQL_DATA" $([ -f $SQL_SCHEMA ] && echo --schema $SQL_SCHEMA) >"$SQL_DATA/log" & SQL_PID=$!
+trap 'kill $SQL_PID; rm -rf "$SQL_DATA"' EXIT
+for i in $(seq 100); do NORRELIO_SQL_PORT=$(sed -n 's/^listening on 127.0.0.1:\([0-9]*\)$/\1/p' "$SQL_DATA/log"); [ -n "$NORRELIO_SQL_PORT" ] && break; sleep 0.1; done
+export NORRELIO_SQL_PORT
 run_tests; rc=$?
 kill $LICENCE_PID
 exit $rc
