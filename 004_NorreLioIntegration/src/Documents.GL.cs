@@ -651,4 +651,18 @@ namespace NorreLio.Integration
 
         #endregion
     }
+
+    /// <summary>
+    /// The tax side of a journal line. The ledger's tax definitions tag their purchase accounts with
+    /// the AP journal module and their sales accounts with the AR module
+    /// (JournalEntries.GetTaxForGL), and a line's tax type is compared with that tag.
+    /// </summary>
+    internal class ReturnLineTaxType
+    {
+        internal enum LineTaxType
+        {
+            TaxHoldingAccGstInput = (int)mEnums.PL_JournalEntryModules.AP,
+            TaxHoldingAccGstOutput = (int)mEnums.PL_JournalEntryModules.AR
+        }
+    }
 }
