@@ -701,6 +701,118 @@ namespace NorreLio.Integration
         }
 
         /// <summary>
+        /// The stock and ledger postings of the sales invoice or credit note being processed; the
+        /// header, tax and subledger rows carry their tracking and journal numbers.
+        /// </summary>
+        private clInvEntry oInvEntries;
+        private clGLEntry oGLnJ;
+        private long journalID;
+
+        /// <summary>
+        /// Posts a sales invoice or credit note to stock and the ledger: every line with a
+        /// quantity goes out of (or, negative, back into) stock with its revenue, cost of sales
+        /// and stock value; the lines' tax is credited to each tax's linked account; generated
+        /// lines without quantity (discount, difference) go to the sales discount account; and the
+        /// total is debited to receivables, or to the tender's account for a cash sale. A cent of
+        /// rounding between the total and its parts goes to the sales discount account too.
+        /// </summary>
+        private void PostSalesJournal(Document document)
+        {
+            oInvEntries = new clInvEntry(ref transaction, clInvEntry.InvEntryType.Sales, document.DocumentDate, connection);
+            clInvExtBinList binList = new clInvExtBinList();
+            foreach (DocumentLine line in document.Lines.Where(l => l.Quantity != 0))
+            {
+                oInvEntries.Add(line.Part.Number, line.Location, line.StockQuantity, line.LineNumber, false, 0, 0, line.LineTotalExcl, line.IsVATDiscount, line.Part.StandardCost);
+                if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1298)
+                {
+                    for (int i = 0; i < line.BinIds.Count; i++)
+                    {
+                        clInvExtBin bin = new clInvExtBin();
+                        bin.PartNumber = line.Part.Number;
+                        bin.Location = line.Location;
+                        bin.Quantity = line.StockQuantity / line.Quantity * line.BinIds[i].Quantity;
+                        bin.LineNumber = line.LineNumber;
+                        bin.BinID = line.BinIds[i].BinID;
+                        binList.Add(bin);
+                    }
+                }
+            }
+            for (int i = 0; i < binList.Count; i++)
+            {
+                if (binList[i].BinID != 0)
+                {
+                    oInvEntries.AddBinEntries(binList[i].PartNumber, binList[i].Location, binList[i].Quantity, binList[i].LineNumber, binList[i].BinID, null);
+                }
+            }
+            oInvEntries.uCommitJournal();
+
+            oGLnJ = new clGLEntry(ref transaction, document.DocumentDate, document.CurrencyCode, document.ExchangeRate, false, connection, (int)Common.Edition, Common.Release == Release.Update_2);
+            oGLnJ.CallingModule = clGLEntry.JournalModule.aecjm_CustomersAndSales;
+            oGLnJ.BankReconTransType = clGLEntry.BankReconTransTransactionTypes.Sales;
+            oGLnJ.BankReconType = clGLEntry.BankReconTransModuleTypes.Customer;
+            oGLnJ.CustVendGenInvID = document.Customer.Number;
+            oGLnJ.EntryType = clGLEntry.JournalEntryType.aecjet_SalesInvoices;
+            oGLnJ.PayType = clGLEntry.JournalEntryPayType.Unclassifed;
+            oGLnJ.Comment = string.Format("{0} - {1}, {2}", document.Customer.Number, document.Customer.Name, document.Reference);
+            oGLnJ.Source = document.DocumentNumber;
+            oGLnJ.DBVersion = Common.DatabaseVersion;
+
+            decimal credits = 0;
+            for (int i = 0; i < oInvEntries.EntriesCount; i++)
+            {
+                clInvEntryLine entry = oInvEntries[i];
+                oGLnJ.AddEntry(entry.RevenueAccount, entry.AmountRevenue, entry.AmountRevenueIsCredit, document.DocumentNumber, document.Department);
+                oGLnJ.AddEntry(entry.ExpenseAccount, entry.AmountExp, entry.AmountExpIsCredit, document.DocumentNumber, document.Department);
+                oGLnJ.AddEntry(entry.VarianceAccount, entry.AmountVariance, entry.AmountVarianceIsCredit, document.DocumentNumber, document.Department);
+                if (!mSystemVariables.PL_NonIntegratedStock)
+                {
+                    oGLnJ.AddEntry(entry.AssetAccount, entry.AmountAsset, entry.AmountAssetIsCredit, document.DocumentNumber, document.Department);
+                }
+                credits += entry.AmountRevenueIsCredit ? entry.AmountRevenue : entry.AmountRevenue * -1;
+            }
+            foreach (DocumentLine line in document.Lines)
+            {
+                if (line.Quantity == 0)
+                {
+                    AddSalesEntry(oGLnJ.LinkedAccounts.SalesDiscount, line.LineTotalExcl, 0, document);
+                    credits += line.LineTotalExcl;
+                }
+                if (line.TaxLine != null && line.LineTaxAmt != 0)
+                {
+                    // A line's tax goes to its taxes' accounts in their shares, the last taking
+                    // what rounding leaves.
+                    decimal lineTax = line.LineTaxAmt, posted = 0, totalTax = line.TaxLine.ReturnTotalTax();
+                    for (int q = 0; q < line.TaxLine.Count; q++)
+                    {
+                        decimal share = q == line.TaxLine.Count - 1 || totalTax == 0 ? lineTax - posted : Math.Round(lineTax * line.TaxLine[q].ReturnTaxAmount() / totalTax, 2);
+                        AddSalesEntry(line.TaxLine[q].LinkedAccount, share, 0, document);
+                        posted += share;
+                    }
+                    credits += lineTax;
+                }
+            }
+            AddSalesEntry(oGLnJ.LinkedAccounts.SalesDiscount, document.Total - credits, 0, document);
+
+            string account = document.TenderType.IsAccount ? oGLnJ.LinkedAccounts.AR : document.TenderType.AccountNumber;
+            AddSalesEntry(account, document.Total * -1, document.TotalF * -1, document);
+
+            oGLnJ.uCommit(document.UserName, false);
+            journalID = oGLnJ.RETURNTransJournalNumber;
+            oInvEntries.uCommitInvTrans(journalID, mEnums.PL_InvTrackingModuleTypes.AccountsReceivable, document.DocumentNumber, document.Reference, document.UserName, Common.DatabaseVersion);
+        }
+
+        /// <summary>
+        /// Credits a positive amount to the account and debits a negative one.
+        /// </summary>
+        private void AddSalesEntry(string account, decimal amount, decimal amountF, Document document)
+        {
+            if (amount != 0)
+            {
+                oGLnJ.AddEntry(account, Math.Abs(amount), amount > 0, document.DocumentNumber, document.Department, document.IsForeign ? Math.Abs(amountF) : 0);
+            }
+        }
+
+        /// <summary>
         /// Writes the buyer of a sales document. The column exists from database version 1319,
         /// and the inserts leave it empty.
         /// </summary>

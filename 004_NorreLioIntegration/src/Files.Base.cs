@@ -7,6 +7,7 @@ using NorreLio.Integration.GL;
 using NorreLio.Integration.AR;
 using NorreLio.Integration.AP;
 using Document = NorreLio.Integration.AR.Document;
+using Customers = NorreLio.Integration.AR.Customers;
 using NorreLio.Integration.Inv;
 using NorreLio.Classes;
 
@@ -361,6 +362,9 @@ namespace NorreLio.Integration
                     }
                 }
                 #endregion
+
+                // Stock and ledger are posted before the rows that carry their numbers.
+                PostSalesJournal(document);
 
                 // The header insert text is chosen by release, and for Update_2 by database
                 // version. The version ranges run contiguously from below 1163 to 1435 and above,
