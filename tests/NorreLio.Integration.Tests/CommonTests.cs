@@ -147,15 +147,15 @@ namespace NorreLio.Integration.Tests
         {
             using (TestCompany company = new TestCompany())
             {
-                company.Execute("insert into tblCurrencyRates (strCurrency, dteDate, decRate) values ('USD', @p0, 18.5)", new DateTime(2024, 1, 1));
-                company.Execute("insert into tblCurrencyRates (strCurrency, dteDate, decRate) values ('USD', @p0, 19.25)", new DateTime(2024, 2, 1));
+                company.Execute("insert into tblCurrencyRates (strCurrency, dteDate, decRate) values ('EUR', @p0, 18.5)", new DateTime(2024, 1, 1));
+                company.Execute("insert into tblCurrencyRates (strCurrency, dteDate, decRate) values ('EUR', @p0, 19.25)", new DateTime(2024, 2, 1));
                 SqlConnection connection = company.Connection;
                 SqlTransaction transaction = null;
 
-                Assert.Equal(18.5m, Common.GetExchangeRate("USD", "ZAR", new DateTime(2024, 1, 31), ref connection, ref transaction));
-                Assert.Equal(19.25m, Common.GetExchangeRate("USD", "ZAR", new DateTime(2024, 2, 1), ref connection, ref transaction));
-                Assert.Equal(1m, Common.GetExchangeRate("USD", "ZAR", new DateTime(2023, 12, 31), ref connection, ref transaction));
-                Assert.Equal(1m, Common.GetExchangeRate("ZAR", "ZAR", new DateTime(2024, 2, 1), ref connection, ref transaction));
+                Assert.Equal(18.5m, Common.GetExchangeRate("EUR", "USD", new DateTime(2024, 1, 31), ref connection, ref transaction));
+                Assert.Equal(19.25m, Common.GetExchangeRate("EUR", "USD", new DateTime(2024, 2, 1), ref connection, ref transaction));
+                Assert.Equal(1m, Common.GetExchangeRate("EUR", "USD", new DateTime(2023, 12, 31), ref connection, ref transaction));
+                Assert.Equal(1m, Common.GetExchangeRate("USD", "USD", new DateTime(2024, 2, 1), ref connection, ref transaction));
             }
         }
     }
