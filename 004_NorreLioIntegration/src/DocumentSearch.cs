@@ -488,7 +488,7 @@ public partial class Documents : BaseClass
 
                     purchaseDocument.Vendor = Vendors.GetDetails(vendorName, ref connection, ref transaction);
 
-                    purchaseDocument.Term = NorreLio.Integration.Terms.GetDetails(NorreLio.Classes.__CLModuleCode.AP, term, ref connection, ref transaction);
+                    purchaseDocument.Term = NorreLio.Integration.Terms.GetDetails(Module.AP, term, ref connection, ref transaction);
 
                     if (connection.State != ConnectionState.Closed) {
                         connection.Close();
@@ -731,6 +731,7 @@ public partial class Documents : BaseClass
                 for (int b = 0; b <= documentNode.ChildNodes[linesIndex].ChildNodes.Count - 1; b++) {
                     XmlNode lineNode = documentNode.ChildNodes[linesIndex].ChildNodes[b];
                     Integration.AR.DocumentLine documentLine = new Integration.AR.DocumentLine();
+                    bool isJournalItem = false;
 
                     documentLine.CurrencyCode = purchaseDocument.CurrencyCode;
 
@@ -759,6 +760,7 @@ public partial class Documents : BaseClass
                                 ItemTypes type = (ItemTypes)Enum.Parse(typeof(ItemTypes), childNode.InnerText.ToUpper());
                                 
                                 documentLine.Type = type;
+                                isJournalItem = type == ItemTypes.JOURNAL;
                                 break;
 
                             case @"partnumber":

@@ -936,6 +936,7 @@ namespace NorreLio.Integration
                         {
                             XmlNode sLineNode = documentNode.ChildNodes[linesIndex].ChildNodes[lineNumber];
                             DocumentLine objLine = new DocumentLine();
+                            bool isJournalItem = false;
                             objLine.CurrencyCode = objDoc.CurrencyCode;
 
                             decimal docUnitPriceExcl = 0.00M;
@@ -971,6 +972,7 @@ namespace NorreLio.Integration
                                             // ItemTypes name, or the document is rejected.
                                             objLine.Type = (ItemTypes)Enum.Parse(typeof(ItemTypes), node.InnerText.ToUpper());
                                         }
+                                        isJournalItem = objLine.Type == ItemTypes.JOURNAL;
                                         break;
                                     case "partnumber":
                                         if (node.InnerText.Length == 0)

@@ -8,6 +8,8 @@ using System.Xml;
 using NorreLio.Classes;
 using NorreLio.Integration.AR;
 using NorreLio.Integration.GL;
+using Customers = NorreLio.Integration.AR.Customers;
+using Vendors = NorreLio.Integration.AP.Vendors;
 
 namespace NorreLio.Integration
 {

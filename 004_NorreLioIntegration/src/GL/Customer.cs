@@ -890,5 +890,36 @@ namespace NorreLio.Integration.AR
 			set{ this.naprintMethod = value; }
 		}
 
+		string accountGLNumberAR = string.Empty;
+		/// <summary>
+		/// Gets or sets the value of intGLNumberAR, the customer's own receivables account; empty
+		/// means the linked account.
+		/// </summary>
+		public string AccountGLNumberAR
+		{
+			get{ return this.accountGLNumberAR; }
+			set{ this.accountGLNumberAR = value; }
+		}
+
+		string accountGLNumberDeposit = string.Empty;
+		/// <summary>
+		/// Gets or sets the value of intGLNumberDeposit, the customer's own deposit account.
+		/// </summary>
+		public string AccountGLNumberDeposit
+		{
+			get{ return this.accountGLNumberDeposit; }
+			set{ this.accountGLNumberDeposit = value; }
+		}
+
+		SalesPerson salesPerson = null;
+		/// <summary>
+		/// Gets or sets the customer's sales person (tblCustomerSales).
+		/// </summary>
+		public SalesPerson SalesPerson
+		{
+			get{ return this.salesPerson; }
+			set{ this.salesPerson = value; }
+		}
+
 	}// class
 }// namespace

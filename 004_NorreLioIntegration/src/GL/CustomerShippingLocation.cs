@@ -147,5 +147,15 @@ namespace NorreLio.Integration.AR
 			set{ this.countryCode = value; }
 		}
 
+		SalesPerson salesPerson = null;
+		/// <summary>
+		/// Gets or sets the sales person of this location; null when none is stored.
+		/// </summary>
+		public SalesPerson SalesPerson
+		{
+			get{ return this.salesPerson; }
+			set{ this.salesPerson = value; }
+		}
+
 	}// class
 }// namespace

@@ -162,7 +162,7 @@ namespace NorreLio.Integration.GL
 					// cannot run a second command while a reader is open.
 					result.TenderType   = TenderTypes.GetDetails(tenderTypeCode, ref connection, ref transaction);
 					result.Term         = Terms.GetDetails(Module.AR, termCode, ref connection, ref transaction);
-					result.Category     = Categories.GetDetails(categoryCode, ref connection, ref transaction);
+					result.Category     = AR.Categories.GetDetails(categoryCode, ref connection, ref transaction);
 					result.Pricelist    = pricelistName;
 				}
 				else

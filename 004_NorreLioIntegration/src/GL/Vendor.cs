@@ -36,7 +36,7 @@ namespace NorreLio.Integration.AP
         /// </summary>
         private DeliveryMethods deliveryMethod = DeliveryMethods.EMAIL;
         private VendorType vendorType;
-        private int expenseAccount;
+        private string expenseAccount = string.Empty;
         private bool inActive;
         /// <summary>
         /// Updated and Since start at the current time and date and are overwritten only when a row
@@ -202,7 +202,7 @@ namespace NorreLio.Integration.AP
             set { vendorType = value; }
         }
 
-        public int ExpenseAccount
+        public string ExpenseAccount
         {
             get { return expenseAccount; }
             set { expenseAccount = value; }
@@ -445,6 +445,30 @@ namespace NorreLio.Integration.AP
             get { return invWorkflowPO; }
             set { invWorkflowPO = value; }
         }
+
+        private string buyerName = string.Empty;
+        public string BuyerName
+        {
+            get { return buyerName; }
+            set { buyerName = value; }
+        }
+
+        /// <summary>
+        /// The vendor's own payables and prepayment accounts; empty means the linked accounts.
+        /// </summary>
+        private string accountGLNumberAP = string.Empty;
+        public string AccountGLNumberAP
+        {
+            get { return accountGLNumberAP; }
+            set { accountGLNumberAP = value; }
+        }
+
+        private string accountGLNumberPrePay = string.Empty;
+        public string AccountGLNumberPrePay
+        {
+            get { return accountGLNumberPrePay; }
+            set { accountGLNumberPrePay = value; }
+        }
         #region Constructors
         public Vendor() { }
         public Vendor(string vendorNumber)
@@ -518,7 +542,7 @@ namespace NorreLio.Integration.GL
                         if (System.Convert.ToBoolean(reader[16])) { vendor.VendorType = VendorType.INVENTORY; }
                         else { vendor.VendorType = VendorType.EXPENSE; }
 
-                        if (!reader.IsDBNull(18)) { vendor.ExpenseAccount = System.Convert.ToInt32(reader[18]); }
+                        if (!reader.IsDBNull(18)) { vendor.ExpenseAccount = System.Convert.ToString(reader[18]); }
                         vendor.InActive = System.Convert.ToBoolean(reader[19]);
                         vendor.Updated = System.Convert.ToDateTime(reader[20]);
                         vendor.Contact = System.Convert.ToString(reader[21]);
