@@ -209,7 +209,6 @@ sealed class Database : IDisposable
 
         using var command = conn.CreateCommand();
         command.CommandText = Restore(code, literals);
-        if (Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") != null) Console.Error.WriteLine(command.CommandText);
         if (verb is "CREATE" or "DROP" or "ALTER")
         {
             command.ExecuteNonQuery();

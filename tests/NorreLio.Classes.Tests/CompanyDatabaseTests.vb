@@ -93,6 +93,21 @@ Public Class CompanyDatabaseTests
     End Sub
 
     <Fact>
+    Public Sub InvEntryFindsItemsThroughTheLocationJoinOnly()
+        Using cn = NewCompany()
+            cn.Open()
+            Execute(cn, "INSERT INTO tblInv (strPartNumber, intType, bitAutoBuild, bitAutoBuildSameLoc, strAcctSet) VALUES (@p0, 1, 0, 0, 'DEFAULT')", "P1")
+            Execute(cn, "INSERT INTO tblInvExt (strPartNumber, strLocName, strAcctSet) VALUES (@p0, 'MAIN', 'DEFAULT')", "P1")
+            Dim trans As SqlTransaction = cn.BeginTransaction()
+            ' Version 1435, Update_2: the item is read through fnTblInvForLocJoin().
+            Dim entry As New clInvEntry(trans, clInvEntry.InvEntryType.Adjustments, #6/1/2026#, cn)
+            entry.Add("P1", "MAIN", 2D, 1)
+            Assert.Throws(Of InventoryNotFoundException)(Sub() entry.Add("P2", "MAIN", 2D, 2))
+            trans.Rollback()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CommonReadsVersionAndReleaseFromTblVersion()
         Using cn = NewCompany()
             cn.Open()
