@@ -925,9 +925,9 @@ namespace NorreLio.Integration
         }
 
         /// <summary>
-        /// Adds the document discount as a line of its own after the other lines: the discount
-        /// percentage of the subtotal, with the same share of the lines' tax, both negative. It is
-        /// marked as a tax discount line, which the readers leave out.
+        /// Adds the document discount as a line of its own after the other lines, at the discount
+        /// amount (negative) and without tax, as the sales discount line. It is marked as a tax
+        /// discount line, which the readers leave out.
         /// </summary>
         private AP.DocumentLine AddDiscountLineAP(ref AP.Document document)
         {
@@ -948,22 +948,16 @@ namespace NorreLio.Integration
             discountLine.Quantity = 0;
             discountLine.StockQuantity = 0;
 
-            decimal rate = document.DiscountPerc / 100;
-            decimal tax = Math.Round(document.Lines.Sum(l => l.LineTaxAmt) * rate, 2) * -1;
-            decimal taxF = Math.Round(document.Lines.Sum(l => l.LineTaxAmtF) * rate, 2) * -1;
-
             discountLine.UnitPriceExcl = Math.Round(document.DiscountAmt, 2);
-            discountLine.LineTotalExcl = Math.Round(document.DiscountAmt, 2);
-            discountLine.LineTaxAmt = tax;
-            discountLine.UnitPriceIncl = discountLine.LineTotalExcl + tax;
-            discountLine.LineTotalIncl = discountLine.LineTotalExcl + tax;
+            discountLine.LineTotalExcl = discountLine.UnitPriceExcl;
+            discountLine.UnitPriceIncl = discountLine.UnitPriceExcl;
+            discountLine.LineTotalIncl = discountLine.UnitPriceExcl;
             if (document.IsForeign)
             {
                 discountLine.UnitPriceExclF = Math.Round(document.DiscountAmtF, 2);
-                discountLine.LineTotalExclF = Math.Round(document.DiscountAmtF, 2);
-                discountLine.LineTaxAmtF = taxF;
-                discountLine.UnitPriceInclF = discountLine.LineTotalExclF + taxF;
-                discountLine.LineTotalInclF = discountLine.LineTotalExclF + taxF;
+                discountLine.LineTotalExclF = discountLine.UnitPriceExclF;
+                discountLine.UnitPriceInclF = discountLine.UnitPriceExclF;
+                discountLine.LineTotalInclF = discountLine.UnitPriceExclF;
             }
 
             document.Lines.Add(discountLine);

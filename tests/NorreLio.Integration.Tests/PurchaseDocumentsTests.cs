@@ -96,7 +96,7 @@ namespace NorreLio.Integration.Tests
 
         /// <summary>
         /// What a company sets up before buying: a 15% input tax code, the default for vendors, an
-        /// account tender and a cheque tender paid from the bank, and the default bin of MAIN.
+        /// account tender and a cheque tender paid from the bank, and bin A1 of MAIN, the default of the parts bought.
         /// </summary>
         private static TestCompany NewCompany()
         {
@@ -106,7 +106,9 @@ namespace NorreLio.Integration.Tests
             company.Execute("insert into tblTaxCodeExt (strTaxCode, strTaxName, intStatus, bitIncluded, decRate, bitRefundable) values ('01', 'VAT', 0, 0, 15, 1)");
             company.Execute("insert into tblTenderTypes (strName, strDesc, intGLNumber, bitInactive, bitAccount, intDisplayOrder, bitCashbook, strIPAddress, intPort) values ('Account', 'On account', NULL, 0, 1, 1, 0, '', 0)");
             company.Execute("insert into tblTenderTypes (strName, strDesc, intGLNumber, bitInactive, bitAccount, intDisplayOrder, bitCashbook, strIPAddress, intPort) values ('Cheque', 'Cheque', 1000, 0, 0, 2, 1, '', 0)");
-            company.Execute("insert into tblInvLocBin (lngID, strLocName, strBinCode) values (1, 'MAIN', '')");
+            company.Execute("insert into tblInvLocBin (lngID, strLocName, strBinCode) values (1, 'MAIN', 'A1')");
+            company.Execute("insert into tblInvExtBin (strPartNumber, strLocName, lngBinID, bitAllowed, bitDefault) values ('P1', 'MAIN', 1, 1, 1)");
+            company.Execute("insert into tblInvExtBin (strPartNumber, strLocName, lngBinID, bitAllowed, bitDefault) values ('P2', 'MAIN', 1, 1, 1)");
             company.Open();
             return company;
         }
