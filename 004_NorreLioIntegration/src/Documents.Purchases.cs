@@ -476,7 +476,7 @@ namespace NorreLio.Integration
                 #endregion
 
                 #region Check Items
-                foreach (AP.DocumentLine line in document.Lines)
+                foreach (AR.DocumentLine line in document.Lines)
                 {
                     if (!line.Part.Exists)
                     {
@@ -580,7 +580,7 @@ namespace NorreLio.Integration
 
                 SaveAPOptionalFields(ref document, ref connection, ref transaction);
 
-                foreach (AP.DocumentLine line in document.Lines)
+                foreach (AR.DocumentLine line in document.Lines)
                 {
                     SqlCommand commandLine = new SqlCommand("insert into tblOrderDocPDT (strOrdPDocID, intLineNo, strPartNumber, strLocation, strPartDesc, decBuyQty, decBuyQtyRemain, strBuyUnit, decStockQty, decStockQtyRemain, strStockUnit, intType, decPriceEaExc, decLineTotExc, decLineTaxAmt, strTaxCode, decEaIncTax, decTotIncTax, strCurrency, bitIsForeign, decPriceEaExcF, decLineTotExcF, decLineTaxAmtF, decEaIncTaxF, decTotIncTaxF, " +
                                                             "strInvField1, strInvField2, strInvField3, strInvField4, strInvField5, strInvField6, strLineField1, strLineField2, strLineField3, strLineField4, strLineField5, strLineField6, strLineField7, strLineField8, strLineField9, strLineField10, strLineField11, strLineField12, decLineDiscPerc, decLineDiscAmt, decLineDiscAmtF, bitDiscountTax, decItemWeight, decVolumetricWeight, strPartExtendedDesc) values " +
@@ -929,10 +929,10 @@ namespace NorreLio.Integration
         /// amount (negative) and without tax, as the sales discount line. It is marked as a tax
         /// discount line, which the readers leave out.
         /// </summary>
-        private AP.DocumentLine AddDiscountLineAP(ref AP.Document document)
+        private AR.DocumentLine AddDiscountLineAP(ref AP.Document document)
         {
-            AP.DocumentLine discountLine = new AP.DocumentLine();
-            AP.DocumentLine lastLine = document.Lines.Count > 0 ? document.Lines[document.Lines.Count - 1] : null;
+            AR.DocumentLine discountLine = new AR.DocumentLine();
+            AR.DocumentLine lastLine = document.Lines.Count > 0 ? document.Lines[document.Lines.Count - 1] : null;
 
             discountLine.LineNumber = (lastLine == null ? 0 : document.Lines.Max(l => l.LineNumber)) + 1;
             discountLine.Type = ItemTypes.JOURNAL;
@@ -1081,7 +1081,7 @@ namespace NorreLio.Integration
                     {
                         while (reader.Read())
                         {
-                            NorreLio.Integration.AP.DocumentLine dl = new NorreLio.Integration.AP.DocumentLine();
+                            NorreLio.Integration.AR.DocumentLine dl = new NorreLio.Integration.AR.DocumentLine();
 
                             dl.LineNumber = Convert.ToInt32(reader["intLineNo"]);
                             dl.Part = new NorreLio.Integration.InventoryItem(Convert.ToString(reader["strPartNumber"]));
@@ -1133,7 +1133,7 @@ namespace NorreLio.Integration
                         reader.Close();
                     }
 
-                    foreach (NorreLio.Integration.AP.DocumentLine dl in d.Lines)
+                    foreach (NorreLio.Integration.AR.DocumentLine dl in d.Lines)
                     {
                         NorreLio.Integration.InventoryItem item = NorreLio.Integration.InventoryItems.GetDetails(dl.Part.Number, ref connection, ref transaction);
                         item.Description = dl.Part.Description;
