@@ -647,7 +647,7 @@ namespace NorreLio.Integration
                     {
                         taxLine[i].Included = false;
                     }
-                    if (taxLine.LineNotValid)
+                    if (taxLine.LineNotValid && !untaxed)
                     {
                         throw new InvalidUserOperationException(string.Format("Tax code {0} on line {1} is not valid.", taxCode, line.LineNumber));
                     }
