@@ -739,6 +739,117 @@ Public Class clGLEntry
 
     End Sub
 
+    ''' <summary>
+    ''' Posts the entries as one journal inside the caller's transaction: a header row, one row per
+    ''' line, the account balances (decBalance, and decBalanceF for accounts in another currency),
+    ''' the journal's earnings on the current-earnings account, and a bank reconciliation row for
+    ''' lines on reconciled accounts. A date in the previous year posts to the LY tables. The
+    ''' journal must balance before anything is written, and the whole ledger after. A journal
+    ''' whose lines all net to nothing writes nothing and keeps journal number 0.
+    ''' The callers pass False and 0 for the other arguments; their meaning is not known here and
+    ''' they are not used.
+    ''' </summary>
+    Public Sub uCommit(ByVal UserName As String, ByVal Unused1 As Boolean, Optional ByVal Unused2 As Boolean = False, Optional ByVal Unused3 As Boolean = False, Optional ByVal Unused4 As Integer = 0, Optional ByVal Unused5 As Integer = 0)
+
+        If blnCommitted Then Throw New InvalidOperationException("Journal Entry has already been committed.")
+
+        uCheckIfEntryIsBalanced()
+        If Not HasEntries() Then
+            blnCommitted = True
+            Exit Sub
+        End If
+
+        Dim ly As String
+        If TransDate < mSysVariables.dteEarliestAllowed Then
+            Throw New InvalidUserOperationException("This transaction occurs in a closed or historical period and therefore cannot be posted.")
+        ElseIf TransDate >= mSysVariables.dteCurrentYearBegan Then
+            ly = ""
+        ElseIf TransDate >= mSysVariables.dteLYStarted Then
+            If Not CheckLastYearExists() Then Throw New DateOutOfRangeException("Transaction date is in Previous Year but Previous Year does not exist.")
+            ly = "LY"
+        Else
+            Throw New InvalidUserOperationException("Cannot post transactions to historical periods.")
+        End If
+
+        ' The number follows the highest in either year, so it is unique across both.
+        Dim JournalNumber As Long = 0
+        For Each tbl As String In New String() {"tblJournal", "tblJournalLY"}
+            JournalNumber = Math.Max(JournalNumber, CLng(New SqlCommand("SELECT ISNULL(MAX(lngJourID),0) FROM " & tbl, cn, Trans).ExecuteScalar))
+        Next
+        JournalNumber += 1
+
+        Dim cmd As New SqlCommand("INSERT INTO tblJournal" & ly & " (lngJourID, dteJournalDate, intModule, strComment, strSource, strUserName) VALUES (@SQJourID, @SQDate, @SQModule, @SQComment, @SQSource, @SQUser)", cn, Trans)
+        cmd.Parameters.AddWithValue("@SQJourID", JournalNumber)
+        cmd.Parameters.AddWithValue("@SQDate", TransDate)
+        cmd.Parameters.AddWithValue("@SQModule", CInt(CallingModule))
+        cmd.Parameters.AddWithValue("@SQComment", If(Comment, ""))
+        cmd.Parameters.AddWithValue("@SQSource", If(Source, ""))
+        cmd.Parameters.AddWithValue("@SQUser", If(UserName, ""))
+        cmd.ExecuteNonQuery()
+
+        Dim LineNumber As Integer = 0
+        For Each e As cJournalEntry In oJournalEntries
+            Dim acct As New SqlCommand("SELECT intAccType, intGroupCode, bitRecon, strCurrency FROM tblAccounts" & ly & " WHERE intGLNumber = @SQGL", cn, Trans)
+            acct.Parameters.AddWithValue("@SQGL", e.GLNumber)
+            Using reader As SqlDataReader = acct.ExecuteReader
+                If Not reader.Read Then Throw New AccountNotFoundException("General Ledger Account " & e.GLNumber & " not found.")
+                e.m_AccType = CInt(reader.Item(0))
+                e.m_GroupCode = CInt(reader.Item(1))
+                e.m_IsRecon = Not reader.IsDBNull(2) AndAlso CBool(reader.Item(2))
+                e.m_AccountCurrencyType = If(reader.IsDBNull(3), "", CStr(reader.Item(3)))
+            End Using
+            e.m_DoForeignBalanceInAccount = e.m_AccountCurrencyType <> "" And StrComp(e.m_AccountCurrencyType, mSystemVariables.PL_HomeCurrencyCode, CompareMethod.Text) <> 0
+
+            LineNumber += 1
+            ' decAmount is signed debit-positive, as the ledger enquiries read it. Department 0 is
+            ' stored as NULL.
+            Dim ent As New SqlCommand("INSERT INTO tblJournalEnt" & ly & " (lngJourID, intLineNum, intGLNumber, decDebits, decCredits, decAmount, intDept, decDebitsF, decCreditsF, strCurrency, decExchange, strComment) " _
+                                    & "VALUES (@SQJourID, @SQLine, @SQGL, @SQDebit, @SQCredit, @SQAmount, @SQDept, @SQDebitF, @SQCreditF, @SQCurr, @SQExchange, @SQComment)", cn, Trans)
+            ent.Parameters.AddWithValue("@SQJourID", JournalNumber)
+            ent.Parameters.AddWithValue("@SQLine", LineNumber)
+            ent.Parameters.AddWithValue("@SQGL", e.GLNumber)
+            ent.Parameters.AddWithValue("@SQDebit", If(e.AmountIsCredit, 0D, e.AmountHome))
+            ent.Parameters.AddWithValue("@SQCredit", If(e.AmountIsCredit, e.AmountHome, 0D))
+            ent.Parameters.AddWithValue("@SQAmount", If(e.AmountIsCredit, -e.AmountHome, e.AmountHome))
+            ent.Parameters.AddWithValue("@SQDept", If(e.Department = 0, CObj(DBNull.Value), e.Department))
+            ent.Parameters.AddWithValue("@SQDebitF", If(e.AmountIsCredit, 0D, e.AmountForeign))
+            ent.Parameters.AddWithValue("@SQCreditF", If(e.AmountIsCredit, e.AmountForeign, 0D))
+            ent.Parameters.AddWithValue("@SQCurr", If(String.IsNullOrEmpty(e.CurrencyCode), m_CurrencyCode, e.CurrencyCode))
+            ent.Parameters.AddWithValue("@SQExchange", If(e.ExchangeRate = 0, m_ExchangeRate, e.ExchangeRate))
+            ent.Parameters.AddWithValue("@SQComment", If(e.Comment, ""))
+            ent.ExecuteNonQuery()
+
+            Dim bal As New SqlCommand("UPDATE tblAccounts" & ly & " SET decBalance = decBalance + @SQAmount" & If(e.m_DoForeignBalanceInAccount, ", decBalanceF = decBalanceF + @SQAmountF", "") & " WHERE intGLNumber = @SQGL", cn, Trans)
+            bal.Parameters.AddWithValue("@SQAmount", e.m_EffectiveAmount())
+            bal.Parameters.AddWithValue("@SQAmountF", e.m_EffectiveAmountForeign())
+            bal.Parameters.AddWithValue("@SQGL", e.GLNumber)
+            bal.ExecuteNonQuery()
+
+            If e.m_IsRecon Then
+                Dim rec As New SqlCommand("INSERT INTO tblBankRecTrans (strSource, lngJourID, intLineNum, dteJourDate) VALUES (@SQSource, @SQJourID, @SQLine, @SQDate)", cn, Trans)
+                rec.Parameters.AddWithValue("@SQSource", If(Source, ""))
+                rec.Parameters.AddWithValue("@SQJourID", JournalNumber)
+                rec.Parameters.AddWithValue("@SQLine", LineNumber)
+                rec.Parameters.AddWithValue("@SQDate", TransDate)
+                rec.ExecuteNonQuery()
+            End If
+        Next
+
+        Dim earnings As New SqlCommand("UPDATE tblAccounts" & ly & " SET decBalance = decBalance + @SQAmount WHERE bitLinkCEarnings = 1", cn, Trans)
+        earnings.Parameters.AddWithValue("@SQAmount", ReturnEffectiveCurrEarnAmount())
+        earnings.ExecuteNonQuery()
+
+        If ly = "" Then
+            uCheckGLBalanced()
+        Else
+            uCheckGLBalancedLastYear()
+        End If
+
+        m_JournalNumber = JournalNumber
+        blnCommitted = True
+
+    End Sub
+
     Private Sub uCheckIfEntryIsBalanced()
 
         Dim lngCredits As Decimal

@@ -1216,7 +1216,8 @@ CREATE TABLE tblJournal (
     dteJournalDate datetime,
     intModule int,
     strComment nvarchar(200),
-    strSource nvarchar(100)
+    strSource nvarchar(100),
+    strUserName nvarchar(100)
 );
 
 CREATE TABLE tblJournalEnt (
@@ -1307,7 +1308,8 @@ CREATE TABLE tblJournalLY (
     dteJournalDate datetime,
     intModule int,
     strComment nvarchar(200),
-    strSource nvarchar(100)
+    strSource nvarchar(100),
+    strUserName nvarchar(100)
 );
 
 CREATE TABLE tblLastIDs (
