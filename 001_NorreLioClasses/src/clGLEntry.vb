@@ -789,6 +789,8 @@ Public Class clGLEntry
 
         Dim LineNumber As Integer = 0
         For Each e As cJournalEntry In oJournalEntries
+            ' Lines that netted to nothing are not posted, as HasEntries does not count them.
+            If e.AmountHome = 0 And e.AmountForeign = 0 Then Continue For
             Dim acct As New SqlCommand("SELECT intAccType, intGroupCode, bitRecon, strCurrency FROM tblAccounts" & ly & " WHERE intGLNumber = @SQGL", cn, Trans)
             acct.Parameters.AddWithValue("@SQGL", e.GLNumber)
             Using reader As SqlDataReader = acct.ExecuteReader

@@ -23,7 +23,8 @@ Public Class clTaxLine
     End Sub
 
     ''' <summary>
-    ''' Loads the taxes of the code. An unknown code leaves the line without taxes and not valid.
+    ''' Loads the taxes of the code. An unknown code, or one without taxes, leaves the line without
+    ''' taxes and not valid.
     ''' </summary>
     Public Property InputTaxCode() As String
         Get
@@ -34,7 +35,7 @@ Public Class clTaxLine
             InnerList.Clear()
             Dim tc As clTaxCodes.clTaxCode = Nothing
             If m_TaxCodes IsNot Nothing And value IsNot Nothing Then tc = m_TaxCodes.Find(value)
-            m_LineNotValid = tc Is Nothing
+            m_LineNotValid = tc Is Nothing OrElse tc.Definitions.Count = 0
             If m_LineNotValid Then Exit Property
             For Each def As clTaxCodeDefinition In tc.Definitions
                 Dim cx As clTaxCodeDefinition = def.Copy()
