@@ -45,9 +45,7 @@ for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/8090) 2>/dev/null && break; 
 # The SQL Server stand-in on a free port with a fresh data folder; each new database name gets the company schema.
 SQL_DATA=$(mktemp -d); SQL_SCHEMA=004_NorreLioIntegration/Database/Company.sql
 dotnet stubs/SqlServer/bin/Release/net10.0/SqlServer.dll --port 0 --data "$SQL_DATA" $([ -f $SQL_SCHEMA ] && echo --schema $SQL_SCHEMA) >"$SQL_DATA/log" & SQL_PID=$!
-trap 'kill $SQL_PID; rm -rf "$SQL_DATA"' EXIT
+trap 'kill $SQL_PID $LICENCE_PID; rm -rf "$SQL_DATA"' EXIT
 for i in $(seq 100); do NORRELIO_SQL_PORT=$(sed -n 's/^listening on 127.0.0.1:\([0-9]*\)$/\1/p' "$SQL_DATA/log"); [ -n "$NORRELIO_SQL_PORT" ] && break; sleep 0.1; done
 export NORRELIO_SQL_PORT
-run_tests; rc=$?
-kill $LICENCE_PID
-exit $rc
+run_tests
