@@ -26,7 +26,7 @@ namespace NorreLio.Integration.Tests
             decimal q1 = decimal.Parse(qty1, System.Globalization.CultureInfo.InvariantCulture), q2 = decimal.Parse(qty2, System.Globalization.CultureInfo.InvariantCulture);
             decimal t1 = q1 * 50m, t2 = q2 * 20m, x1 = t1 * 0.15m, x2 = t2 * 0.15m;
             Func<decimal, string> s = d => d.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture);
-            return "<document><docno>" + docNo + "</docno><docdate>" + Today + "</docdate><vendnumber>" + vendor + "</vendnumber>" + extra +
+            return "<document><docno>" + docNo + "</docno><docdate>" + Today + "</docdate><vendnumber>" + vendor + "</vendnumber><term></term>" + extra +
                    "<boughtfrom>1 Main Road</boughtfrom><shipto>2 Depot Street</shipto><subtotal>" + s(t1 + t2) + "</subtotal><tax>" + s(x1 + x2) + "</tax><total>" + s(t1 + t2 + x1 + x2) + "</total><lines>" +
                    Line(1, "P1", qty1, "50.00", s(x1), s(t1)) + Line(2, "P2", qty2, "20.00", s(x2), s(t2)) + "</lines></document>";
         }
@@ -95,7 +95,7 @@ namespace NorreLio.Integration.Tests
         }
 
         /// <summary>
-        /// What a company sets up before buying: a 15% input tax code, the default for vendors, an
+        /// What a company sets up before buying: a 15% input tax code, the default for vendors, vendor V100, an item category, an
         /// account tender and a cheque tender paid from the bank, and bin A1 of MAIN, the default of the parts bought.
         /// </summary>
         private static TestCompany NewCompany()
@@ -106,6 +106,13 @@ namespace NorreLio.Integration.Tests
             company.Execute("insert into tblTaxCodeExt (strTaxCode, strTaxName, intStatus, bitIncluded, decRate, bitRefundable) values ('01', 'VAT', 0, 0, 15, 1)");
             company.Execute("insert into tblTenderTypes (strName, strDesc, intGLNumber, bitInactive, bitAccount, intDisplayOrder, bitCashbook, strIPAddress, intPort) values ('Account', 'On account', NULL, 0, 1, 1, 0, '', 0)");
             company.Execute("insert into tblTenderTypes (strName, strDesc, intGLNumber, bitInactive, bitAccount, intDisplayOrder, bitCashbook, strIPAddress, intPort) values ('Cheque', 'Cheque', 1000, 0, 0, 2, 1, '', 0)");
+            // Every column of the vendor row is filled (text empty, numbers 0, dates today), as the
+            // vendor is read by position.
+            DataTable vendor = company.Query("select * from tblVendors where 1 = 0");
+            object[] values = vendor.Columns.Cast<DataColumn>().Select(c => c.ColumnName == "strVendName" ? "V100" : c.ColumnName == "strTaxCode" ? "01" : c.ColumnName == "strCurrency" ? "USD" : c.ColumnName == "strTenderType" ? "Account"
+                : c.DataType == typeof(string) ? "" : c.DataType == typeof(DateTime) ? (object)DateTime.Today : c.DataType == typeof(Guid) ? (object)Guid.NewGuid() : c.DataType == typeof(bool) ? (object)false : Convert.ChangeType(0, c.DataType)).ToArray();
+            company.Execute("insert into tblVendors (" + string.Join(", ", vendor.Columns.Cast<DataColumn>().Select(c => c.ColumnName)) + ") values (" + string.Join(", ", values.Select((v, i) => "@p" + i)) + ")", values);
+            company.Execute("insert into tblInvCat (strCategory, strDesc, bitInactive, decMinMarginPerc, bitUseMinMarginPerc, intMinMarginAction) values ('GENERAL', 'General', 0, 0, 0, 0)");
             company.Execute("insert into tblInvLocBin (lngID, strLocName, strBinCode) values (1, 'MAIN', 'A1')");
             company.Execute("insert into tblInvExtBin (strPartNumber, strLocName, lngBinID, bitAllowed, bitDefault) values ('P1', 'MAIN', 1, 1, 1)");
             company.Execute("insert into tblInvExtBin (strPartNumber, strLocName, lngBinID, bitAllowed, bitDefault) values ('P2', 'MAIN', 1, 1, 1)");
