@@ -96,7 +96,7 @@ namespace NorreLio.Integration
         /// Reads the version, edition and release of the company database from tblVersion. A
         /// database without a version row, or with an edition or release the API does not know,
         /// is incompatible: false, with the reason in an incompatible xml string. A compatible
-        /// database also has its company options and last document numbers loaded.
+        /// database also has its company options, last document numbers and financial years loaded.
         /// </summary>
         public static bool CheckAPICompatibility(SqlConnection connection, out string xmlString)
         {
@@ -141,6 +141,7 @@ namespace NorreLio.Integration
                 {
                     LoadCompanyOptions(connection);
                     GetLastIDs(connection);
+                    LoadCompanyYears(connection);
                 }
             }
             catch (SqlException ex)
@@ -197,6 +198,25 @@ namespace NorreLio.Integration
             }
 
             LastIDs = lastIDs;
+        }
+
+        /// <summary>
+        /// Sets the financial years in mSysVariables from tblCompany, as clLinkedAccounts does;
+        /// the saves of vendors and customers count this year's purchases and sales from them.
+        /// </summary>
+        private static void LoadCompanyYears(SqlConnection connection)
+        {
+            using (SqlDataReader reader = new SqlCommand("SELECT dteEarliestTran, dteYearEnds, dteYearStarts, dteLYStarted, dteLYEnded FROM tblCompany", connection).ExecuteReader())
+            {
+                if (reader.Read())
+                {
+                    mSysVariables.dteEarliestAllowed = Convert.ToDateTime(reader[0]);
+                    mSysVariables.dteCurrentYearEnds = Convert.ToDateTime(reader[1]);
+                    mSysVariables.dteCurrentYearBegan = Convert.ToDateTime(reader[2]);
+                    mSysVariables.dteLYStarted = Convert.ToDateTime(reader[3]);
+                    mSysVariables.dteLYEnded = Convert.ToDateTime(reader[4]);
+                }
+            }
         }
 
         /// <summary>

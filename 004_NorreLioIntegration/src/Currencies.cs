@@ -90,7 +90,7 @@ namespace NorreLio.Integration
                 else
                     connectionOpenedLocally = false;
 
-                if (mSystemVariables.PL_HomeCurrencyCode.Length > 0)
+                if (!string.IsNullOrEmpty(mSystemVariables.PL_HomeCurrencyCode))
                 {
                     retVal = mSystemVariables.PL_HomeCurrencyCode;
                 }

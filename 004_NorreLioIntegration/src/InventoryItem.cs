@@ -725,10 +725,9 @@ namespace NorreLio.Integration
 		public decimal Selling { get; set; }
 
         /// <summary>
-        /// Locations has no initialiser, so it stays null until assigned, unlike ItemLocations,
-        /// which starts as an empty list. Check it for null before enumerating it.
+        /// The locations named in the request; empty when it names none.
         /// </summary>
-        public List<InvLoc> Locations { get; set; }
+        public List<InvLoc> Locations { get; set; } = new List<InvLoc>();
 
         public InventoryItem()
         {
@@ -1009,10 +1008,9 @@ namespace NorreLio.Integration
             set { isDefaultLocation = value; }
         }
         /// <summary>
-        /// Bins has no initialiser and stays null until set, so code that enumerates it must check
-        /// for null first.
+        /// The bins named for the location; empty when it names none.
         /// </summary>
-        public List<InvBin> Bins { get; set; }
+        public List<InvBin> Bins { get; set; } = new List<InvBin>();
 
         public InvLoc()
         {

@@ -543,6 +543,8 @@ sealed class Col
             return;
         }
         var inv = CultureInfo.InvariantCulture;
+        // SQL Server stores '' as 0 in int, bit, float and money columns.
+        if (v is string blank && blank.Trim().Length == 0 && Type is 0x26 or 0x68 or 0x6D or 0x6E) v = 0L;
         switch (Type)
         {
             case 0x26:
