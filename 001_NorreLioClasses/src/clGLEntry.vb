@@ -803,10 +803,10 @@ Public Class clGLEntry
             e.m_DoForeignBalanceInAccount = e.m_AccountCurrencyType <> "" And StrComp(e.m_AccountCurrencyType, mSystemVariables.PL_HomeCurrencyCode, CompareMethod.Text) <> 0
 
             LineNumber += 1
-            ' decAmount is signed debit-positive, as the ledger enquiries read it. Department 0 is
-            ' stored as NULL.
-            Dim ent As New SqlCommand("INSERT INTO tblJournalEnt" & ly & " (lngJourID, intLineNum, intGLNumber, decDebits, decCredits, decAmount, intDept, decDebitsF, decCreditsF, strCurrency, decExchange, strComment) " _
-                                    & "VALUES (@SQJourID, @SQLine, @SQGL, @SQDebit, @SQCredit, @SQAmount, @SQDept, @SQDebitF, @SQCreditF, @SQCurr, @SQExchange, @SQComment)", cn, Trans)
+            ' decAmount is signed debit-positive, as the ledger enquiries read it; a new line is
+            ' unallocated in full. Department 0 is stored as NULL.
+            Dim ent As New SqlCommand("INSERT INTO tblJournalEnt" & ly & " (lngJourID, intLineNum, intGLNumber, decDebits, decCredits, decAmount, decUnAllocatedAmt, intDept, decDebitsF, decCreditsF, strCurrency, decExchange, strComment) " _
+                                    & "VALUES (@SQJourID, @SQLine, @SQGL, @SQDebit, @SQCredit, @SQAmount, @SQAmount, @SQDept, @SQDebitF, @SQCreditF, @SQCurr, @SQExchange, @SQComment)", cn, Trans)
             ent.Parameters.AddWithValue("@SQJourID", JournalNumber)
             ent.Parameters.AddWithValue("@SQLine", LineNumber)
             ent.Parameters.AddWithValue("@SQGL", e.GLNumber)
