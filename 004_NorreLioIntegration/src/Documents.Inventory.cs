@@ -702,7 +702,7 @@ namespace NorreLio.Integration
 
         private clGLEntry NewInventoryJournal(DateTime date, string comment, string documentNumber)
         {
-            clGLEntry glEntry = new clGLEntry(ref transaction, date, string.Empty, 1, false, connection, (int)Common.Edition, Common.Release == Release.Update_2);
+            clGLEntry glEntry = new clGLEntry(ref transaction, date, _currencyFormat.ReturnHomeCurrencyCode(), 1, false, connection, (int)Common.Edition, Common.Release == Release.Update_2);
             glEntry.CallingModule = clGLEntry.JournalModule.aecjm_InventoryAndServices;
             glEntry.EntryType = clGLEntry.JournalEntryType.aecjet_InventoryAdjustments;
             glEntry.Comment = comment;

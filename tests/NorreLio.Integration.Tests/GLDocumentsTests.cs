@@ -54,6 +54,16 @@ namespace NorreLio.Integration.Tests
             return errors.Single();
         }
 
+        /// <summary>
+        /// A Documents object on the company, with the currency format its public methods load.
+        /// </summary>
+        public static Documents Open(TestCompany company)
+        {
+            Documents documents = company.Attach(new Documents());
+            Private.SetField(documents, "_currencyFormat", new clCurrencyFormat(company.Connection));
+            return documents;
+        }
+
         public static decimal Decimal(TestCompany company, string sql, params object[] values)
         {
             object value = company.Scalar(sql, values);
@@ -81,13 +91,6 @@ namespace NorreLio.Integration.Tests
                    "<line><module>GL</module><lineno>2</lineno><accountnumber>" + creditAccount + "</accountnumber><debit>0</debit><credit>" + credit + "</credit></line></lines></journalEntry>";
         }
 
-        private static Documents Open(TestCompany company)
-        {
-            Documents documents = company.Attach(new Documents());
-            Private.SetField(documents, "_currencyFormat", new clCurrencyFormat(company.Connection));
-            return documents;
-        }
-
         private static object[] JournalArgs(string xml)
         {
             return new object[] { Common.ReplaceUnwantedCharacters("<journalEntries>" + xml + "</journalEntries>"), DocumentTypes.JE, null };
@@ -95,7 +98,7 @@ namespace NorreLio.Integration.Tests
 
         private static void PostJournals(TestCompany company, string xml, int count)
         {
-            DocumentJob.RunAll(Open(company), "MapJournalEntriesNew", JournalArgs(xml), "ProcessJournalEntry", count);
+            DocumentJob.RunAll(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(xml), "ProcessJournalEntry", count);
         }
 
         /// <summary>
@@ -130,11 +133,11 @@ namespace NorreLio.Integration.Tests
             using (TestCompany company = new TestCompany())
             {
                 // Unbalanced lines, and an unknown account, are rejected by the mapper.
-                Assert.Contains("unbalanced", DocumentJob.Error(Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-U", "5000", "1000", "100", "90")), "ProcessJournalEntry"));
-                Assert.Contains("does not exist", DocumentJob.Error(Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-X", "9999", "1000", "100", "100")), "ProcessJournalEntry"));
+                Assert.Contains("unbalanced", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-U", "5000", "1000", "100", "90")), "ProcessJournalEntry"));
+                Assert.Contains("does not exist", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-X", "9999", "1000", "100", "100")), "ProcessJournalEntry"));
 
                 // A date outside the current and the last financial year is refused at posting.
-                Assert.Contains("out of range", DocumentJob.Error(Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-C", "5000", "1000", "100", "100", "2020-06-30")), "ProcessJournalEntry"));
+                Assert.Contains("out of range", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-C", "5000", "1000", "100", "100", "2020-06-30")), "ProcessJournalEntry"));
                 Assert.Equal(0m, DocumentJob.Decimal(company, "select count(*) from tblJournalEntryDoc"));
 
                 // A document number in use gets the next generated number, and the counter moves on.
@@ -161,7 +164,7 @@ namespace NorreLio.Integration.Tests
                     "<paymentlines></paymentlines><receiptlines><line><lineno>1</lineno><accountnumber>4000</accountnumber><amount>50</amount><tax>0</tax><total>50</total></line>" +
                     "<line><lineno>2</lineno><accountnumber>4000</accountnumber><amount>30</amount><tax>0</tax><total>30</total></line></receiptlines></receiptAndPaymentJournal></receiptAndPaymentJournals>";
 
-                Documents documents = Open(company);
+                Documents documents = DocumentJob.Open(company);
                 SqlConnection connection = company.Connection;
                 Private.SetField(documents, "_taxCodesAP", new clTaxCodes(modTxFunctions.PL_TaxType.INPUTTYPE, ref connection));
                 Private.SetField(documents, "_taxCodesAR", new clTaxCodes(modTxFunctions.PL_TaxType.OUTPUTTYPE, ref connection));
@@ -205,7 +208,7 @@ namespace NorreLio.Integration.Tests
                                   "<line><lineno>2</lineno><accountnumber>1000</accountnumber><accountname>Bank</accountname></line></accountlines></generalLedger>", null, DocumentTypes.JE };
                 Assert.True(Private.Call<bool>(company.Attach(new Documents()), "MapGeneralLedgerBalance", args));
                 string reply = (string)args[1];
-                Assert.Contains("Balance Forward", reply);
+                Assert.True(reply.Contains("Balance Forward"), reply);
                 Assert.Equal(2, reply.Split(new[] { "<Source>JE-A</Source>" }, StringSplitOptions.None).Length - 1);
             }
         }

@@ -16,10 +16,11 @@ namespace NorreLio.Integration.Tests
         private static TestCompany NewCompany()
         {
             TestCompany company = new TestCompany();
+            company.Execute("insert into tblInvCat (strCategory, strDesc, bitInactive, decMinMarginPerc, bitUseMinMarginPerc, intMinMarginAction) values ('GEN', 'General', 0, 0, 0, 0)");
             company.Execute("insert into tblInvLoc (strLocName, strDesc, bitDefault, intType, bitCustSales, bitCustReturn, bitVendReceive, bitVendReturn) values ('SHOP', 'Shop', 0, 0, 1, 1, 1, 1)");
             foreach (string number in new[] { "P1", "P2" })
             {
-                InventoryItem item = new InventoryItem(number) { Description = "Part " + number, Type = ItemTypes.ITEM, BuyUnit = "EA", BuyStockUnit = "EA", SellUnit = "EA", SellStockUnit = "EA", BuyToStock = 1, SellFromStock = 1 };
+                InventoryItem item = new InventoryItem(number) { Description = "Part " + number, Type = ItemTypes.ITEM, BuyUnit = "EA", BuyStockUnit = "EA", SellUnit = "EA", SellStockUnit = "EA", BuyToStock = 1, SellFromStock = 1, ExpAccount = "5000" };
                 SqlConnection connection = company.Connection;
                 SqlTransaction transaction = null;
                 InventoryItem saved;
@@ -49,12 +50,12 @@ namespace NorreLio.Integration.Tests
 
         private static void Adjust(TestCompany company, string xml, int count)
         {
-            DocumentJob.RunAll(company.Attach(new Documents()), "MapInventoryAdjustments", Args("inventoryAdjustments", xml), "ProcessInventoryAdjustment", count);
+            DocumentJob.RunAll(DocumentJob.Open(company), "MapInventoryAdjustments", Args("inventoryAdjustments", xml), "ProcessInventoryAdjustment", count);
         }
 
         private static string AdjustmentError(TestCompany company, string xml)
         {
-            return DocumentJob.Error(company.Attach(new Documents()), "MapInventoryAdjustments", Args("inventoryAdjustments", xml), "ProcessInventoryAdjustment");
+            return DocumentJob.Error(DocumentJob.Open(company), "MapInventoryAdjustments", Args("inventoryAdjustments", xml), "ProcessInventoryAdjustment");
         }
 
         private static string Transfer(string docNo, string from, string to, string quantity)
@@ -102,7 +103,7 @@ namespace NorreLio.Integration.Tests
             using (TestCompany company = NewCompany())
             {
                 Adjust(company, Adjustment("ADJ-1", Line(1, "P1", "10", "<unitCost>5</unitCost>")), 1);
-                DocumentJob.RunAll(company.Attach(new Documents()), "MapInventoryTransfers", Args("inventoryTransfers", Transfer("TRF-1", "MAIN", "SHOP", "4") + Transfer("TRF-2", "MAIN", "SHOP", "2")), "ProcessInventoryTransfer", 2);
+                DocumentJob.RunAll(DocumentJob.Open(company), "MapInventoryTransfers", Args("inventoryTransfers", Transfer("TRF-1", "MAIN", "SHOP", "4") + Transfer("TRF-2", "MAIN", "SHOP", "2")), "ProcessInventoryTransfer", 2);
 
                 Assert.Equal(4m, OnHand(company, "P1", "MAIN"));
                 Assert.Equal(20m, Value(company, "P1", "MAIN"));
@@ -126,7 +127,7 @@ namespace NorreLio.Integration.Tests
                     company.Execute("insert into tblOrderDocDT (strOrdDocID, intLineNo, strPartNumber, strLocation, decQty, decQtyRemaining) values (@p0, 1, 'P1', 'MAIN', 5, 5)", order);
                 }
 
-                DocumentJob.RunAll(company.Attach(new Documents()), "MapWarehouseDocuments", Args("documents", StockPick("SO-1", 1, "P1", "3") + StockPick("SO-2", 1, "P1", "5"), DocumentTypes.SP), "ProcessWHStockPick", 2);
+                DocumentJob.RunAll(DocumentJob.Open(company), "MapWarehouseDocuments", Args("documents", StockPick("SO-1", 1, "P1", "3") + StockPick("SO-2", 1, "P1", "5"), DocumentTypes.SP), "ProcessWHStockPick", 2);
 
                 Assert.Equal(3m, DocumentJob.Decimal(company, "select decQtyPicked from tblOrderDocDT where strOrdDocID = 'SO-1'"));
                 Assert.Equal(5m, DocumentJob.Decimal(company, "select decQtyPicked from tblOrderDocDT where strOrdDocID = 'SO-2'"));
@@ -151,7 +152,7 @@ namespace NorreLio.Integration.Tests
                 Assert.Contains("cannot be zero", AdjustmentError(company, Adjustment("ADJ-3", Line(1, "P1", "0"))));
                 Assert.Contains("already exists", AdjustmentError(company, Adjustment("ADJ-1", Line(1, "P1", "1"))));
 
-                Documents documents = company.Attach(new Documents());
+                Documents documents = DocumentJob.Open(company);
                 Assert.Contains("must differ", DocumentJob.Error(documents, "MapInventoryTransfers", Args("inventoryTransfers", Transfer("TRF-1", "MAIN", "MAIN", "1")), "ProcessInventoryTransfer"));
                 Assert.Contains("must be positive", DocumentJob.Error(documents, "MapInventoryTransfers", Args("inventoryTransfers", Transfer("TRF-1", "MAIN", "SHOP", "-1")), "ProcessInventoryTransfer"));
 
