@@ -157,8 +157,8 @@ namespace NorreLio.Integration.Tests
                 company.Open();
                 string xml = "<receiptAndPaymentJournals>" +
                     "<receiptAndPaymentJournal><docno>RP-A</docno><docdate>" + Today + "</docdate><accountnumber>1000</accountnumber><comment>Rent paid</comment><currencycode>USD</currencycode><exchangerate>1</exchangerate>" +
-                    "<paymentstotal>100</paymentstotal><receiptstotal>0</receiptstotal><updatemethod>DETAIL</updatemethod>" +
-                    "<paymentlines><line><lineno>1</lineno><accountnumber>5000</accountnumber><amount>100</amount><tax>0</tax><total>100</total></line></paymentlines><receiptlines></receiptlines></receiptAndPaymentJournal>" +
+                    "<paymentstotal>115</paymentstotal><receiptstotal>0</receiptstotal><updatemethod>DETAIL</updatemethod>" +
+                    "<paymentlines><line><lineno>1</lineno><accountnumber>5000</accountnumber><taxcode>01</taxcode><amount>100</amount><tax>15</tax><total>115</total></line></paymentlines><receiptlines></receiptlines></receiptAndPaymentJournal>" +
                     "<receiptAndPaymentJournal><docno>RP-B</docno><docdate>" + Today + "</docdate><accountnumber>1000</accountnumber><comment>Cash sales</comment><currencycode>USD</currencycode><exchangerate>1</exchangerate>" +
                     "<paymentstotal>0</paymentstotal><receiptstotal>80</receiptstotal><updatemethod>Update Bank in Summary</updatemethod>" +
                     "<paymentlines></paymentlines><receiptlines><line><lineno>1</lineno><accountnumber>4000</accountnumber><amount>50</amount><tax>0</tax><total>50</total></line>" +
@@ -170,8 +170,10 @@ namespace NorreLio.Integration.Tests
                 Private.SetField(documents, "_taxCodesAR", new clTaxCodes(modTxFunctions.PL_TaxType.OUTPUTTYPE, ref connection));
                 DocumentJob.RunAll(documents, "MapReceiptAndPaymentJournals", new object[] { Common.ReplaceUnwantedCharacters(xml), DocumentTypes.JE, null }, "ProcessReceiptAndPaymentJournal", 2);
 
+                // The payment's tax goes to the tax code's account, the total out of the bank.
                 Assert.Equal(100m, DocumentJob.Net(company, "RP-A", 5000));
-                Assert.Equal(-100m, DocumentJob.Net(company, "RP-A", 1000));
+                Assert.Equal(15m, DocumentJob.Net(company, "RP-A", 2300));
+                Assert.Equal(-115m, DocumentJob.Net(company, "RP-A", 1000));
                 Assert.Equal(-80m, DocumentJob.Net(company, "RP-B", 4000));
                 Assert.Equal(80m, DocumentJob.Net(company, "RP-B", 1000));
             }
