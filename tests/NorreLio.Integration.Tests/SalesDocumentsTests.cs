@@ -45,6 +45,10 @@ namespace NorreLio.Integration.Tests
         {
             Documents documents = company.Attach(new Documents());
             SqlConnection connection = company.Connection;
+            if (connection.State != ConnectionState.Open)
+            {
+                connection.Open();
+            }
             Private.SetField(documents, "_currencyFormat", new clCurrencyFormat(connection));
             Private.SetField(documents, "_taxCodes", new clTaxCodes(modTxFunctions.PL_TaxType.eAR, ref connection));
             Common.GetLastIDs(connection);
@@ -87,6 +91,10 @@ namespace NorreLio.Integration.Tests
         private static int PostReceipts(TestCompany company, string xml, out List<string> errors)
         {
             Documents documents = company.Attach(new Documents());
+            if (company.Connection.State != ConnectionState.Open)
+            {
+                company.Connection.Open();
+            }
             Private.SetField(documents, "_currencyFormat", new clCurrencyFormat(company.Connection));
             Common.GetLastIDs(company.Connection);
             object[] args = { Common.ReplaceUnwantedCharacters("<receipts>" + xml + "</receipts>"), null };
@@ -118,12 +126,15 @@ namespace NorreLio.Integration.Tests
 
         /// <summary>
         /// What a company sets up before selling: a 15% output tax code, the default for
-        /// customers, an account tender and a cash tender into the bank, a 30 day term, and the
+        /// customers, an account tender and a cash tender into the bank, a 30 day term, the customer C100, and the
         /// items P1 (10 in stock worth 300.00) and P2 (10 worth 100.00) in the default bin of MAIN.
         /// </summary>
         private static TestCompany NewCompany()
         {
             TestCompany company = new TestCompany();
+            // Nothing loads the current year's start yet (issue for Common); invoices and new
+            // customers read it.
+            mSysVariables.dteCurrentYearBegan = Convert.ToDateTime(company.Scalar("select dteYearStarts from tblCompany"));
             company.Execute("insert into tblTaxDef (strTaxName, intPurchAcct, intSalesAcct) values ('VAT', 2300, 2300)");
             company.Execute("insert into tblTaxCodes (strTaxCode, intAllowedJournals, bitDefCBPayments, bitDefCBReceipts, bitDefVendors, strDescription, bitDefCustomers) values ('01', 0, 0, 0, 1, 'Standard', 1)");
             company.Execute("insert into tblTaxCodeExt (strTaxCode, strTaxName, intStatus, bitIncluded, decRate, bitRefundable) values ('01', 'VAT', 0, 0, 15, 1)");
@@ -131,6 +142,7 @@ namespace NorreLio.Integration.Tests
             company.Execute("insert into tblTenderTypes (strName, strDesc, intGLNumber, bitInactive, bitAccount, intDisplayOrder, bitCashbook, strIPAddress, intPort) values ('Cash', 'Cash', 1000, 0, 0, 2, 1, '', 0)");
             company.Execute("insert into tblTerms (strTerm, intAllowedIn, intNetDays, intNetCalcFrom, decSettleDisc, intSettleDays, intSettleCalcFrom, intStatementDateIs, bitCOD, bitDefCustomers, bitDefVendors, intTermType, intCalNetCalcBy) values ('30 Days', 0, 30, 0, 0, 0, 0, 0, 0, 1, 1, 0, 0)");
             company.Execute("insert into tblInvLocBin (lngID, strLocName, strBinCode) values (1, 'MAIN', '')");
+            company.Execute("insert into tblInvCat (strCategory, strDesc, bitInactive, intMinMarginAction) values ('GEN', 'General', 0, 0)");
             company.Open();
 
             SqlConnection connection = company.Connection;
@@ -141,11 +153,19 @@ namespace NorreLio.Integration.Tests
                 item.Description = "Part " + part;
                 item.Type = ItemTypes.ITEM;
                 item.BuyUnit = item.BuyStockUnit = item.SellUnit = item.SellStockUnit = "EA";
+                item.Locations = new List<InvLoc>();
                 InventoryItem saved;
                 InventoryItems.Save(Action.Insert, item, ref connection, ref transaction, out saved);
             }
+            AR.Customer customer = AR.Customers.GetDetails("C100", ref connection, ref transaction);
+            customer.Name = "Customer One";
+            customer.Updated = customer.Since = customer.CreditLimitExpiryDate = DateTime.Today;
+            AR.Customer savedCustomer;
+            AR.Customers.Save(Action.Insert, customer, ref connection, ref transaction, out savedCustomer);
             transaction.Commit();
 
+            // SQL Server stores the empty expense account as 0; the stand-in keeps the text.
+            company.Execute("update tblInv set intExpAcct = NULL");
             company.Execute("update tblInvExt set decOnHand = 10, decAvail = 10, decValue = case strPartNumber when 'P1' then 300 else 100 end where strLocName = 'MAIN'");
             company.Execute("insert into tblInvExtBin (strPartNumber, strLocName, lngBinID, decAvail, decOnHand, bitAllowed, bitDefault) values ('P1', 'MAIN', 1, 10, 10, 1, 1), ('P2', 'MAIN', 1, 10, 10, 1, 1)");
             return company;
@@ -170,14 +190,14 @@ namespace NorreLio.Integration.Tests
         {
             using (TestCompany company = NewCompany())
             {
-                PostAll(company, DocumentTypes.SFHQ, Document("1") + Document("2"), 2);
+                PostAll(company, DocumentTypes.SFHQ, Document("1").Replace("C100", "C900") + Document("2"), 2);
 
-                Assert.Equal(2, Convert.ToInt32(company.Scalar("select count(*) from tblOrderDocFQ where strCustName = 'C100'")));
+                Assert.Equal(2, Convert.ToInt32(company.Scalar("select count(*) from tblOrderDocFQ")));
                 Assert.Equal(4, Convert.ToInt32(company.Scalar("select count(*) from tblOrderDocFQDT where strOrdFQDocID in ('QS-1', 'QS-2')")));
                 Assert.Equal(138m, Decimal(company, "select decTotal from tblOrderDocFQ where strOrdFQDocID = 'QS-1'"));
                 // The line tax is worked out from the tax code: 15% of 100.00.
                 Assert.Equal(15m, Decimal(company, "select decLineTaxAmt from tblOrderDocFQDT where strOrdFQDocID = 'QS-1' and intLineNo = 1"));
-                Assert.Equal(0, Convert.ToInt32(company.Scalar("select count(*) from tblCustomers")));
+                Assert.Equal(0, Convert.ToInt32(company.Scalar("select count(*) from tblCustomers where strCustName = 'C900'")));
             }
         }
 
