@@ -6,9 +6,8 @@ set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
 
-# The projects that compile; the rest join as they do.
-PROJECTS="001_NorreLioClasses/src/NorreLioClasses.vbproj"
-TESTS="tests/NorreLio.Classes.Tests/NorreLio.Classes.Tests.vbproj"
+PROJECTS="001_NorreLioClasses/src/NorreLioClasses.vbproj 004_NorreLioIntegration/src/NorreLio.Integration.csproj 003_NorreLioServices/src/NorreLio.Services.csproj 002_ObberenTest/src/ObberenTest.csproj"
+TESTS="tests/NorreLio.Classes.Tests/NorreLio.Classes.Tests.vbproj tests/NorreLio.Integration.Tests/NorreLio.Integration.Tests.csproj tests/NorreLio.Services.Tests/NorreLio.Services.Tests.csproj"
 
 build() {
   dotnet build stubs/SqlServer/SqlServer.csproj -c Release -nologo -v q >/dev/null || return 1
@@ -17,19 +16,31 @@ build() {
   done
 }
 
+# Runs one test assembly; under Mono the runner may hang unloading an application domain that
+# used WinForms after its tests have finished, so it is stopped a minute after "Finished:".
+run_assembly() {
+  local log=$1.log waited=0
+  xvfb-run -a mono "$RUNNER" "$1" -noshadow -diagnostics >"$log" 2>&1 & local pid=$!
+  while kill -0 $pid 2>/dev/null; do
+    sleep 1
+    grep -q "^  Finished:" "$log" && waited=$((waited + 1))
+    [ $waited -gt 60 ] && { pkill -P $pid; kill $pid; pkill -f "xunit.console.exe $1"; } 2>/dev/null
+  done
+  cat "$log"
+}
+
 run_tests() {
-  local runner passed=0 failed=0 rc=0 out
-  runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
+  local passed=0 failed=0 rc=0 out
+  RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
   for t in $TESTS; do
-    local name dll
+    local name dll total f
     name=$(basename "$t"); name=${name%.*}
     dll=$(dirname "$t")/bin/Release/net48/$name.dll
-    out=$(xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1); echo "$out"
-    local line; line=$(echo "$out" | grep -E "^=== TEST EXECUTION SUMMARY|Total: [0-9]+" | tail -1)
-    local total f s
-    total=$(echo "$line" | sed -n 's/.*Total: \([0-9]*\).*/\1/p'); f=$(echo "$line" | sed -n 's/.*Failed: \([0-9]*\).*/\1/p'); s=$(echo "$line" | sed -n 's/.*Skipped: \([0-9]*\).*/\1/p')
-    if [ -z "$total" ]; then failed=$((failed + 1)); rc=1; continue; fi
-    passed=$((passed + total - ${f:-0} - ${s:-0})); failed=$((failed + ${f:-0}))
+    out=$(run_assembly "$dll"); echo "$out"
+    total=$(echo "$out" | sed -n 's/.*(found \([0-9]*\) test cases).*/\1/p')
+    f=$(echo "$out" | grep -c "\[FAIL\]")
+    if [ -z "$total" ] || ! echo "$out" | grep -q "^  Finished:"; then failed=$((failed + 1)); rc=1; continue; fi
+    passed=$((passed + total - f)); failed=$((failed + f))
   done
   [ "$failed" -eq 0 ] || rc=1
   echo "$passed passed, $failed failed"
