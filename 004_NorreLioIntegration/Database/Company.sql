@@ -2061,7 +2061,7 @@ INSERT INTO tblVersion (intVersion, intEdition, intRelease) VALUES (1435, 3, 1);
 INSERT INTO tblCompany (strName, strCountry, dteEarliestTran, dteYearStarts, dteYearEnds, dteLYStarted, dteLYEnded)
 VALUES ('NorreLio Company', '', '2025-03-01 00:00:00.000', '2026-03-01 00:00:00.000', '2027-02-28 23:59:59.997', '2025-03-01 00:00:00.000', '2026-02-28 23:59:59.997');
 
--- Options: everything off, payments allowed, manual codes (0), no days added to required dates.
+-- Options: everything off, payments allowed, no code convention (0), no days added to required dates.
 INSERT INTO tblCoOpts (decBlockOverCreditLimitINV, intBlockOverCreditLimitINV, intBlockOnOverdueINV, intBlockOnOverdueORD, bitBlockOnOverdueORDConvert, decCreditBlockSILimit,
     intAPPartDeliveries, intAPOverReceiving, bitGRVBlindReceive, bitAPClearDocs, bitWHAutoPrintInv, bitProjGRV, bitActivateProcessingDocument, bitNegInv, bitNegInvMovingAvg,
     bitInvImgExcludeAPI, strDimUnitOfMeasure, bitARReceiptsOnSalesOrder, bitAPAllowPayments, intAPCodeConSeg1CharCount, strAPCodeConSeg1CharType, intAPCodeConSeg2CharCount,
