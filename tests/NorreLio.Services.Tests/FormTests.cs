@@ -36,6 +36,25 @@ namespace NorreLio.Services.Tests
         }
 
         [Fact]
+        public void WindowStartsWithItsTypesAndClearEmptiesTheChoice()
+        {
+            ComboBox types = (ComboBox)Control("cboDocumentTypes");
+            Assert.Equal("Version: V1.0.0", Control("lblVersion").Text);
+            Assert.Equal(38, types.Items.Count);
+            Assert.Equal(-1, types.SelectedIndex);
+
+            types.SelectedIndex = types.FindStringExact("Vendors");
+            Control("txtFileName").Text = file;
+            Assert.True(Control("btnPostDirect").Enabled);
+
+            Private.Call(form, "btnClear_Click", null, EventArgs.Empty);
+            Assert.Equal(-1, types.SelectedIndex);
+            Assert.Equal("", Control("txtFileName").Text);
+            Assert.Equal("", Control("txtSettingName").Text);
+            Assert.False(Control("btnPostDirect").Enabled);
+        }
+
+        [Fact]
         public void PostDirectAndOverHttpShowTheLibrarysAnswer()
         {
             File.WriteAllText(file, "<documents />");
