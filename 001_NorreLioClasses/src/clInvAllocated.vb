@@ -1076,12 +1076,9 @@ Public Class clInvAllocated
             End Using
 
             For Each objInvOnOrderDet As clInvOnOrderDet In objInvOnOrderHead
-                ' Adds the computed quantity to the value already stored in decAlloc instead
-                ' of replacing it. No statement in this branch resets decAlloc beforehand.
-                ' After this loop each part and location holds its previous value plus the
-                ' open quantity returned above. Running the call twice on unchanged data adds
-                ' the quantity twice.
-                Dim cmdInner As New SqlCommand("UPDATE tblInvExt SET decAlloc = (decAlloc + @SQOnSO) WHERE strPartNumber = @SQPart AND strLocName = @SQLocation", cn, TRANS)
+                ' The query above already totals every open source of the part and location,
+                ' so the total replaces the stored decAlloc, as in the earlier branches.
+                Dim cmdInner As New SqlCommand("UPDATE tblInvExt SET decAlloc = @SQOnSO WHERE strPartNumber = @SQPart AND strLocName = @SQLocation", cn, TRANS)
                 cmdInner.Parameters.AddWithValue("@SQOnSO", objInvOnOrderDet.AllocatedQty)
                 cmdInner.Parameters.AddWithValue("@SQPart", objInvOnOrderDet.PartNumber)
                 cmdInner.Parameters.AddWithValue("@SQLocation", objInvOnOrderDet.Location)
@@ -1277,10 +1274,8 @@ Public Class clInvAllocated
             End Using
 
             For Each objInvOnOrderDet As clInvOnOrderDet In objInvOnOrderHead
-                ' Adds to the stored decSumAlloc rather than overwriting it. As with the
-                ' per-location loop above, this branch does not set decSumAlloc to zero first,
-                ' so the result depends on what the column held before the call.
-                Dim cmdInner As New SqlCommand("UPDATE tblInv SET decSumAlloc = (decSumAlloc + @SQOnSO), dteLastUpdated = GetDate() WHERE strPartNumber = @SQPart", cn, TRANS)
+                ' The part-level total replaces the stored decSumAlloc, as per location above.
+                Dim cmdInner As New SqlCommand("UPDATE tblInv SET decSumAlloc = @SQOnSO, dteLastUpdated = GetDate() WHERE strPartNumber = @SQPart", cn, TRANS)
                 cmdInner.Parameters.AddWithValue("@SQOnSO", objInvOnOrderDet.AllocatedQty)
                 cmdInner.Parameters.AddWithValue("@SQPart", objInvOnOrderDet.PartNumber)
                 cmdInner.ExecuteNonQuery()
