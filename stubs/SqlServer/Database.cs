@@ -220,6 +220,9 @@ sealed class Database : IDisposable
             if (parameters == null) throw new SqlError(137, $"Must declare the scalar variable \"{name}\".");
             if (!parameters.TryGetValue(name, out object value))
                 throw new SqlError(8178, $"The parameterized query expects the parameter '{name}', which was not supplied.");
+            // SQL Server reads text such as "2024/01/31 23:59:59" met with a date column as that
+            // date; it is bound in the form the dates are stored in.
+            if (value is string s && Regex.IsMatch(s, @"^\d{4}/\d{2}/\d{2} \d{2}:\d{2}:\d{2}$")) value = Text(DateTime.Parse(s, CultureInfo.InvariantCulture));
             command.Parameters.AddWithValue(name, value);
         }
         using var reader = command.ExecuteReader();

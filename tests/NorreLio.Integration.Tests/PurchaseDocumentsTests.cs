@@ -96,7 +96,7 @@ namespace NorreLio.Integration.Tests
 
         /// <summary>
         /// What a company sets up before buying: a 15% input tax code, the default for vendors, vendor V100, an item category, an
-        /// account tender and a cheque tender paid from the bank, and bin A1 of MAIN, the default of the parts bought.
+        /// account tender and a cheque tender paid from the bank, and the parts P1 and P2, with bin A1 of MAIN their default.
         /// </summary>
         private static TestCompany NewCompany()
         {
@@ -117,6 +117,25 @@ namespace NorreLio.Integration.Tests
             company.Execute("insert into tblInvExtBin (strPartNumber, strLocName, lngBinID, bitAllowed, bitDefault) values ('P1', 'MAIN', 1, 1, 1)");
             company.Execute("insert into tblInvExtBin (strPartNumber, strLocName, lngBinID, bitAllowed, bitDefault) values ('P2', 'MAIN', 1, 1, 1)");
             company.Open();
+
+            // The parts are set up before they are bought: the documents of a batch are all mapped
+            // before any is saved, so two naming the same new part would each add it.
+            SqlConnection connection = company.Connection;
+            SqlTransaction transaction = connection.BeginTransaction();
+            foreach (string part in new[] { "P1", "P2" })
+            {
+                InventoryItem item = InventoryItems.GetDetails(part, ref connection, ref transaction);
+                item.Description = "Part " + part;
+                item.Type = ItemTypes.ITEM;
+                item.BuyUnit = item.BuyStockUnit = item.SellUnit = item.SellStockUnit = "EA";
+                item.Locations = new List<InvLoc>();
+                InventoryItem saved;
+                InventoryItems.Save(Action.Insert, item, ref connection, ref transaction, out saved);
+            }
+            transaction.Commit();
+
+            // SQL Server stores the empty expense account as 0; the stand-in keeps the text.
+            company.Execute("update tblInv set intExpAcct = NULL");
             return company;
         }
 
@@ -228,12 +247,12 @@ namespace NorreLio.Integration.Tests
         {
             using (TestCompany company = NewCompany())
             {
-                PostAll(company, DocumentTypes.PI, Document("21", "<vendinvoicenbr>INV-C</vendinvoicenbr>", qty1: "3"), 1);
+                PostAll(company, DocumentTypes.PI, Document("21", "<vendinvoicenbr>INV-C</vendinvoicenbr>", qty1: "3", qty2: "2"), 1);
                 PostAll(company, DocumentTypes.DN, Document("", "<vendinvoicenbr>RET-1</vendinvoicenbr>", qty1: "-1", qty2: "-1") + Document("", "<vendinvoicenbr>RET-2</vendinvoicenbr>", qty1: "-1", qty2: "-1"), 2);
 
                 Assert.Equal(2, Convert.ToInt32(company.Scalar("select count(*) from tblInvoiceDocP where strInvPDocID like 'DN-%'")));
-                // 195.50 owing less two returns of 80.50.
-                Assert.Equal(34.5m, Decimal(company, "select decBalDue from tblVendors where strVendName = 'V100'"));
+                // 218.50 owing less two returns of 80.50.
+                Assert.Equal(57.5m, Decimal(company, "select decBalDue from tblVendors where strVendName = 'V100'"));
                 Assert.Equal(1m, Decimal(company, "select sum(decOnHand) from tblInvExt where strPartNumber = 'P1'"));
             }
         }
@@ -253,7 +272,9 @@ namespace NorreLio.Integration.Tests
 
                 Documents documents = company.Attach(new Documents());
                 Private.SetField(documents, "_currencyFormat", new clCurrencyFormat(company.Connection));
+                company.Connection.Open();
                 Common.GetLastIDs(company.Connection);
+                company.Connection.Close();
                 object[] args = { Common.ReplaceUnwantedCharacters(payment), null };
                 IList valid = (IList)Private.Call(documents, "MapPayments", args);
                 Assert.Empty((IList)args[1]);
