@@ -55,6 +55,32 @@ namespace NorreLio.Services.Tests
         }
 
         [Fact]
+        public void OpeningAFilePicksTheTypeFromItsFolder()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Sales Orders");
+            Directory.CreateDirectory(folder);
+            string path = Path.Combine(folder, "orders.xml");
+            File.WriteAllText(path, "<documents />");
+
+            // The dialog is answered from inside its own message loop, as a user would: the file
+            // name typed, then Open.
+            OpenFileDialog dialog = (OpenFileDialog)Private.GetField(form, "openFileDialog");
+            Timer timer = new Timer { Interval = 300 };
+            timer.Tick += (sender, e) =>
+            {
+                timer.Stop();
+                ((Control)Private.GetField(dialog, "fileNameComboBox")).Text = path;
+                ((Button)Private.GetField(dialog, "openSaveButton")).PerformClick();
+            };
+            timer.Start();
+            Private.Call(form, "btnOpenFile_Click", null, EventArgs.Empty);
+            Directory.Delete(Path.GetDirectoryName(folder), true);
+
+            Assert.Equal(path, Control("txtFileName").Text);
+            Assert.Equal("Sales Orders", Control("cboDocumentTypes").Text);
+        }
+
+        [Fact]
         public void PostDirectAndOverHttpShowTheLibrarysAnswer()
         {
             File.WriteAllText(file, "<documents />");
