@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.ServiceModel;
@@ -47,6 +48,15 @@ namespace NorreLio.Services.Tests
             int port = ((IPEndPoint)listener.LocalEndpoint).Port;
             listener.Stop();
             return port;
+        }
+
+        [Fact]
+        public void ServiceContractHoldsEveryOperationOfTheClient()
+        {
+            Func<Type, string[]> operations = contract => contract.GetMethods()
+                .Select(m => m.Name + "(" + string.Join(", ", m.GetParameters().Select(p => p.ParameterType.Name + " " + p.Name)) + ")").ToArray();
+
+            Assert.Empty(operations(typeof(ObberenTest.ObberenService.IProcessing)).Except(operations(typeof(NorreLio.Services.IProcessing))));
         }
 
         [Fact]
