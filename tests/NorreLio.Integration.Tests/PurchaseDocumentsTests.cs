@@ -55,27 +55,8 @@ namespace NorreLio.Integration.Tests
             }
 
             object[] args = { Common.ReplaceUnwantedCharacters("<documents>" + xml + "</documents>"), type, null };
-            IList valid = (IList)Private.Call(documents, "MapPurchaseDocuments", args);
-            IList invalid = (IList)args[2];
             string processor = type == DocumentTypes.GV ? "ProcessGRV" : (type == DocumentTypes.PI || type == DocumentTypes.DN) ? "ProcessPurchaseInvoiceOrDebitNote" : "ProcessPurchaseQuoteOrOrder";
-
-            errors = invalid.Cast<AP.Document>().Select(d => "Invalid XML: " + d.ErrorMessage).ToList();
-            int success = 0;
-            foreach (object document in valid)
-            {
-                object[] call = { document, null };
-                if ((bool)Private.Call(documents, processor, call))
-                {
-                    success++;
-                }
-                else
-                {
-                    errors.Add((string)call[1]);
-                }
-            }
-
-            total = valid.Count + invalid.Count;
-            return success;
+            return DocumentJob.Run(documents, "MapPurchaseDocuments", args, processor, out total, out errors);
         }
 
         private static void PostAll(TestCompany company, DocumentTypes type, string xml, int count)

@@ -54,27 +54,8 @@ namespace NorreLio.Integration.Tests
             Common.GetLastIDs(connection);
 
             object[] args = { Common.ReplaceUnwantedCharacters("<documents>" + xml + "</documents>"), type, null };
-            IList valid = (IList)Private.Call(documents, "MapSalesDocuments", args);
-            IList invalid = (IList)args[2];
             string processor = type == DocumentTypes.SFHQ ? "ProcessSalesFHQuote" : (type == DocumentTypes.SI || type == DocumentTypes.CN) ? "ProcessSalesInvoiceOrCreditNote" : "ProcessSalesQuoteOrOrder";
-
-            errors = invalid.Cast<AR.Document>().Select(d => "Invalid XML: " + d.ErrorMessage).ToList();
-            int success = 0;
-            foreach (object document in valid)
-            {
-                object[] call = { document, null };
-                if ((bool)Private.Call(documents, processor, call))
-                {
-                    success++;
-                }
-                else
-                {
-                    errors.Add((string)call[1]);
-                }
-            }
-
-            total = valid.Count + invalid.Count;
-            return success;
+            return DocumentJob.Run(documents, "MapSalesDocuments", args, processor, out total, out errors);
         }
 
         private static void PostAll(TestCompany company, DocumentTypes type, string xml, int count)
@@ -98,22 +79,8 @@ namespace NorreLio.Integration.Tests
             Private.SetField(documents, "_currencyFormat", new clCurrencyFormat(company.Connection));
             Common.GetLastIDs(company.Connection);
             object[] args = { Common.ReplaceUnwantedCharacters("<receipts>" + xml + "</receipts>"), null };
-            IList valid = (IList)Private.Call(documents, "MapReceipts", args);
-            errors = ((IList)args[1]).Cast<AR.Receipt>().Select(r => "Invalid XML: " + r.ErrorMessage).ToList();
-            int success = 0;
-            foreach (object receipt in valid)
-            {
-                object[] call = { receipt, null };
-                if ((bool)Private.Call(documents, "ProcessReceipt", call))
-                {
-                    success++;
-                }
-                else
-                {
-                    errors.Add((string)call[1]);
-                }
-            }
-            return success;
+            int total;
+            return DocumentJob.Run(documents, "MapReceipts", args, "ProcessReceipt", out total, out errors);
         }
 
         private static string Receipt(string invoice, string amount, string deposit = "0.00", string customer = "C100")
