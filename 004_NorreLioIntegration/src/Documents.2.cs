@@ -409,7 +409,7 @@ namespace NorreLio.Integration
                             drGL[9] = dr1["Credits"];
                             if (intCount == 0)
                             {
-                                decOpeningBalanc = Convert.ToDecimal(dr1["Amount"]);
+                                decOpeningBalanc = decNetOpenBal + Convert.ToDecimal(dr1["Amount"]);
                             }
                             else
                             {

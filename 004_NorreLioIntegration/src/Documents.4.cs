@@ -1151,8 +1151,8 @@ namespace NorreLio.Integration
 
 													if (!taxCodeLine1.LineNotValid)
 													{
-														decimal taxAmount = taxCodeLine1[0].TotalRate;
-														decimal amountInclusive = taxCodeLine1[0].TotalRate;
+														decimal taxAmount = taxCodeLine1.ReturnTotalTax();
+														decimal amountInclusive = taxCodeLine1.ReturnTotal();
 
 														journalLine.LineTaxAmount = taxAmount;
 														journalLine.LineTaxTotal = amountInclusive;

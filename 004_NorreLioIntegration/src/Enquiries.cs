@@ -4100,7 +4100,7 @@ namespace NorreLio.Integration
 						textWriter.WriteElementString("sumAvailable", item.TotalAvailableQuantity.ToString());
 						textWriter.WriteElementString("sumAllocated", item.TotalAllocatedQuantity.ToString());
 						textWriter.WriteElementString("sumOnHandQty", item.TotalOnHandQuantity.ToString());
-						textWriter.WriteElementString("sumOnHandValue", item.ValueYearStart.ToString());
+						textWriter.WriteElementString("sumOnHandValue", item.TotalOnHandValue.ToString());
 						textWriter.WriteElementString("sumOnPurchaseOrder", item.TotalOnPurchaseOrder.ToString());
 						textWriter.WriteElementString("sumOpeningQty", item.TotalOpeningQuantity.ToString());
 						textWriter.WriteElementString("partExtendedDesc", item.ExtendedDesc.ToString());

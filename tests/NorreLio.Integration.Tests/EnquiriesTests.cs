@@ -179,6 +179,7 @@ namespace NorreLio.Integration.Tests
         {
             using (TestCompany company = CompanyWithItems())
             {
+                company.Execute("update tblInv set decSumValue = 67.5 where strPartNumber = 'P2'");
                 Enquiries enquiries = company.Attach(new Enquiries());
                 SqlConnection connection = company.Connection;
                 SqlTransaction transaction = null;
@@ -191,6 +192,7 @@ namespace NorreLio.Integration.Tests
                 XmlDocument listed = Reply(enquiries, null, "BuildInventoryItemsXML", Map(enquiries, "MapInventoryItems", "<inventoryItems><inventoryItem><partNumber>P2</partNumber></inventoryItem></inventoryItems>"));
                 Assert.Equal(new[] { "Gadget" }, Values(listed, "//inventoryItem/description"));
                 Assert.Equal(12.5m, decimal.Parse(listed.SelectSingleNode("//pricelist[name='Retail']/sellingPrice").InnerText));
+                Assert.Equal(67.5m, decimal.Parse(listed.SelectSingleNode("//sumOnHandValue").InnerText));
 
                 XmlDocument webstore = Reply(enquiries, null, "BuildInventoryItemsXML", InventoryItems.GetWebstoreItems(ref connection, ref transaction));
                 Assert.Equal(new[] { "P2" }, Values(webstore, "//inventoryItem/partNumber"));

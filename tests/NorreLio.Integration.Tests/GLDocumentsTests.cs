@@ -145,6 +145,14 @@ namespace NorreLio.Integration.Tests
                 PostJournals(company, JournalEntry("JE-A", "5000", "1000", "20", "20"), 1);
                 Assert.Equal(20m, DocumentJob.Decimal(company, "select sum(decDebits) from tblJournalEntryDocDT where strJEDocID = 'JE-000000001'"));
                 Assert.Equal(1m, DocumentJob.Decimal(company, "select lngJENumber from tblLastIDs"));
+
+                // A line on the output tax account, with the sales tax its contra takes on 200 excluding tax.
+                AddTaxCodes(company);
+                company.Execute("update tblTaxDef set intPurchAcct = 0");
+                company.Execute("update tblAccounts set intAccClass = 1 where intGLNumber = 2300");
+                PostJournals(company, "<journalEntry><docno>JE-T</docno><docdate>" + Today + "</docdate><comment>Tax on sales</comment><currencycode>USD</currencycode><exchangerate>1</exchangerate><lines>" +
+                                      "<line><module>GL</module><lineno>1</lineno><accountnumber>2300</accountnumber><debit>0</debit><credit>30</credit><glaccountnumber>4000</glaccountnumber><taxcode>01</taxcode><amountexcl>200</amountexcl></line></lines></journalEntry>", 1);
+                Assert.Equal(30m, DocumentJob.Net(company, "JE-T", 4000));
             }
         }
 
@@ -203,6 +211,7 @@ namespace NorreLio.Integration.Tests
         {
             using (TestCompany company = new TestCompany())
             {
+                company.Execute("update tblAccounts set decOpenBalance = 1000, decBalance = 1000 where intGLNumber in (1000, 3000)");
                 PostJournals(company, JournalEntry("JE-A", "5000", "1000", "100", "100"), 1);
 
                 object[] args = { "<generalLedger><options>Current Year</options><sortedby>Date</sortedby><asat>" + Today + "</asat><accountlines>" +
@@ -212,6 +221,10 @@ namespace NorreLio.Integration.Tests
                 string reply = (string)args[1];
                 Assert.True(reply.Contains("Balance Forward"), reply);
                 Assert.Equal(2, reply.Split(new[] { "<Source>JE-A</Source>" }, StringSplitOptions.None).Length - 1);
+
+                // The running amount starts from the balance forward: the bank's last row is its balance.
+                string lastAmount = reply.Substring(reply.LastIndexOf("<Amount>") + 8).Split('<')[0];
+                Assert.Equal(DocumentJob.Decimal(company, "select decBalance from tblAccounts where intGLNumber = 1000"), decimal.Parse(lastAmount));
             }
         }
 
