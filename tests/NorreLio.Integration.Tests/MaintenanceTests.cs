@@ -127,6 +127,10 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal("Green Leaf", rows.Rows[1]["strVendDesc"]);
                 Assert.Equal(2000, Convert.ToInt32(rows.Rows[1]["intGLNumberAP"]));
 
+                // An update that names no GL account keeps the stored one.
+                MaintainAll<Vendor>(company, "<vendors>" + Vendor("V2", "Green Leaf") + "</vendors>", 1);
+                Assert.Equal(2000, Convert.ToInt32(company.Scalar("select intGLNumberAP from tblVendors where strVendName = 'V2'")));
+
                 Enquiries enquiries = company.Attach(new Enquiries());
                 System.Data.SqlClient.SqlConnection connection = company.Connection;
                 System.Data.SqlClient.SqlTransaction transaction = null;

@@ -134,7 +134,7 @@ namespace NorreLio.Integration.AP
                         vendor.TradeDiscount = Convert.ToDecimal(reader[49]);
 
                         // The withholding columns exist only in the Update_2 schema.
-                        if (Common.Release == Release.Update_2)
+                        if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1119)
                         {
                             vendor.WithHoldingTax = Convert.ToBoolean(reader[50]);
 
@@ -149,10 +149,30 @@ namespace NorreLio.Integration.AP
                             }
                         }
 
-                        // Columns 52 to 54 are read in every release.
-                        vendor.InvoiceWorkflowNew = Convert.ToBoolean(reader[52]);
-                        vendor.InvWorkflowGRV = Convert.ToBoolean(reader[53]);
-                        vendor.InvWorkflowPO = Convert.ToBoolean(reader[54]);
+                        // Columns 52 to 54 exist only in the Update_2 schema from version 1122.
+                        if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1122)
+                        {
+                            vendor.InvoiceWorkflowNew = Convert.ToBoolean(reader[52]);
+                            vendor.InvWorkflowGRV = Convert.ToBoolean(reader[53]);
+                            vendor.InvWorkflowPO = Convert.ToBoolean(reader[54]);
+
+                            if (Common.DatabaseVersion >= 1162 && !reader.IsDBNull(55))
+                            {
+                                vendor.WebSite = Convert.ToString(reader[55]);
+                            }
+
+                            if (Common.DatabaseVersion >= 1356)
+                            {
+                                if (!reader.IsDBNull(57))
+                                {
+                                    vendor.AccountGLNumberAP = Convert.ToString(reader[57]);
+                                }
+                                if (!reader.IsDBNull(58))
+                                {
+                                    vendor.AccountGLNumberPrePay = Convert.ToString(reader[58]);
+                                }
+                            }
+                        }
 
                         reader.Close();
                     }
@@ -1052,8 +1072,8 @@ namespace NorreLio.Integration.AP
                                                                     "decTradeDiscPerc = @decTradeDiscPerc where strVendName = @strVendName";
                     }
 
-                    // From here on, the branches test only DatabaseVersion and not Release.
-                    if (Common.DatabaseVersion >= 1119 && Common.DatabaseVersion < 1122)
+                    // From here on, the branches apply only to Update_2 and test DatabaseVersion.
+                    if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1119 && Common.DatabaseVersion < 1122)
                     {
                         command.CommandText = "update tblVendors set strStreet1 = @strStreet1, " +
                                                                     "strStreet2 = @strStreet2, " +
@@ -1107,7 +1127,7 @@ namespace NorreLio.Integration.AP
                                                                     "strWithholdTaxCode = @strWithholdTaxCode where strVendName = @strVendName";
                     }
 
-                    if (Common.DatabaseVersion >= 1122 && Common.DatabaseVersion < 1162)
+                    if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1122 && Common.DatabaseVersion < 1162)
                     {
                         command.CommandText = "update tblVendors set strStreet1 = @strStreet1, " +
                                                                     "strStreet2 = @strStreet2, " +
@@ -1164,7 +1184,7 @@ namespace NorreLio.Integration.AP
                                                                     "bitInvWorkflowPO = @bitInvWorkflowPO where strVendName = @strVendName";
                     }
 
-                    if (Common.DatabaseVersion >= 1162 && Common.DatabaseVersion < 1319)
+                    if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1162 && Common.DatabaseVersion < 1319)
                     {
                         command.CommandText = "update tblVendors set strStreet1 = @strStreet1, " +
                                                                     "strStreet2 = @strStreet2, " +
@@ -1223,7 +1243,7 @@ namespace NorreLio.Integration.AP
                                                                     "where strVendName = @strVendName";
                     }
 
-                    if (Common.DatabaseVersion >= 1319 && Common.DatabaseVersion < 1356)
+                    if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1319 && Common.DatabaseVersion < 1356)
                     {
                         command.CommandText = "update tblVendors set strStreet1 = @strStreet1, " +
                                                                     "strStreet2 = @strStreet2, " +
@@ -1283,7 +1303,7 @@ namespace NorreLio.Integration.AP
                                                                     "where strVendName = @strVendName";
                     }
 
-                    if (Common.DatabaseVersion >= 1356)
+                    if (Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1356)
                     {
                         command.CommandText = "update tblVendors set strStreet1 = @strStreet1, " +
                                                                     "strStreet2 = @strStreet2, " +
