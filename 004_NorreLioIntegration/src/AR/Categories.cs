@@ -220,10 +220,10 @@ namespace NorreLio.Integration.AR
                 // ExecuteNonQuery throws.
                 if (action == Action.Add)
                 {
-                    // The insert lists no columns, so the table has to have exactly these three,
-                    // in this order. The release-specific columns read in GetDetails are not
+                    // The insert names its three columns, so any other columns take their
+                    // defaults. The release-specific columns read in GetDetails are not
                     // written.
-                    cmd.CommandText = "insert into tblCustomerCat values (@strCustCategory, @strDesc, @bitInactive)";
+                    cmd.CommandText = "insert into tblCustomerCat (strCustCategory, strDesc, bitInactive) values (@strCustCategory, @strDesc, @bitInactive)";
                 }
                 else if (action == Action.Update)
                 {
