@@ -153,39 +153,67 @@ namespace NorreLio.Integration.AR
                         // releases reading these ordinals would go past the end of the row.
                         if (Common.Release == Release.Update_2)
                         {
-                            customer.CreditLimitOverride = Convert.ToDecimal(reader[54]);
-                            customer.CreditLimitExpiryDate = Convert.ToDateTime(reader[55]);
-                            customer.AllowPartialBackOrders = (PL_ARPartialBackorders)Convert.ToInt32(reader[56]);
-                            customer.WithHoldingTax = Convert.ToBoolean(reader[57]);
-                            if (!reader.IsDBNull(58))
+                            if (Common.DatabaseVersion >= 1102)
                             {
-                                customer.WithHoldingTaxCode = Convert.ToString(reader[58]);
+                                customer.CreditLimitOverride = Convert.ToDecimal(reader[54]);
+                                customer.CreditLimitExpiryDate = Convert.ToDateTime(reader[55]);
+                                customer.AllowPartialBackOrders = (PL_ARPartialBackorders)Convert.ToInt32(reader[56]);
                             }
 
-                            if (!reader.IsDBNull(59))
+                            if (Common.DatabaseVersion >= 1119)
                             {
-                                customer.DocumentNameINV = Convert.ToString(reader[59]);
+                                customer.WithHoldingTax = Convert.ToBoolean(reader[57]);
+                                if (!reader.IsDBNull(58))
+                                {
+                                    customer.WithHoldingTaxCode = Convert.ToString(reader[58]);
+                                }
                             }
 
-                            if (!reader.IsDBNull(60))
+                            if (Common.DatabaseVersion >= 1122)
                             {
-                                customer.DocumentNameORD = Convert.ToString(reader[60]);
+                                if (!reader.IsDBNull(59))
+                                {
+                                    customer.DocumentNameINV = Convert.ToString(reader[59]);
+                                }
+
+                                if (!reader.IsDBNull(60))
+                                {
+                                    customer.DocumentNameORD = Convert.ToString(reader[60]);
+                                }
                             }
 
-                            customer.MatrixDiscountUsed = Convert.ToBoolean(reader[61]);
-                            customer.MatrixDiscountName = Convert.ToString(reader[62]);
-                            customer.ParentCustomer = Convert.ToString(reader[63]);
+                            if (Common.DatabaseVersion >= 1128)
+                            {
+                                customer.MatrixDiscountUsed = Convert.ToBoolean(reader[61]);
+                                customer.MatrixDiscountName = Convert.ToString(reader[62]);
+                            }
 
-                            // Contract pricing, second contact and suburb keep null rather than an
-                            // empty string when the column is NULL. Save maps a null
-                            // ContractPricingName back to DBNull.
-                            customer.ContractPricingName = reader[64] != DBNull.Value ? Convert.ToString(reader[64]) : null;
+                            if (Common.DatabaseVersion >= 1144)
+                            {
+                                customer.ParentCustomer = Convert.ToString(reader[63]);
+
+                                // Contract pricing, second contact and suburb keep null rather than an
+                                // empty string when the column is NULL. Save maps a null
+                                // ContractPricingName back to DBNull.
+                                customer.ContractPricingName = reader[64] != DBNull.Value ? Convert.ToString(reader[64]) : null;
+                            }
                             // Ordinals 70 and 71 come before 68 here. The order of reads does not
                             // matter for a SqlDataReader in default sequential-by-row mode.
-                            customer.Contact2 = reader[70] != DBNull.Value ? Convert.ToString(reader[70]) : null;
-                            customer.Suburb = reader[71] != DBNull.Value ? Convert.ToString(reader[71]) : null;
-                            customer.WebSite = Convert.ToString(reader[68]);
-                            customer.EmailOso = Convert.ToString(reader[72]);
+                            if (Common.DatabaseVersion >= 1176)
+                            {
+                                customer.Contact2 = reader[70] != DBNull.Value ? Convert.ToString(reader[70]) : null;
+                                customer.Suburb = reader[71] != DBNull.Value ? Convert.ToString(reader[71]) : null;
+                            }
+
+                            if (Common.DatabaseVersion >= 1162)
+                            {
+                                customer.WebSite = Convert.ToString(reader[68]);
+                            }
+
+                            if (Common.DatabaseVersion >= 1179)
+                            {
+                                customer.EmailOso = Convert.ToString(reader[72]);
+                            }
                         }
 
                         reader.Close();
@@ -1720,8 +1748,8 @@ namespace NorreLio.Integration.AR
 
                     if (Common.DatabaseVersion >= 1176)
                     {
-                        command.Parameters.AddWithValue("@strContact2", customer.Contact2);
-                        command.Parameters.AddWithValue("@strSuburb", customer.Suburb);
+                        command.Parameters.AddWithValue("@strContact2", (object)customer.Contact2 ?? DBNull.Value);
+                        command.Parameters.AddWithValue("@strSuburb", (object)customer.Suburb ?? DBNull.Value);
                     }
 
                     if (Common.DatabaseVersion >= 1179)
