@@ -211,13 +211,21 @@ namespace NorreLio.Integration
                 cmd.Connection = connection;
                 cmd.Transaction = transaction;
                 if (action == Action.Insert)
-                    cmd.CommandText = "insert into tblInvCat values (@strCategory, @strDesc, @bitInactive)";
+                    cmd.CommandText = Common.Release == Release.Update_2
+                        ? "insert into tblInvCat values (@strCategory, @strDesc, @bitInactive, @decMinMarginPerc, @bitUseMinMarginPerc, @intMinMarginAction)"
+                        : "insert into tblInvCat values (@strCategory, @strDesc, @bitInactive)";
                 else if (action == Action.Update)
                     cmd.CommandText = "update tblInvCat set strDesc = @strDesc, bitInactive = @bitInactive where strCategory = @strCategory";
 
                 cmd.Parameters.AddWithValue("@strCategory", category.Name);
                 cmd.Parameters.AddWithValue("@strDesc", category.Description);
                 cmd.Parameters.AddWithValue("@bitInactive", category.InActive);
+                if (Common.Release == Release.Update_2)
+                {
+                    cmd.Parameters.AddWithValue("@decMinMarginPerc", category.MinimumMarginPerc);
+                    cmd.Parameters.AddWithValue("@bitUseMinMarginPerc", category.UseMinimumMarginPerc);
+                    cmd.Parameters.AddWithValue("@intMinMarginAction", (int)category.MinimumMarginAction);
+                }
 
                 // The return value and category.Exists are true only when at least one row was
                 // affected; an update for a missing name returns false without throwing.
