@@ -17,19 +17,21 @@ namespace NorreLio.Integration.Tests
         {
             string name = "RoundTrip " + Guid.NewGuid().ToString("N");
             Settings settings = new Settings(Settings.ObberenApplication.Integration);
-            settings.Add(new Setting(name) { ServerName = "127.0.0.1", DatabaseName = "Books", Port = 4321, Username = "sa", Password = "Secret1", ObberenUser = "Clerk", InstallationKey = "KEY-1", ActivationPassword = "Act1", Active = true });
+            settings.Add(new Setting(name) { ServerName = "127.0.0.1", DatabaseName = "Books", Port = 4321, Username = "sa", Password = "Sécret;1 ", ObberenUser = "Clerk", InstallationKey = "KEY-1", ActivationPassword = "Act1", Active = true });
             settings.SaveSettings();
             try
             {
                 Setting back = new Settings(Settings.ObberenApplication.Integration).GetDetail(name);
-                Assert.Equal(new object[] { "127.0.0.1", "Books", 4321, "sa", "Secret1", "Clerk", "KEY-1", "Act1", true },
+                // A password with an accent, a semicolon and a trailing space comes back whole, and the connection takes it as one value.
+                Assert.Equal(new object[] { "127.0.0.1", "Books", 4321, "sa", "Sécret;1 ", "Clerk", "KEY-1", "Act1", true },
                     new object[] { back.ServerName, back.DatabaseName, back.Port, back.Username, back.Password, back.ObberenUser, back.InstallationKey, back.ActivationPassword, back.Active });
+                Assert.Equal("Sécret;1 ", new System.Data.SqlClient.SqlConnectionStringBuilder(back.GetConnectionString()).Password);
 
                 SettingSets file = new SettingSets();
                 file.ReadXml(SettingsFile, XmlReadMode.IgnoreSchema);
                 SettingSets.SettingRow row = file.Setting.Rows.Cast<SettingSets.SettingRow>().Single(r => r.Name == name);
                 Assert.Equal(4321, row.PortNumber);
-                Assert.NotEqual("Secret1", row.Password);
+                Assert.NotEqual("Sécret;1 ", row.Password);
                 Assert.NotEqual("127.0.0.1", row.ServerName);
             }
             finally

@@ -55,7 +55,7 @@ namespace NorreLio.Integration.Configuration
 					RijndaelManaged objDecrypt = null;
 					string Data = StripNullCharacters(textToEncrypt);
 
-					DataToEncrypt = Encoding.ASCII.GetBytes(Data.ToCharArray());
+					DataToEncrypt = Encoding.UTF8.GetBytes(Data.ToCharArray());
 
 					//Evaluate the key
 					Length = encryptionKey.Length;
@@ -163,7 +163,7 @@ namespace NorreLio.Integration.Configuration
 					mStream.Close();
 					cStream.Close();
 
-					functionReturnValue = StripNullCharacters(Encoding.ASCII.GetString(DataToDecrypt));
+					functionReturnValue = StripNullCharacters(Encoding.UTF8.GetString(DataToDecrypt));
 				}
 			}
 			catch (Exception ex)
@@ -175,13 +175,13 @@ namespace NorreLio.Integration.Configuration
 		}
 
         /// <summary>
-        ///     Replace null characters in a string with spaces and trim it.
+        ///     Remove trailing null characters from a string.
         /// </summary>
         /// <param name="stringWithNulls">A string with null characters.</param>
-        /// <returns>Returns the trimmed string without any null characters in it.</returns>
+        /// <returns>Returns the string without any trailing null characters.</returns>
         private static string StripNullCharacters(string stringWithNulls)
         {
-            return stringWithNulls.Replace(Convert.ToChar(0), ' ').Trim();
+            return stringWithNulls.TrimEnd(Convert.ToChar(0));
         }
 
         #endregion
