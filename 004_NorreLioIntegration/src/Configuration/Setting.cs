@@ -43,12 +43,17 @@ namespace NorreLio.Integration.Configuration
                 serverName = string.Format("{0},{1}", serverName, this.Port);
             }
 
-            connectionString = string.Format(
-                "Application Name = BrightledgerIntegration; Server = {0}; User ID = {1}; Password = {2}; Database = {3}; Connection Timeout = 60; Pooling = FALSE",
-                serverName,
-                this.Username,
-                this.Password,
-                this.DatabaseName);
+            var builder = new SqlConnectionStringBuilder
+            {
+                ApplicationName = "BrightledgerIntegration",
+                DataSource = serverName,
+                UserID = this.Username,
+                Password = this.Password,
+                InitialCatalog = this.DatabaseName,
+                ConnectTimeout = 60,
+                Pooling = false
+            };
+            connectionString = builder.ConnectionString;
 
             return connectionString;
         }
