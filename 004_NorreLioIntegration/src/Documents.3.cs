@@ -112,8 +112,8 @@ namespace NorreLio.Integration
 
                     SqlDataReader SqlDR;
 
-                    // This reader is never closed here, so the connection keeps an open reader
-                    // after the method returns.
+                    // This reader is closed once its rows are read, so the connection is free for
+                    // the next command.
                     SqlDR = SqlCo.ExecuteReader();
 
                     DataTable dtsalestax = new DataTable();
@@ -144,6 +144,7 @@ namespace NorreLio.Integration
 
                         dtsalestax.Rows.Add(row);
                     }
+                    SqlDR.Close();
 
                     // The table is added to a DataSet created once per call, so Tables[0] below is
                     // always the first salesTax element's table, even when there are several.
@@ -253,11 +254,11 @@ namespace NorreLio.Integration
 
                 #region Populate Array List through transformation of xmlString into Journal Entry Object
 
-                // This try wraps the whole foreach, so the first invalid entry ends processing:
-                // later entries are neither validated nor returned in either list.
-                try
+                // Each entry has its own try, so an invalid entry is recorded and processing
+                // continues with the next one.
+                foreach (XmlNode node in tagList)
                 {
-                    foreach (XmlNode node in tagList)
+                    try
                     {
                         // A local exchange rate of 1 is kept when no exchangeRate element is
                         // present.
@@ -329,10 +330,11 @@ namespace NorreLio.Integration
                                     break;
                                 case "exchangerate":
 
-                                    // Text that does not parse gives 0, not an error. Empty or
+                                    // Text that does not parse is rejected. Empty or
                                     // whitespace text fetches the rate for the entry's currency
                                     // and date instead.
-                                    decimal.TryParse(node1.InnerText, out exchangeRate);
+                                    if (!decimal.TryParse(node1.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(node1.InnerText))
+                                        throw new InvalidUserOperationException("Exchange Rate must be a number.");
 
                                     // The lookup uses CurrencyCode and DocumentDate as they stand
                                     // when this element is reached, so currencyCode and docDate
@@ -673,8 +675,8 @@ namespace NorreLio.Integration
                             int totalProfitCenterCount = 0;
 
                             // Lines without a profitCenters element index with -1 and land in the
-                            // empty catch. That catch also swallows every allocation error below,
-                            // so those checks never reject an entry.
+                            // catch, which ignores that case. Allocation errors below are passed
+                            // on, so those checks reject the entry.
                             try
                             {
                                 for (int x = 0; x < node.ChildNodes[lineNodeIndex].ChildNodes[j].ChildNodes[profitCenterNodeIndex].ChildNodes.Count; x++)
@@ -764,7 +766,9 @@ namespace NorreLio.Integration
                             }
                             catch (Exception)
                             {
-                                //ignore
+                                //ignore when there is no profitCenters element
+                                if (profitCenterNodeIndex >= 0)
+                                    throw;
                             }
 
                             journalEntry.Lines.Add(journalEntryLine);
@@ -772,8 +776,8 @@ namespace NorreLio.Integration
                         } //End Lines For Loop
 
                         // A line with a contra account is mirrored: the missing side takes the
-                        // present side's converted amount, and that amount is added to the other
-                        // check total.
+                        // present side's converted amount, and the unconverted amount is added to
+                        // the other check total.
                         foreach (var item in journalEntry.Lines)
                         {
                             if (item.GLAccountNumber != null && !string.IsNullOrEmpty(item.GLAccountNumber.GLNumber))
@@ -781,32 +785,30 @@ namespace NorreLio.Integration
                                 if (item.Credit == 0)
                                 {
                                     item.Credit = item.Debit;
-                                    CreditTotalCheck += item.Credit;
+                                    CreditTotalCheck += journalEntry.IsForeign ? item.DebitF : item.Credit;
                                 }
                                 else if (item.Debit == 0)
                                 {
                                     item.Debit = item.Credit;
-                                    DebitsTotalCheck += item.Debit;
+                                    DebitsTotalCheck += journalEntry.IsForeign ? item.CreditF : item.Debit;
                                 }
                             }
                         }
-                        // The check totals hold unconverted line amounts plus the converted contra
-                        // mirrors. For a foreign entry with a contra line, the mirrored side can
-                        // therefore differ from totalDebits or totalCredits even when the document
-                        // balances.
+                        // The check totals hold unconverted line amounts, including the contra
+                        // mirrors.
                         if (totalDebits != DebitsTotalCheck || totalCredits != CreditTotalCheck)
                             throw new InvalidUserOperationException("Journal Entry Amounts does not match the sum of the line amounts.");
 
                         journalEntryList.Add(journalEntry);
                     }
-                }
-                catch (Exception ex)
-                {
-                    // The entry being built when the exception occurred is the one recorded as
-                    // invalid. When the failure happens before the first entry is created,
-                    // journalEntry is null here.
-                    journalEntry.ErrorMessage = ex.Message;
-                    invalidJournalEntryList_.Add(journalEntry);
+                    catch (Exception ex)
+                    {
+                        // The entry being built when the exception occurred is the one recorded as
+                        // invalid. The entry is created at the start of each pass, so journalEntry
+                        // is set here.
+                        journalEntry.ErrorMessage = ex.Message;
+                        invalidJournalEntryList_.Add(journalEntry);
+                    }
                 }
 
                 #endregion Populate Array List through transformation of xmlString into Journal Entry Object

@@ -254,7 +254,8 @@ namespace NorreLio.Integration.Tests
             using (TestCompany company = new TestCompany())
             {
                 AddTaxCodes(company);
-                object[] args = { "<salesTax><taxcode>01</taxcode><description>Standard</description></salesTax>", null, DocumentTypes.JE };
+                // Each salesTax element is read on the same connection.
+                object[] args = { "<salesTaxes><salesTax><taxcode>01</taxcode><description>Standard</description></salesTax><salesTax><taxcode>00</taxcode><description>Zero rated</description></salesTax></salesTaxes>", null, DocumentTypes.JE };
                 Assert.True(Private.Call<bool>(company.Attach(new Documents()), "MapSalesTax", args));
                 Assert.Contains("<TaxName>VAT</TaxName>", (string)args[1]);
                 Assert.Contains("<TaxCode>01</TaxCode>", (string)args[1]);
