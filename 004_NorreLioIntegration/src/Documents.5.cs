@@ -17,10 +17,9 @@ namespace NorreLio.Integration
 
         /// <summary>
         /// Each receiptAndPaymentJournal element in the XML becomes one journal. Journals that pass
-        /// all checks are returned. The first journal that throws gets the exception message as its
-        /// ErrorMessage and is placed in invalidJournalEntryList. Because the try wraps the whole
-        /// loop, no journals after that one are read. XML that fails to load is rethrown to the
-        /// caller.
+        /// all checks are returned. A journal that throws gets the exception message as its
+        /// ErrorMessage and is placed in invalidJournalEntryList, and the journals after it are
+        /// still read. XML that fails to load is rethrown to the caller.
         /// </summary>
         private List<GL.ReceiptAndPaymentJournal> MapReceiptAndPaymentJournals(string xmlString, DocumentTypes documentType, out List<GL.ReceiptAndPaymentJournal> invalidJournalEntryList)
         {
@@ -33,9 +32,9 @@ namespace NorreLio.Integration
 
                 XmlNodeList xmlNodes = xmlDoc.GetElementsByTagName("receiptAndPaymentJournal");
                 GL.ReceiptAndPaymentJournal journal = null;
-                try
+                foreach (XmlNode node in xmlNodes)
                 {
-                    foreach (XmlNode node in xmlNodes)
+                    try
                     {
                         // The rate defaults to 1 so that a journal without an exchangeRate element
                         // can still be converted.
@@ -111,10 +110,11 @@ namespace NorreLio.Integration
                                     journal.CurrencyCode = Currencies.CheckIfCurrencyExists(childNode.InnerText, ref connection, ref transaction);
                                     break;
                                 case "exchangerate":
-                                    // An unparsable rate becomes 0 through TryParse. Only a blank
+                                    // An unparsable rate is rejected. Only a blank
                                     // element triggers the lookup, which uses whatever currency
                                     // code and document date were already read.
-                                    decimal.TryParse(childNode.InnerText, out exchangeRate);
+                                    if (!decimal.TryParse(childNode.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(childNode.InnerText))
+                                        throw new Classes.InvalidUserOperationException("Exchange Rate is not a valid number.");
                                     if (string.IsNullOrWhiteSpace(childNode.InnerText))
                                     {
                                         exchangeRate = Common.GetExchangeRate(journal.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, journal.DocumentDate, ref connection, ref transaction);
@@ -520,7 +520,7 @@ namespace NorreLio.Integration
                             if (receiptLineTaxCode != null)
                             {
                                 SqlCommand TaxCodeCommand = new SqlCommand(@"select strTaxCode from tblTaxCodes where intAllowedJournals in (0, @intAllowedJournals) and strTaxCode in (select strTaxCode from tblTaxCodeExt where decRate = @decRate) and strTaxCode = @strTaxCode", connection);
-                                TaxCodeCommand.Parameters.AddWithValue("@intAllowedJournals", 2);
+                                TaxCodeCommand.Parameters.AddWithValue("@intAllowedJournals", 1);
                                 TaxCodeCommand.Parameters.AddWithValue("@strTaxCode", receiptLineTaxCode);
                                 TaxCodeCommand.Parameters.AddWithValue("@decRate", TaxRate);
                                 if (connection.State == ConnectionState.Closed)
@@ -662,11 +662,11 @@ namespace NorreLio.Integration
                         // passed.
                         journalList.Add(journal);
                     }
-                }
-                catch (Exception error)
-                {
-                    journal.ErrorMessage = error.Message;
-                    invalidJournalList.Add(journal);
+                    catch (Exception error)
+                    {
+                        journal.ErrorMessage = error.Message;
+                        invalidJournalList.Add(journal);
+                    }
                 }
 
 
