@@ -229,14 +229,16 @@ namespace NorreLio.Integration
                 else
                 {
                     // Foreign documents pass the foreign subtotal as the last argument, with the
-                    // same sign handling as the local branch.
+                    // same sign handling as the local branch. The mapper leaves a foreign
+                    // receipt's home totals at zero, so the home amount is the foreign subtotal
+                    // at the document's rate.
                     if (document.SubTotalF > 0)
                     {
-                        GLEnt.AddEntry(GLEnt.LinkedAccounts.GRV, document.TotalF, true, document.DocumentNumber, document.Department, document.SubTotalF);
+                        GLEnt.AddEntry(GLEnt.LinkedAccounts.GRV, document.SubTotalF * document.ExchangeRate, true, document.DocumentNumber, document.Department, document.SubTotalF);
                     }
                     else if (document.SubTotalF < 0)
                     {
-                        GLEnt.AddEntry(GLEnt.LinkedAccounts.GRV, document.TotalF * -1, false, document.DocumentNumber, document.Department, document.SubTotalF * -1);
+                        GLEnt.AddEntry(GLEnt.LinkedAccounts.GRV, document.SubTotalF * document.ExchangeRate * -1, false, document.DocumentNumber, document.Department, document.SubTotalF * -1);
                     }
                 }
 
@@ -460,8 +462,8 @@ namespace NorreLio.Integration
                     cmdLine.Parameters.AddWithValue("@SQdecBuyQty", l.Quantity);
                     cmdLine.Parameters.AddWithValue("@SQdecBuyQtyRemain", l.Quantity);
                     cmdLine.Parameters.AddWithValue("@SQstrBuyUnit", l.UnitOfMeasure);
-                    cmdLine.Parameters.AddWithValue("@SQdecStockQty", l.Quantity);
-                    cmdLine.Parameters.AddWithValue("@SQdecStockQtyRemain", l.Quantity);
+                    cmdLine.Parameters.AddWithValue("@SQdecStockQty", l.StockQuantity);
+                    cmdLine.Parameters.AddWithValue("@SQdecStockQtyRemain", l.StockQuantity);
                     cmdLine.Parameters.AddWithValue("@SQstrStockUnit", l.UnitOfMeasure);
                     cmdLine.Parameters.AddWithValue("@SQintType", l.Part.Type);
                     cmdLine.Parameters.AddWithValue("@SQdecPriceEaExc", Math.Round(l.UnitPriceExcl, 2));
@@ -482,6 +484,7 @@ namespace NorreLio.Integration
                     cmdLine.Parameters.AddWithValue("@SQdecLineDiscPerc", l.LineDiscountPerc);
 
                     // Reads the item's tax exemptions for use in this line's tax calculation.
+                    tLineExm = new Classes.clTaxExemptions();
                     SqlCommand taxItemEx = new SqlCommand("SELECT strTaxName FROM tblInvEx WHERE strPartNumber = @SQPart", connection, transaction);
                     taxItemEx.Parameters.AddWithValue("@SQPart", l.Part.Number);
 

@@ -195,6 +195,19 @@ namespace NorreLio.Integration.Tests
                 // The stock is in, and the goods-received account carries the cost: 2 x 50 + 20.
                 Assert.Equal(2m, Decimal(company, "select sum(decOnHand) from tblInvExt where strPartNumber = 'P1'"));
                 Assert.Equal(120m, Credits(company, "GR-%", 2200));
+
+                // P2 by the dozen: 1 received is 12 in stock, and clears the order line in stock units too.
+                company.Execute("update tblInv set decSellFromStock = 12 where strPartNumber = 'P2'");
+                PostAll(company, DocumentTypes.PO, Document("8"), 1);
+                PostAll(company, DocumentTypes.GV, string.Format(receipt.Replace("PO-7", "PO-8"), string.Format(line, 2, "P2", 1)), 1);
+                Assert.Equal(0m, Decimal(company, "select decStockQtyRemain from tblOrderDocPDT where strOrdPDocID = 'PO-8' and intLineNo = 2"));
+
+                // A receipt in euro posts: the goods-received account balances the stock at its home value.
+                company.Execute("insert into tblCurrency (strCurrency, strCurrencyName, strSymbol, strThousandsSep, strDecimalSymbol, intDecimals, strCentsName) values ('EUR', 'Euro', 'E', ',', '.', 2, 'Cent')");
+                company.Execute("update tblVendors set strCurrency = 'EUR'");
+                string euro = "<currencycode>EUR</currencycode><exchangerate>2</exchangerate>";
+                PostAll(company, DocumentTypes.PO, Document("9", euro), 1);
+                PostAll(company, DocumentTypes.GV, string.Format(receipt.Replace("PO-7", "PO-9").Replace("<lines>", euro + "<lines>"), string.Format(line, 2, "P2", 1)), 1);
             }
         }
 
