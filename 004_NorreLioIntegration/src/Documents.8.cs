@@ -35,11 +35,11 @@ namespace NorreLio.Integration
 
                 AP.Payment payment = null;
 
-                try
+                foreach (XmlNode xnPayment in paymentsNode)
                 {
-                    // The catch sits outside this loop. The first payment that throws is recorded
-                    // as invalid, and the payments after it are not processed.
-                    foreach (XmlNode xnPayment in paymentsNode)
+                    // The catch sits inside this loop. A payment that throws is recorded as
+                    // invalid, and the payments after it are still processed.
+                    try
                     {
                         decimal exchangeRate = 1;
                         decimal prepayment = 0;
@@ -85,10 +85,11 @@ namespace NorreLio.Integration
                                     if (tag.InnerText.Length == 0) { throw new InvalidUserOperationException("Document Date is required."); }
                                     DateTime documentDate = Common.DefaultDate;
 
-                                    // An unparsable date is ignored without an error and leaves
-                                    // DocumentDate at its default.
+                                    // An unparsable date is rejected.
                                     if (DateTime.TryParse(tag.InnerText, out documentDate))
                                         payment.DocumentDate = Convert.ToDateTime(documentDate.ToShortDateString());
+                                    else
+                                        throw new InvalidUserOperationException("Document Date is not a valid date.");
                                     break;
                                 case "tendertype":
                                     if (tag.InnerText.Length == 0) { throw new InvalidUserOperationException("The Tender Type is required."); }
@@ -132,10 +133,10 @@ namespace NorreLio.Integration
                                     payment.CurrencyCode = Integration.Currencies.CheckIfCurrencyExists(payment.Vendor.CurrencyCode, ref connection, ref transaction);
                                     break;
                                 case "exchangerate":
-                                    // An unparsable rate leaves exchangeRate at 0. A blank or
+                                    // An unparsable rate is rejected. A blank or
                                     // whitespace value instead looks up the rate for the currency
                                     // and document date, so both of those must already be set.
-                                    decimal.TryParse(tag.InnerText, out exchangeRate);
+                                    if (!decimal.TryParse(tag.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(tag.InnerText)) { throw new InvalidUserOperationException("Exchange Rate is not a valid number."); }
                                     if(string.IsNullOrWhiteSpace(tag.InnerText))
                                     {
                                         exchangeRate = Common.GetExchangeRate(payment.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, payment.DocumentDate, ref connection, ref transaction);
@@ -258,9 +259,9 @@ namespace NorreLio.Integration
                                         // and amount 600 gives 490.
                                         if (amountForLine > (amountOwing - discountForLine))
                                         {
-                                            amountForLine = (amountOwing - discountForLine);
-
                                             discountBalection += amountForLine - (amountOwing - discountForLine);
+
+                                            amountForLine = (amountOwing - discountForLine);
                                         }  
                                         sumOfAmountLines += amountForLine;
                                         break;
@@ -388,13 +389,13 @@ namespace NorreLio.Integration
 
                         validPaymentList.Add(payment);
                     }
-                }
-                catch (Exception err)
-                {
-                    // The error text becomes the payment's message so the caller can report it
-                    // with the failed document.
-                    payment.ErrorMessage = err.Message;
-                    invalidPayments.Add(payment);
+                    catch (Exception err)
+                    {
+                        // The error text becomes the payment's message so the caller can report it
+                        // with the failed document.
+                        payment.ErrorMessage = err.Message;
+                        invalidPayments.Add(payment);
+                    }
                 }
             }
             catch (Exception err)

@@ -258,7 +258,10 @@ namespace NorreLio.Integration.Tests
             {
                 PostAll(company, DocumentTypes.PI, Document("31", "<vendinvoicenbr>INV-D</vendinvoicenbr>") + Document("32", "<vendinvoicenbr>INV-E</vendinvoicenbr>"), 2);
 
+                // The first payment's date cannot be read: it is refused, and the payments after it are still read.
                 string payment = "<payments>" +
+                    "<payment><vendnumber>V100</vendnumber><docno>0</docno><docdate>not a date</docdate><tendertype>" + Tender(company) + "</tendertype><comment>Undated</comment><paymentamount>138.00</paymentamount><prepayment>0</prepayment><total>138.00</total>" +
+                    "<lines><line><invoicedocno>PI-31</invoicedocno><amount>138.00</amount></line></lines></payment>" +
                     "<payment><vendnumber>V100</vendnumber><docno>1</docno><docdate>" + Today + "</docdate><tendertype>" + Tender(company) + "</tendertype><comment>Full</comment><paymentamount>138.00</paymentamount><prepayment>0</prepayment><total>138.00</total>" +
                     "<lines><line><invoicedocno>PI-31</invoicedocno><amount>138.00</amount></line></lines></payment>" +
                     "<payment><vendnumber>V100</vendnumber><docno>2</docno><docdate>" + Today + "</docdate><tendertype>" + Tender(company) + "</tendertype><comment>Part</comment><paymentamount>38.00</paymentamount><prepayment>10.00</prepayment><total>48.00</total>" +
@@ -271,7 +274,7 @@ namespace NorreLio.Integration.Tests
                 company.Connection.Close();
                 object[] args = { Common.ReplaceUnwantedCharacters(payment), null };
                 IList valid = (IList)Private.Call(documents, "MapPayments", args);
-                Assert.Empty((IList)args[1]);
+                Assert.Contains("not a valid date", ((IList)args[1]).Cast<Base>().Single().ErrorMessage);
                 foreach (object p in valid)
                 {
                     object[] call = { p, null };
