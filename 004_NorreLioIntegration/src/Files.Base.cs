@@ -296,10 +296,10 @@ namespace NorreLio.Integration
                             }
 
                             decimal decSelectedBalance;
-                            // The balance and the document total are both converted by dividing by
-                            // the exchange rate. For example, a foreign balance of 300 plus a
-                            // total of 200 at a rate of 2 gives 250.
-                            decSelectedBalance = (decCCBalance / document.ExchangeRate) + (document.TotalF / document.ExchangeRate);
+                            // The foreign balance and the foreign document total are added in the
+                            // document currency. For example, a foreign balance of 300 plus a
+                            // total of 200 gives 500.
+                            decSelectedBalance = decCCBalance + document.TotalF;
                             // All three conditions must hold to block. The balance must exceed the
                             // selected credit limit, the company option must be set to 2, and the
                             // balance must also exceed the block limit. With any other option
@@ -792,7 +792,7 @@ namespace NorreLio.Integration
                             SalesPerson _SalesPerson = null;
                             if (SalesPersons.Save(Action.Insert, line.SalesPerson, ref connection, ref transaction, out _SalesPerson))
                             {
-                                document.SalesPerson = _SalesPerson;
+                                line.SalesPerson = _SalesPerson;
                             }
                         }
                         catch (Exception ex)
@@ -1011,6 +1011,17 @@ namespace NorreLio.Integration
                         {
                             cmd2.Parameters.AddWithValue("@decUsedQty", DBNull.Value);
                         }
+                    }
+                    else if (Common.Release == Release.ESK)
+                    {
+                        decimal _COGS;
+                        _COGS = 0;
+                        if (line.Type == ItemTypes.ITEM)
+                        {
+                            _COGS = oInvEntries.ReturnCOGS(line.LineNumber);
+                        }
+                        cmd2.Parameters.AddWithValue("@decCOGS", _COGS);
+                        cmd2.Parameters.AddWithValue("@strPartExtendedDesc", line.PartExtendedDesc);
                     }
                     cmd2.ExecuteNonQuery();
 
@@ -1298,7 +1309,7 @@ namespace NorreLio.Integration
                 cmd4.Parameters.AddWithValue("@decAmtOwingAtTimeF", document.TotalF);
                 cmd4.Parameters.AddWithValue("@bitIsForeign", document.IsForeign);
                 cmd4.Parameters.AddWithValue("@intTransType", mEnums.PL_CustTransDTType.CustomerInvoice);
-                cmd4.Parameters.AddWithValue("@bitReversed", document.IsReserved);
+                cmd4.Parameters.AddWithValue("@bitReversed", false);
                 cmd4.ExecuteNonQuery();
                 #endregion
 
