@@ -193,12 +193,11 @@ namespace NorreLio.Integration.GL
 
         private string formula = "";
         /// <summary>
-        /// The getter assigns an empty string to the field and returns it, so any value set is
-        /// discarded and reads always return "".
+        /// The getter returns the value last set, or "" if none was set.
         /// </summary>
         public string Formula
         {
-            get { return formula = ""; }
+            get { return formula; }
             set { formula = value; }
         }
 
