@@ -53,7 +53,7 @@ namespace NorreLio.Integration
                             category = Convert.ToString(reader[3]);
                         }
 
-                        if (!reader.IsDBNull(4))
+                        if (!reader.IsDBNull(4) && !(Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1205))
                         {
                             item.AccountSet = Convert.ToString(reader[4]);
                         }
@@ -155,7 +155,7 @@ namespace NorreLio.Integration
 
                         // For Update_2, the schema version decides the ordinals: below 1205 the
                         // layout matches Compact, and from 1205 on every later field sits one
-                        // ordinal lower, so reader[4] is read as both AccountSet and ExpAccount.
+                        // ordinal lower, with the expense account at reader[4].
                         if (Common.Release == Release.Update_2)
                         {
                             if (Common.DatabaseVersion < 1205)
