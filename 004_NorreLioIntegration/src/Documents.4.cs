@@ -11,8 +11,8 @@ namespace NorreLio.Integration
 		#region Journal Entry
 
 		/// <summary>
-		/// Parses journalEntry elements and returns those passing all checks. The entry that fails
-		/// is returned through invalidJournalEntryList.
+		/// Parses journalEntry elements and returns those passing all checks. The entries that fail
+		/// are returned through invalidJournalEntryList.
 		/// </summary>
 		private List<JournalEntry> MapJournalEntriesNew(string xmlString, DocumentTypes documentType, out List<JournalEntry> invalidJournalEntryList)
 		{
@@ -28,9 +28,9 @@ namespace NorreLio.Integration
 				JournalEntry journalEntry = null;
 				//MAIN JE NODE
 
-				try
+				foreach (System.Xml.XmlNode node in nodes)
 				{
-					foreach (System.Xml.XmlNode node in nodes)
+					try
 					{
 						// Despite its name, this holds the header exchange rate. It starts at 1 so
 						// that an entry with no exchangerate element converts at a rate of 1.
@@ -108,11 +108,14 @@ namespace NorreLio.Integration
 
 									break;
 								case "exchangerate":
-									// TryParse sets the rate to 0 when the text does not parse.
+									// Text that does not parse is rejected.
 									// Blank text instead falls back to a rate lookup, which uses
 									// CurrencyCode and DocumentDate. Those values are only set if
 									// their elements come before exchangerate in the node.
-									decimal.TryParse(detail.InnerText, out totalDebits);
+									if (!decimal.TryParse(detail.InnerText, out totalDebits) && !string.IsNullOrWhiteSpace(detail.InnerText))
+									{
+										throw new InvalidUserOperationException("Exchange Rate is not a valid number.");
+									}
 									if (string.IsNullOrWhiteSpace(detail.InnerText))
 									{
 										totalDebits = Common.GetExchangeRate(journalEntry.CurrencyCode, NorreLio.Classes.mSystemVariables.PL_HomeCurrencyCode, journalEntry.DocumentDate, ref connection, ref transaction);
@@ -1273,6 +1276,12 @@ namespace NorreLio.Integration
 							}
 							catch (Exception)
 							{
+								// A line without a profitCenters element indexes with -1 and is
+								// ignored here; allocation errors reject the entry.
+								if (accountIndex >= 0)
+								{
+									throw;
+								}
 							}
 
 							if (journalLine.LineExchangeRate > 1)
@@ -1342,14 +1351,14 @@ namespace NorreLio.Integration
 
 						validEntries.Add(journalEntry);
 					}
-				}
-				catch (Exception e)
-				{
-					// The entry recorded here is the one being built when the exception was
-					// raised, and its message becomes the error. No further journalEntry nodes are
-					// read after this.
-					journalEntry.ErrorMessage = e.Message;
-					invalidEntries.Add(journalEntry);
+					catch (Exception e)
+					{
+						// The entry recorded here is the one being built when the exception was
+						// raised, and its message becomes the error. The next journalEntry node is
+						// read after this.
+						journalEntry.ErrorMessage = e.Message;
+						invalidEntries.Add(journalEntry);
+					}
 				}
 			}
 			catch (Exception excep)

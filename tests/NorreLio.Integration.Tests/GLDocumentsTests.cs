@@ -136,9 +136,21 @@ namespace NorreLio.Integration.Tests
                 Assert.Contains("unbalanced", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-U", "5000", "1000", "100", "90")), "ProcessJournalEntry"));
                 Assert.Contains("does not exist", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-X", "9999", "1000", "100", "100")), "ProcessJournalEntry"));
 
+                // So is an allocation to a profit centre that does not exist.
+                string allocated = JournalEntry("JE-P", "5000", "1000", "5", "5").Replace("<credit>0</credit></line>", "<credit>0</credit><profitcenters><center><name>NOPE</name><amount>5</amount><percentage>100</percentage></center></profitcenters></line>");
+                Assert.Contains("Profit Center Name", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(allocated), "ProcessJournalEntry"));
+
                 // A date outside the current and the last financial year is refused at posting.
                 Assert.Contains("out of range", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-C", "5000", "1000", "100", "100", "2020-06-30")), "ProcessJournalEntry"));
                 Assert.Equal(0m, DocumentJob.Decimal(company, "select count(*) from tblJournalEntryDoc"));
+
+                // An exchange rate that is not a number is refused, and the entries after it are still posted.
+                int total;
+                List<string> errors;
+                Assert.Equal(1, DocumentJob.Run(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-R", "5000", "1000", "5", "5").Replace("<exchangerate>1<", "<exchangerate>one<") + JournalEntry("JE-S", "5000", "1000", "5", "5")), "ProcessJournalEntry", out total, out errors));
+                Assert.Equal(2, total);
+                Assert.Contains("Exchange Rate", errors.Single());
+                Assert.Equal(5m, DocumentJob.Net(company, "JE-S", 5000));
 
                 // A document number in use gets the next generated number, and the counter moves on.
                 PostJournals(company, JournalEntry("JE-A", "5000", "1000", "10", "10"), 1);
