@@ -24,11 +24,11 @@ namespace NorreLio.Integration
                 xmlDoc.LoadXml(xmlString);
                 XmlNodeList xmlList = xmlDoc.GetElementsByTagName("document");
                 Document objDoc = null;
-                // This catch sits outside the foreach. When one document throws, it goes into the
-                // invalid list with its message and no later document in the same XML is read.
-                try
+                // This catch sits inside the foreach. When one document throws, it goes into the
+                // invalid list with its message and the later documents in the same XML are read.
+                foreach (XmlNode documentNode in xmlList)
                 {
-                    foreach (XmlNode documentNode in xmlList)
+                    try
                     {
                         #region Document Import
                         // Stays 1 unless an exchangerate element sets it. It is only applied when
@@ -468,9 +468,9 @@ namespace NorreLio.Integration
                                 case "exchangerate":
                                     // Blank text fetches the rate from currency to home currency
                                     // on the document date. Non-blank text that fails to parse
-                                    // leaves the rate at 0, which turns every converted home
-                                    // amount into 0.
-                                    decimal.TryParse(node.InnerText, out exchangeRate);
+                                    // is rejected.
+                                    if (!decimal.TryParse(node.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(node.InnerText))
+                                        throw new InvalidUserOperationException("Exchange Rate is not a valid number.");
                                     if (string.IsNullOrWhiteSpace(node.InnerText))
                                     {
                                         exchangeRate = Common.GetExchangeRate(objDoc.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, objDoc.DocumentDate, ref connection, ref transaction);
@@ -1762,12 +1762,12 @@ namespace NorreLio.Integration
                         }
                         validDocumentList.Add(objDoc);
                     }
-                }
-                catch (Exception ex)
-                {
-                   
-                    objDoc.ErrorMessage = ex.Message;
-                    invalidDocList.Add(objDoc);
+                    catch (Exception ex)
+                    {
+                       
+                        objDoc.ErrorMessage = ex.Message;
+                        invalidDocList.Add(objDoc);
+                    }
                 }
             }
             catch (Exception ex)
