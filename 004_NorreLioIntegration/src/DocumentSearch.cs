@@ -31,8 +31,8 @@ public partial class Documents : BaseClass
             XmlNodeList documentNodesList = xmlDoc.GetElementsByTagName(@"document");
 
             Document purchaseDocument = default(Document);
-            try {
             foreach (XmlNode documentNode in documentNodesList) {
+            try {
                 decimal exchangeRate = decimal.One;
                 decimal documentTotal = decimal.Zero;
                 decimal documentSubTotal = decimal.Zero;
@@ -77,9 +77,11 @@ public partial class Documents : BaseClass
 
                             DateTime documentDate = Common.DefaultDate;
                             // The time part is dropped through the short-date round trip. A date
-                            // that fails to parse leaves DocumentDate unchanged.
+                            // that fails to parse is rejected.
                             if (DateTime.TryParse(node.InnerText, out documentDate)) {
                                 purchaseDocument.DocumentDate = Convert.ToDateTime(documentDate.ToShortDateString());
+                            } else {
+                                throw new NorreLio.Classes.InvalidUserOperationException(@"Document Date is not a valid date.");
                             }
 
                             break;
@@ -395,8 +397,10 @@ public partial class Documents : BaseClass
                         case @"exchangerate":
                             // A blank rate is looked up for the document's currency and date, so
                             // currencycode and docdate should come first. A non-numeric rate
-                            // leaves 0, which later becomes 1.
-                            decimal.TryParse(node.InnerText, out exchangeRate);
+                            // is rejected.
+                            if (!decimal.TryParse(node.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(node.InnerText)) {
+                                throw new NorreLio.Classes.InvalidUserOperationException("Exchange Rate is not a valid number.");
+                            }
                             if (string.IsNullOrWhiteSpace(node.InnerText)) {
                                 exchangeRate = Common.GetExchangeRate(purchaseDocument.CurrencyCode, NorreLio.Classes.mSystemVariables.PL_HomeCurrencyCode, purchaseDocument.DocumentDate, ref connection, ref transaction);
                             }
@@ -685,8 +689,7 @@ public partial class Documents : BaseClass
                     discAmountF = purchaseDocument.DiscountAmt;
 
                 } else {
-                    // A missing or unparsable rate would make every home amount zero, so it
-                    // becomes 1.
+                    // A rate of 0 would make every home amount zero, so it becomes 1.
                     if (exchangeRate == decimal.Zero) {
                         exchangeRate = decimal.One;
                     }
@@ -1714,7 +1717,6 @@ public partial class Documents : BaseClass
                 }
 
                 purchaseDocuments.Add(purchaseDocument);
-            }
             } catch (Exception ex) {
 
                 // The failing document is kept, with the exception message as its error, in the
@@ -1722,6 +1724,7 @@ public partial class Documents : BaseClass
                 purchaseDocument.ErrorMessage = ex.Message;
                 invalidDocumentList.Add(purchaseDocument);
 
+            }
             }
 
         } catch (Exception ex) {
