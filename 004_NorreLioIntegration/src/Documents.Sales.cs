@@ -1139,6 +1139,10 @@ namespace NorreLio.Integration
                                 {
                                     receipt.DocumentDate = Convert.ToDateTime(documentDate.ToShortDateString());
                                 }
+                                else
+                                {
+                                    throw new InvalidUserOperationException("Document Date is not a valid date.");
+                                }
                                 break;
                             case "tendertype":
                                 if (tag.InnerText.Length == 0) { throw new InvalidUserOperationException("The Tender Type is required."); }
@@ -1173,7 +1177,7 @@ namespace NorreLio.Integration
                                 receipt.CurrencyCode = Currencies.CheckIfCurrencyExists(tag.InnerText, ref connection, ref transaction);
                                 break;
                             case "exchangerate":
-                                decimal.TryParse(tag.InnerText, out exchangeRate);
+                                if (!decimal.TryParse(tag.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(tag.InnerText)) { throw new InvalidUserOperationException("Exchange Rate is not a valid number."); }
                                 if (string.IsNullOrWhiteSpace(tag.InnerText))
                                 {
                                     exchangeRate = Common.GetExchangeRate(receipt.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, receipt.DocumentDate, ref connection, ref transaction);
