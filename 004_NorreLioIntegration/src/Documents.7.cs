@@ -974,9 +974,9 @@ namespace NorreLio.Integration
                 commandsldt.Parameters.AddWithValue("@decAmount", document.Total);
                 commandsldt.Parameters.AddWithValue("@intTransType", Classes.mEnums.PL_VendTransDTType.Invoice);
                 commandsldt.Parameters.AddWithValue("@decAmtOwingAtTime", document.Total);
-                // The document's IsReserved value is stored in bitReversed. The balance
-                // recalculation below counts only rows where bitReversed = 0.
-                commandsldt.Parameters.AddWithValue("@bitReversed", document.IsReserved);
+                // A new invoice is not reversed. The balance recalculation below counts only rows
+                // where bitReversed = 0.
+                commandsldt.Parameters.AddWithValue("@bitReversed", false);
                 commandsldt.Parameters.AddWithValue("@decAmountF", document.TotalF);
                 commandsldt.Parameters.AddWithValue("@decAmtOwingAtTimeF", document.TotalF);
                 commandsldt.Parameters.AddWithValue("@bitIsForeign", document.IsForeign);
