@@ -75,7 +75,7 @@ namespace NorreLio.Integration
                         if (!reader.IsDBNull(3))
                             categoryName = Convert.ToString(reader[3]);
 
-                        if (!reader.IsDBNull(4))
+                        if (!reader.IsDBNull(4) && !(Common.Release == Release.Update_2 && Common.DatabaseVersion >= 1205))
                             item.AccountSet = Convert.ToString(reader[4]);
 
                         // This layout starts the expense account at column 5. The sales and
