@@ -32,9 +32,9 @@ namespace NorreLio.Integration
 				{
 					try
 					{
-						// Despite its name, this holds the header exchange rate. It starts at 1 so
-						// that an entry with no exchangerate element converts at a rate of 1.
-						decimal totalDebits = 1;
+						// The header exchange rate. It starts at 1 so that an entry with no
+						// exchangerate element converts at a rate of 1.
+						decimal exchangeRate = 1;
 						decimal debits = 0;
 						decimal credits = 0;
 						journalEntry = new JournalEntry();
@@ -112,13 +112,13 @@ namespace NorreLio.Integration
 									// Blank text instead falls back to a rate lookup, which uses
 									// CurrencyCode and DocumentDate. Those values are only set if
 									// their elements come before exchangerate in the node.
-									if (!decimal.TryParse(detail.InnerText, out totalDebits) && !string.IsNullOrWhiteSpace(detail.InnerText))
+									if (!decimal.TryParse(detail.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(detail.InnerText))
 									{
 										throw new InvalidUserOperationException("Exchange Rate is not a valid number.");
 									}
 									if (string.IsNullOrWhiteSpace(detail.InnerText))
 									{
-										totalDebits = Common.GetExchangeRate(journalEntry.CurrencyCode, NorreLio.Classes.mSystemVariables.PL_HomeCurrencyCode, journalEntry.DocumentDate, ref connection, ref transaction);
+										exchangeRate = Common.GetExchangeRate(journalEntry.CurrencyCode, NorreLio.Classes.mSystemVariables.PL_HomeCurrencyCode, journalEntry.DocumentDate, ref connection, ref transaction);
 									}
 									break;
 								case "totaldebits":
@@ -205,12 +205,12 @@ namespace NorreLio.Integration
 						}
 						else
 						{
-							journalEntry.ExchangeRate = totalDebits;
+							journalEntry.ExchangeRate = exchangeRate;
 							// Foreign header totals are entered in the foreign currency and
 							// multiplied by the rate to get home amounts. For example, debits of
 							// 100 at a rate of 1.5 give TotalDebits 150 and TotalDebitsF 100.
-							journalEntry.TotalDebits = debits * totalDebits;  // Foreign to home
-							journalEntry.TotalCredits = credits * totalDebits;
+							journalEntry.TotalDebits = debits * exchangeRate;  // Foreign to home
+							journalEntry.TotalCredits = credits * exchangeRate;
 							journalEntry.TotalDebitsF = debits;
 							journalEntry.TotalCreditsF = credits;
 						}

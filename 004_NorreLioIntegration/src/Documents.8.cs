@@ -219,7 +219,7 @@ namespace NorreLio.Integration
 
                         decimal sumOfAmountLines = 0;
                         decimal sumOfDiscountLines = 0;
-                        decimal discountBalection = 0;
+                        decimal lineAmountExcess = 0;
 
                         // A lines element is required. Without one, linesIndex stays -1, the
                         // indexing throws, and the exception lands in the outer catch.
@@ -259,7 +259,7 @@ namespace NorreLio.Integration
                                         // and amount 600 gives 490.
                                         if (amountForLine > (amountOwing - discountForLine))
                                         {
-                                            discountBalection += amountForLine - (amountOwing - discountForLine);
+                                            lineAmountExcess += amountForLine - (amountOwing - discountForLine);
 
                                             amountForLine = (amountOwing - discountForLine);
                                         }  
@@ -311,7 +311,7 @@ namespace NorreLio.Integration
                         // When this test holds, the header amounts are rebuilt from the capped
                         // line sum plus the prepayment. That replaces the figures computed from
                         // the paymentamount and total tags.
-                        if(discountBalection != tempTotal)
+                        if(lineAmountExcess != tempTotal)
                         {
                             paymentAmount = Math.Round(sumOfAmountLines, 2);
                             prepayment = Math.Round(tempTotal, 2);
