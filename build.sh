@@ -6,7 +6,7 @@ set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
 
-PROJECTS="001_NorreLioClasses/src/NorreLioClasses.vbproj 004_NorreLioIntegration/src/NorreLio.Integration.csproj 003_NorreLioServices/src/NorreLio.Services.csproj 002_ObberenTest/src/ObberenTest.csproj"
+PROJECTS="src/NorreLio.Classes/NorreLioClasses.vbproj src/NorreLio.Integration/NorreLio.Integration.csproj src/NorreLio.Services/NorreLio.Services.csproj src/ObberenTest/ObberenTest.csproj"
 TESTS="tests/NorreLio.Classes.Tests/NorreLio.Classes.Tests.vbproj tests/NorreLio.Integration.Tests/NorreLio.Integration.Tests.csproj tests/NorreLio.Services.Tests/NorreLio.Services.Tests.csproj"
 
 build() {
@@ -54,7 +54,7 @@ dotnet build stubs/LicenceServer/LicenceServer.csproj -c Release -nologo -v q >/
 dotnet stubs/LicenceServer/bin/Release/net10.0/LicenceServer.dll --port 8090 & LICENCE_PID=$!
 for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/8090) 2>/dev/null && break; sleep 0.1; done
 # The SQL Server stand-in on a free port with a fresh data folder; each new database name gets the company schema.
-SQL_DATA=$(mktemp -d); SQL_SCHEMA=004_NorreLioIntegration/Database/Company.sql
+SQL_DATA=$(mktemp -d); SQL_SCHEMA=src/NorreLio.Integration/Database/Company.sql
 dotnet stubs/SqlServer/bin/Release/net10.0/SqlServer.dll --port 0 --data "$SQL_DATA" $([ -f $SQL_SCHEMA ] && echo --schema $SQL_SCHEMA) >"$SQL_DATA/log" & SQL_PID=$!
 trap 'kill $SQL_PID $LICENCE_PID; rm -rf "$SQL_DATA"' EXIT
 for i in $(seq 100); do NORRELIO_SQL_PORT=$(sed -n 's/^listening on 127.0.0.1:\([0-9]*\)$/\1/p' "$SQL_DATA/log"); [ -n "$NORRELIO_SQL_PORT" ] && break; sleep 0.1; done

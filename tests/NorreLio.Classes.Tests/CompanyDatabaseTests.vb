@@ -2,9 +2,9 @@ Imports System.Data.SqlClient
 Imports NorreLio.Classes
 
 ''' <summary>
-''' The 001 classes that read and write the company database, on a fresh company in the SQL Server
+''' The NorreLio.Classes classes that read and write the company database, on a fresh company in the SQL Server
 ''' stand-in that build.sh starts (port in NORRELIO_SQL_PORT): every new database name is created
-''' from 004_NorreLioIntegration/Database/Company.sql on first login.
+''' from src/NorreLio.Integration/Database/Company.sql on first login.
 ''' </summary>
 Public Class CompanyDatabaseTests
 
