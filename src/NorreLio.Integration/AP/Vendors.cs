@@ -1541,13 +1541,13 @@ namespace NorreLio.Integration.AP
 
                 int Rows = command.ExecuteNonQuery();
 
-                //  Run to ensure totals in vendor is correct - Selvinor-9-31297
+                //  Run to ensure totals in vendor is correct
                 SqlCommand cmdUpdOpenOrdersTotal = new SqlCommand("UPDATE tblVendors SET decOpenOrders = ISNULL((SELECT SUM(ROUND((DTL.decLineTotExc / DTL.decBuyQty) * DTL.decBuyQtyRemain, 2)) FROM tblOrderDocP HDR INNER JOIN tblOrderDocPDT DTL ON HDR.strOrdPDocID = DTL.strOrdPDocID WHERE HDR.strVendName = @Vend1 AND (HDR.bitCleared = 0) AND (HDR.intDocType = 1)), 0), decOpenOrdersF = ISNULL((SELECT SUM(ROUND((DTL.decLineTotExcF / DTL.decBuyQty) * DTL.decBuyQtyRemain, 2)) FROM tblOrderDocP HDR INNER JOIN tblOrderDocPDT DTL ON HDR.strOrdPDocID = DTL.strOrdPDocID WHERE HDR.strVendName = @Vend1 AND (HDR.bitCleared = 0) AND (HDR.intDocType = 1)), 0) WHERE strVendName = @Vend2", connection, transaction);
                 cmdUpdOpenOrdersTotal.Parameters.AddWithValue("@Vend1", vendor.Number);
                 cmdUpdOpenOrdersTotal.Parameters.AddWithValue("@Vend2", vendor.Number);
                 cmdUpdOpenOrdersTotal.ExecuteNonQuery();
 
-                //  Run to ensure totals in vendor is correct - Selvinor-9-29108
+                //  Run to ensure totals in vendor is correct
                 SqlCommand cmdUpdTotals = new SqlCommand("update tblVendors set decBalDue = (select isnull(sum(tblVendTransDT.decAmount), 0) from tblVendTrans inner join tblVendTransDT on tblVendTrans.lngVendTrID = tblVendTransDT.lngVendTrID where tblVendTrans.strVendName = @Vendor and tblVendTransDT.bitReversed = 0), decYTDPurch = (select isnull(sum(decTotal), 0) from tblInvoiceDocP where strVendName = @Vendor and bitHistoryTrans = 0 and dteJournalDate >= @CurrentYrStarts), decBalDueF = (select isnull(sum(tblVendTransDT.decAmountF), 0) from tblVendTrans inner join tblVendTransDT on tblVendTrans.lngVendTrID = tblVendTransDT.lngVendTrID where tblVendTrans.strVendName = @Vendor and tblVendTransDT.bitReversed = 0), decYTDPurchF = (select isnull(sum(decTotalF), 0) from tblInvoiceDocP where strVendName = @Vendor and bitHistoryTrans = 0 and dteJournalDate >= @CurrentYrStarts) where strVendName = @Vendor", connection, transaction);
                 cmdUpdTotals.Parameters.AddWithValue("@Vendor", vendor.Number);
                 cmdUpdTotals.Parameters.AddWithValue("@CurrentYrStarts", Classes.mSysVariables.dteCurrentYearBegan);
