@@ -240,7 +240,7 @@ namespace NorreLio.Integration
 
 						decimal linesTotalDebits = 0;
 						decimal linesTotalCredits = 0;
-						GL.Account glAccountNumber = null;
+						GL.Account glAccount = null;
 						AR.Customer cust = null;
 						AP.Vendor vend = null;
 
@@ -303,18 +303,18 @@ namespace NorreLio.Integration
 
 											if (journalLine.Module != string.Empty && journalLine.Module.Length > 0 && journalLine.Module == "GL")
 											{
-												glAccountNumber = NorreLio.Integration.GL.Accounts.GetDetails(strJELineAccountNumber, ref connection, ref transaction);
-												if (!glAccountNumber.Exists)
+												glAccount = NorreLio.Integration.GL.Accounts.GetDetails(strJELineAccountNumber, ref connection, ref transaction);
+												if (!glAccount.Exists)
 												{
 													throw new InvalidUserOperationException("The specified account number does not exist.");
 												}
 
-												if (glAccountNumber.InActive)
+												if (glAccount.InActive)
 												{
 													throw new InvalidUserOperationException("The specified account number is not active.");
 												}
 
-												journalLine.Account = glAccountNumber;
+												journalLine.Account = glAccount;
 												journalLine.LineAccountClass = NorreLio.Integration.GL.Accounts.SetAccountClassForLine(journalEntry.DocumentDate, mSysVariables.dteCurrentYearBegan, journalLine.Account.GLNumber, ref connection, ref transaction);
 											}
 											else if (journalLine.Module != string.Empty && journalLine.Module.Length > 0 && journalLine.Module == "AR")
@@ -418,18 +418,18 @@ namespace NorreLio.Integration
 										{
 											string strGLContraAccAccountNumber = lineDetail.InnerText;
 
-											glAccountNumber = NorreLio.Integration.GL.Accounts.GetDetails(strGLContraAccAccountNumber, ref connection, ref transaction);
-											if (!glAccountNumber.Exists)
+											glAccount = NorreLio.Integration.GL.Accounts.GetDetails(strGLContraAccAccountNumber, ref connection, ref transaction);
+											if (!glAccount.Exists)
 											{
 												throw new InvalidUserOperationException("The specified GLContraAcc account number does not exist.");
 											}
 
-											if (glAccountNumber.InActive)
+											if (glAccount.InActive)
 											{
 												throw new InvalidUserOperationException("The specified GLContraAcc account number is not active.");
 											}
 
-											journalLine.GLAccountNumber = glAccountNumber;
+											journalLine.GLAccountNumber = glAccount;
 											journalLine.LineAccountClassContra = NorreLio.Integration.GL.Accounts.SetAccountClassForLine(journalEntry.DocumentDate, mSysVariables.dteCurrentYearBegan, journalLine.GLAccountNumber.GLNumber, ref connection, ref transaction);
 
 										}
@@ -437,13 +437,13 @@ namespace NorreLio.Integration
 									// Only positive values are kept. Zero or negative text leaves
 									// LineAmountEXCL unchanged.
 									case "amountexcl":
-										decimal tax = 0;
+										decimal amountExcl = 0;
 										if (lineDetail.InnerText.Length > 0)
 										{
-											tax = Convert.ToDecimal(lineDetail.InnerText);
-											if (tax > 0)
+											amountExcl = Convert.ToDecimal(lineDetail.InnerText);
+											if (amountExcl > 0)
 											{
-												journalLine.LineAmountEXCL = tax;
+												journalLine.LineAmountEXCL = amountExcl;
 											}
 										}
 										break;
@@ -945,8 +945,8 @@ namespace NorreLio.Integration
 									{
 										// The match uses Contains, so any listed code that
 										// contains the given text as a substring is accepted.
-										var taxCodeListString = taxCodeListCheck.Where(x => x.Contains(journalLine.TaxCode)).FirstOrDefault();
-										if (taxCodeListString == null || taxCodeListString == string.Empty)
+										var matchingTaxCode = taxCodeListCheck.Where(x => x.Contains(journalLine.TaxCode)).FirstOrDefault();
+										if (matchingTaxCode == null || matchingTaxCode == string.Empty)
 										{
 											throw new InvalidUserOperationException("Please enter valid tax code for line " + journalLine.LineNumber + ".");
 										}
@@ -1026,8 +1026,8 @@ namespace NorreLio.Integration
 									}
 									if (journalLine.TaxCode != "<None>")
 									{
-										var taxCodeListString = taxCodeListCheck.Where(x => x.Contains(journalLine.TaxCode)).FirstOrDefault();
-										if (taxCodeListString == null || taxCodeListString == string.Empty)
+										var matchingTaxCode = taxCodeListCheck.Where(x => x.Contains(journalLine.TaxCode)).FirstOrDefault();
+										if (matchingTaxCode == null || matchingTaxCode == string.Empty)
 										{
 											throw new InvalidUserOperationException("Please enter valid tax code for line " + journalLine.LineNumber + ".");
 										}
@@ -1103,8 +1103,8 @@ namespace NorreLio.Integration
 									{
 										if (journalLine.TaxCode != "<None>")
 										{
-											var taxCodeListString = taxCodeList1.Where(x => x.Contains(journalLine.TaxCode)).FirstOrDefault();
-											if (taxCodeListString == null || taxCodeListString == string.Empty)
+											var matchingTaxCode = taxCodeList1.Where(x => x.Contains(journalLine.TaxCode)).FirstOrDefault();
+											if (matchingTaxCode == null || matchingTaxCode == string.Empty)
 											{
 												throw new InvalidUserOperationException("Please enter valid tax code for line " + journalLine.LineNumber + ".");
 											}
@@ -1196,9 +1196,9 @@ namespace NorreLio.Integration
 								throw new InvalidUserOperationException("Line " + journalLine.LineNumber + " cannot have debit and credits.");
 							}
 
-							decimal totalAmountForPerc = 0;
-							decimal totalAmountForPercn = 0;
-							int pCenterCount = 0;
+							decimal totalPercentage = 0;
+							decimal totalAllocatedAmount = 0;
+							int profitCenterCount = 0;
 
 							try
 							{
@@ -1229,7 +1229,7 @@ namespace NorreLio.Integration
 
 												if (decimal.TryParse(cLineDetail.InnerText, out amount))
 												{
-													totalAmountForPercn = totalAmountForPercn + amount;
+													totalAllocatedAmount = totalAllocatedAmount + amount;
 												}
 												break;
 											case "percentage":
@@ -1240,7 +1240,7 @@ namespace NorreLio.Integration
 
 												if (decimal.TryParse(cLineDetail.InnerText, out percentage))
 												{
-													totalAmountForPerc = totalAmountForPerc + percentage;
+													totalPercentage = totalPercentage + percentage;
 												}
 												break;
 										}
@@ -1254,20 +1254,20 @@ namespace NorreLio.Integration
 									{
 										throw new InvalidUserOperationException("Profit Center Name is required.");
 									}
-									pCenterCount += 1;
+									profitCenterCount += 1;
 									journalLine.ProfitCenters.Add(centerLine);
 								}
 
-								if (pCenterCount > 0)
+								if (profitCenterCount > 0)
 								{
 									// Allocation percentages may total at most 100. Allocated
 									// amounts must equal the line's debit plus credit exactly. For
 									// example, a debit of 200 may be split 120 and 80.
-									if (totalAmountForPerc > 100)
+									if (totalPercentage > 100)
 									{
 										throw new InvalidUserOperationException("Cannot allocate more than 100% of the amount.");
 									}
-									if (totalAmountForPercn != (lineDebit + lineCredit))
+									if (totalAllocatedAmount != (lineDebit + lineCredit))
 									{
 										throw new InvalidUserOperationException("The allocated amount cannot be more than the line total.");
 									}

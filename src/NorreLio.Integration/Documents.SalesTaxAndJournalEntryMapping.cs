@@ -44,14 +44,14 @@ namespace NorreLio.Integration
                 XmlDocument xmlDocument = new XmlDocument();
                 xmlDocument.LoadXml(xmlString);
                 XmlNodeList tagList = xmlDocument.GetElementsByTagName("salesTax");
-                NorreLio.Integration.GL.SalesTax tsalestax = new NorreLio.Integration.GL.SalesTax();
+                NorreLio.Integration.GL.SalesTax salesTaxEnquiry = new NorreLio.Integration.GL.SalesTax();
                 #region Populate Array List through transformation of xmlString into Sales Tax Object
                 // Each salesTax element overwrites the same object and builds its own output, so
                 // when several are present only the last one's XML is returned.
                 foreach (XmlNode node in tagList)
                 {
-                    tsalestax.DocumentType = documentType;
-                    tsalestax.UserName = Common.Username;
+                    salesTaxEnquiry.DocumentType = documentType;
+                    salesTaxEnquiry.UserName = Common.Username;
 
                     for (int i = 0; i < node.ChildNodes.Count; i++)
                     {
@@ -65,13 +65,13 @@ namespace NorreLio.Integration
                                 if (node1.InnerText.Length == 0)
                                     throw new InvalidUserOperationException("TaxCode required.");
                                 else
-                                    tsalestax.TaxCode = node1.InnerText;
+                                    salesTaxEnquiry.TaxCode = node1.InnerText;
                                 break;
                             case "description":
                                 if (node1.InnerText.Length == 0)
                                     throw new InvalidUserOperationException("Description required.");
                                 else
-                                    tsalestax.Description = node1.InnerText;
+                                    salesTaxEnquiry.Description = node1.InnerText;
                                 break;
                             default:
                                 break;
@@ -84,7 +84,7 @@ namespace NorreLio.Integration
 
                     SqlCommand comm = new SqlCommand();
 
-                    string taxcode = tsalestax.TaxCode;
+                    string taxcode = salesTaxEnquiry.TaxCode;
 
                     string Query = string.Empty;
 
@@ -155,11 +155,11 @@ namespace NorreLio.Integration
                     if (dsReport.Tables[0].Rows.Count <= 0)
                         throw new InvalidUserOperationException("The report requested was blank and therefore cancelled.");
 
-                    String HD = String.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
+                    String xmlFolder = String.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
 
                     //'check folder exists
-                    if (!Directory.Exists(HD))
-                        Directory.CreateDirectory(HD);
+                    if (!Directory.Exists(xmlFolder))
+                        Directory.CreateDirectory(xmlFolder);
 
                     // The file name carries a timestamp to the second, for example
                     // ENQUIRIES_CUST_2020-01-31 142530.xml, so two enquiries in the same second

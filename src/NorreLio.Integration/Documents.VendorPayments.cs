@@ -74,11 +74,11 @@ namespace NorreLio.Integration
                                     if (tag.InnerText.Length > 100) { throw new InvalidUserOperationException("The max length for document number is 100."); }
                                     payment.DocumentNumber = tag.InnerText;
 
-                                    long myLongVariable = 0;
+                                    long numberUsed = 0;
                                     // The supplied document number is only length-checked. The
                                     // stored value is always a newly generated PY number, which
                                     // replaces the one assigned just above.
-                                    payment.DocumentNumber = Common.LastIDs.GenerateDocumentNumber(DocumentTypes.PY, out myLongVariable);
+                                    payment.DocumentNumber = Common.LastIDs.GenerateDocumentNumber(DocumentTypes.PY, out numberUsed);
 
                                     break;
                                 case "docdate":
@@ -297,24 +297,24 @@ namespace NorreLio.Integration
                             payment.Lines.Add(line);
                         }
 
-                        decimal tempTotal = 0;
+                        decimal roundedPrepayment = 0;
 
                         if(!payment.IsForeign)
                         {
-                            tempTotal = Math.Round(payment.Prepayment, 2);
+                            roundedPrepayment = Math.Round(payment.Prepayment, 2);
                         }
                         else
                         {
-                            tempTotal = Math.Round(payment.PrepaymentF, 2);
+                            roundedPrepayment = Math.Round(payment.PrepaymentF, 2);
                         }
 
                         // When this test holds, the header amounts are rebuilt from the capped
                         // line sum plus the prepayment. That replaces the figures computed from
                         // the paymentamount and total tags.
-                        if(lineAmountExcess != tempTotal)
+                        if(lineAmountExcess != roundedPrepayment)
                         {
                             paymentAmount = Math.Round(sumOfAmountLines, 2);
-                            prepayment = Math.Round(tempTotal, 2);
+                            prepayment = Math.Round(roundedPrepayment, 2);
                             total = Math.Round(paymentAmount + prepayment, 2);
 
                             if (!payment.IsForeign)
