@@ -156,19 +156,19 @@ namespace NorreLio.Integration
                    
                         for (int index = 0; index < l.BinIds.Count; index++)
                         {
-                            Classes.clInvExtBin tBinT = new Classes.clInvExtBin();
+                            Classes.clInvExtBin binEntry = new Classes.clInvExtBin();
                             
-                            tBinT.PartNumber = l.Part.Number;
-                            tBinT.Location = l.Location;
+                            binEntry.PartNumber = l.Part.Number;
+                            binEntry.Location = l.Location;
                             // Converts the bin's buy-unit quantity into stock units using the
                             // line's own stock-to-buy ratio. For example, 2 boxes received as 24
                             // stock units, with 1 box put in this bin, gives 24 / 2 * 1 = 12. The
                             // line Quantity is the divisor, so it must not be zero for a line that
                             // carries bins.
-                            tBinT.Quantity = l.StockQuantity / l.Quantity * l.BinIds[index].Quantity;
-                            tBinT.LineNumber = l.LineNumber;
-                            tBinT.BinID = l.BinIds[index].BinID;
-                            binList.Add(tBinT);
+                            binEntry.Quantity = l.StockQuantity / l.Quantity * l.BinIds[index].Quantity;
+                            binEntry.LineNumber = l.LineNumber;
+                            binEntry.BinID = l.BinIds[index].BinID;
+                            binList.Add(binEntry);
                         }
                     }
                 }
@@ -631,7 +631,7 @@ namespace NorreLio.Integration
 
                 // Holds the order lines still outstanding after this receipt. It decides whether
                 // the order is complete.
-                Classes.clPOConvert invDoc = new Classes.clPOConvert();
+                Classes.clPOConvert outstandingOrderLines = new Classes.clPOConvert();
 
                 // Loads only purchase order lines that still have both a buy and a stock
                 // remainder. An order with nothing outstanding yields an empty list, which is what
@@ -654,7 +654,7 @@ namespace NorreLio.Integration
                         l.QtyRemaining = Convert.ToDecimal(drInQ[5]);
                         l.Location = Convert.ToString(drInQ[6]);
 
-                        invDoc.Add(l);
+                        outstandingOrderLines.Add(l);
                     }
                     drInQ.Close();
                 }
@@ -676,7 +676,7 @@ namespace NorreLio.Integration
                     drOpt.Close();
                 }
 
-                foreach (Classes.clPOLines l in invDoc)
+                foreach (Classes.clPOLines l in outstandingOrderLines)
                 {
                     SqlCommand invLinUpd = new SqlCommand("UPDATE tblOrderDocPDT SET decBuyQtyRemain = @SQBuyRem, decStockQtyRemain = @SQStockRem WHERE strOrdPDocID = @SQPONumber AND intLineNo = @SQPOline", connection, transaction);
 
@@ -701,7 +701,7 @@ namespace NorreLio.Integration
                 // A fully received order is cleared without touching its date or user. An order
                 // closed by the no-part-deliveries rule also records today's date and the
                 // receiving user.
-                if (invDoc.POCompleted() == true)
+                if (outstandingOrderLines.POCompleted() == true)
                 {
                     SqlCommand clrHeader = new SqlCommand("UPDATE tblOrderDocP SET bitCleared = 1 WHERE strOrdPDocID = @SQDocNumber", connection, transaction);
 

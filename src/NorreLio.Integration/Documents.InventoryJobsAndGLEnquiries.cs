@@ -45,21 +45,21 @@ namespace NorreLio.Integration
                 if (Common.Edition == DatabaseEdition.ENT || Common.Edition == DatabaseEdition.PRE)
                     _currencyFormat = new NorreLio.Classes.clCurrencyFormat(this.connection);
 
-                List<NorreLio.Integration.Inv.Adjustment> XmlInvalidAdj;
-                List<NorreLio.Integration.Inv.Adjustment> pdfInventoryAdjustment = MapInventoryAdjustments(xmlString, out XmlInvalidAdj);
+                List<NorreLio.Integration.Inv.Adjustment> invalidAdjustments;
+                List<NorreLio.Integration.Inv.Adjustment> adjustments = MapInventoryAdjustments(xmlString, out invalidAdjustments);
 
                 // Process Adjustment
-                xmlOut = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><inventoryAdjustments success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), XmlInvalidAdj.Count + pdfInventoryAdjustment.Count);
+                xmlOut = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><inventoryAdjustments success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), invalidAdjustments.Count + adjustments.Count);
                 bool Result = false;
                 string ErrorMessage = string.Empty;
                 int countSuccess = 0;
-                foreach (NorreLio.Integration.Inv.Adjustment Adj in pdfInventoryAdjustment)
+                foreach (NorreLio.Integration.Inv.Adjustment Adj in adjustments)
                 {
                     Result = this.ProcessInventoryAdjustment(Adj, out ErrorMessage);
                     if (Result) countSuccess++;
                     xmlOut += string.Format("<inventoryAdjustment><docNo>{0}</docNo><status>{1}</status><errorMessage>{2}</errorMessage></inventoryAdjustment>", Adj.DocNumber, Result ? "SUCCESS" : "FAILED", ErrorMessage);
                 }
-                foreach (NorreLio.Integration.Inv.Adjustment Adj in XmlInvalidAdj)
+                foreach (NorreLio.Integration.Inv.Adjustment Adj in invalidAdjustments)
                 {
                     xmlOut += string.Format("<inventoryAdjustment><docNo>{0}</docNo><status>{1}</status><errorMessage>{2}</errorMessage></inventoryAdjustment>", Adj.DocNumber, "Invalid XML", Adj.ErrorMessage);
                 }
@@ -97,24 +97,24 @@ namespace NorreLio.Integration
                 // Get Organisation currency formating
                 _currencyFormat = new NorreLio.Classes.clCurrencyFormat(this.connection);
 
-                List<NorreLio.Integration.WH.Document> XmlInvalidWH;
-                List<NorreLio.Integration.WH.Document> pdfStockPicks = this.MapWarehouseDocuments(xmlString, DocumentTypes.SP, out XmlInvalidWH);
+                List<NorreLio.Integration.WH.Document> invalidStockPicks;
+                List<NorreLio.Integration.WH.Document> stockPicks = this.MapWarehouseDocuments(xmlString, DocumentTypes.SP, out invalidStockPicks);
 
                 // Process Stock Pick
-                xmlOut = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><documents success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), XmlInvalidWH.Count + pdfStockPicks.Count);
+                xmlOut = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><documents success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), invalidStockPicks.Count + stockPicks.Count);
                 bool Result = false;
                 string ErrorMessage = string.Empty;
                 int countSuccess = 0;
-                foreach (NorreLio.Integration.WH.Document pdfStockPick in pdfStockPicks)
+                foreach (NorreLio.Integration.WH.Document stockPick in stockPicks)
                 {
-                    Result = this.ProcessWHStockPick(pdfStockPick, out ErrorMessage);
+                    Result = this.ProcessWHStockPick(stockPick, out ErrorMessage);
                     if (Result) countSuccess++;
-                    xmlOut += string.Format("<document><docNo>{0}</docNo><status>{1}</status><errorMessage>{2}</errorMessage></document>", pdfStockPick.DocumentNumber, Result ? "SUCCESS" : "FAILED", ErrorMessage);
+                    xmlOut += string.Format("<document><docNo>{0}</docNo><status>{1}</status><errorMessage>{2}</errorMessage></document>", stockPick.DocumentNumber, Result ? "SUCCESS" : "FAILED", ErrorMessage);
                 }
 
-                foreach (NorreLio.Integration.WH.Document pdf in XmlInvalidWH)
+                foreach (NorreLio.Integration.WH.Document invalidStockPick in invalidStockPicks)
                 {
-                    xmlOut += string.Format("<document><docNo>{0}</docNo><status>{1}</status><errorMessage>{2}</errorMessage></document>", pdf.DocumentNumber, "Invalid XML", pdf.ErrorMessage);
+                    xmlOut += string.Format("<document><docNo>{0}</docNo><status>{1}</status><errorMessage>{2}</errorMessage></document>", invalidStockPick.DocumentNumber, "Invalid XML", invalidStockPick.ErrorMessage);
                 }
                 xmlOut = xmlOut.Replace("successCount", countSuccess.ToString());
                 xmlOut += "</documents>";
@@ -183,9 +183,9 @@ namespace NorreLio.Integration
                                     throw new NorreLio.Classes.InvalidUserOperationException("AsAt is required.");
                                 }
 
-                                DateTime OrderDate = Common.DefaultDate;
-                                DateTime.TryParse(xmlNode1.InnerText, out OrderDate);
-                                oGLB.AsAt = Convert.ToDateTime(OrderDate.ToShortDateString());
+                                DateTime asAtDate = Common.DefaultDate;
+                                DateTime.TryParse(xmlNode1.InnerText, out asAtDate);
+                                oGLB.AsAt = Convert.ToDateTime(asAtDate.ToShortDateString());
                                 break;
                             case "accountlines":
                                 intNode = i;
@@ -194,7 +194,7 @@ namespace NorreLio.Integration
                     }
 
                     NorreLio.Integration.GL.Account oGLAcc = null;
-                    decimal decOpeningBalanc = default(decimal);
+                    decimal runningBalance = default(decimal);
                     for (int j = 0; j < xmlNode.ChildNodes[intNode].ChildNodes.Count; j++)
                     {
 
@@ -409,13 +409,13 @@ namespace NorreLio.Integration
                             drGL[9] = dr1["Credits"];
                             if (intCount == 0)
                             {
-                                decOpeningBalanc = decNetOpenBal + Convert.ToDecimal(dr1["Amount"]);
+                                runningBalance = decNetOpenBal + Convert.ToDecimal(dr1["Amount"]);
                             }
                             else
                             {
-                                decOpeningBalanc = decOpeningBalanc + Convert.ToDecimal(dr1["Debits"]) - Convert.ToDecimal(dr1["Credits"]);
+                                runningBalance = runningBalance + Convert.ToDecimal(dr1["Debits"]) - Convert.ToDecimal(dr1["Credits"]);
                             }
-                            drGL[10] = decOpeningBalanc;
+                            drGL[10] = runningBalance;
                             dtGL.Rows.Add(drGL);
                             intCount += 1;
                         }

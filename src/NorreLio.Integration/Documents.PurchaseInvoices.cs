@@ -663,8 +663,8 @@ namespace NorreLio.Integration
                     clPricelistTracking _clPLTrack = new clPricelistTracking();
 
                     String strPricelist = string.Empty;
-                    decimal UP = 0;
-                    decimal newUP = 0;
+                    decimal currentSellingPrice = 0;
+                    decimal newSellingPrice = 0;
 
                     // The reader below reads the columns by position: 0 pricelist, 1 pricelist
                     // type, 2 current selling price, 3 category markup percent (0 when none), 4
@@ -682,24 +682,24 @@ namespace NorreLio.Integration
                             if (Convert.ToInt32(reader[1]) == Convert.ToInt32(Classes.mEnums.PL_InvPricelistTypes.Selling) && Convert.ToBoolean(reader[5]) == true)
                             {
                                 strPricelist = Convert.ToString(reader[0]);
-                                // The markup is stored as a percent. For example, 25 gives MK
+                                // The markup is stored as a percent. For example, 25 gives markup
                                 // 0.25, so a cost of 9.90 gives a new price of 12.375 before
                                 // rounding.
-                                decimal MK = Convert.ToDecimal(reader[3]) / 100;
-                                UP = Convert.ToDecimal(reader[2]);
-                                decimal xUP = 0;
+                                decimal markup = Convert.ToDecimal(reader[3]) / 100;
+                                currentSellingPrice = Convert.ToDecimal(reader[2]);
+                                decimal unitCost = 0;
 
                                 // Foreign documents reprice from the foreign-currency cost.
                                 if (document.IsForeign == false)
                                 {
-                                    xUP = line.UnitPriceExcl;
+                                    unitCost = line.UnitPriceExcl;
                                 }
                                 else
                                 {
-                                    xUP = line.UnitPriceExclF;
+                                    unitCost = line.UnitPriceExclF;
                                 }
 
-                                newUP = (1 + MK) * xUP;
+                                newSellingPrice = (1 + markup) * unitCost;
 
                                 switch ((Classes.mEnums.PL_InvPricelistRoundPrices)Convert.ToInt32(reader[4]))
                                 {
@@ -708,37 +708,37 @@ namespace NorreLio.Integration
                                         // Math.Round on decimal uses banker's rounding by default.
                                         // For example, 12.375 becomes 12.38, and 12.38 / 0.05 =
                                         // 247.6 rounds to 248, which gives 12.40.
-                                        newUP = Math.Round(newUP, 2);
-                                        newUP = (Math.Round(newUP / Convert.ToDecimal(0.05), 0)) * Convert.ToDecimal(0.05);
+                                        newSellingPrice = Math.Round(newSellingPrice, 2);
+                                        newSellingPrice = (Math.Round(newSellingPrice / Convert.ToDecimal(0.05), 0)) * Convert.ToDecimal(0.05);
                                         break;
                                     case Classes.mEnums.PL_InvPricelistRoundPrices.RoundTo2DecimalPlaces:
                                         // Rounds to 2 decimals, then to the nearest 0.005 step.
-                                        newUP = Math.Round(newUP, 2);
-                                        newUP = (Math.Round(newUP / Convert.ToDecimal(0.005), 0)) * Convert.ToDecimal(0.005);
+                                        newSellingPrice = Math.Round(newSellingPrice, 2);
+                                        newSellingPrice = (Math.Round(newSellingPrice / Convert.ToDecimal(0.005), 0)) * Convert.ToDecimal(0.005);
                                         break;
                                     case Classes.mEnums.PL_InvPricelistRoundPrices.To2DecimalPlaces:
-                                        newUP = Math.Round(newUP, 2);
+                                        newSellingPrice = Math.Round(newSellingPrice, 2);
                                         break;
                                     case Classes.mEnums.PL_InvPricelistRoundPrices.ToNoDecimalPlaces:
-                                        newUP = Math.Round(newUP, 0);
+                                        newSellingPrice = Math.Round(newSellingPrice, 0);
                                         break;
                                     case Classes.mEnums.PL_InvPricelistRoundPrices.To4DecimalPlaces:
-                                        newUP = Math.Round(newUP, 4);
+                                        newSellingPrice = Math.Round(newSellingPrice, 4);
                                         break;
                                     default:
-                                        newUP = Math.Round(newUP, 2);
+                                        newSellingPrice = Math.Round(newSellingPrice, 2);
                                         break;
                                 }
 
                                 // Price increases are always applied. Decreases are applied only
                                 // when the pricelist does not restrict updates to increases. An
                                 // equal price is left alone.
-                                if ((newUP < UP && Convert.ToBoolean(reader[6]) == false) || newUP > UP)
+                                if ((newSellingPrice < currentSellingPrice && Convert.ToBoolean(reader[6]) == false) || newSellingPrice > currentSellingPrice)
                                 {
                                     clPLTrack _track = new clPLTrack();
                                     _track.Pricelist = strPricelist;
-                                    _track.PriceFrom = UP;
-                                    _track.PriceTo = newUP;
+                                    _track.PriceFrom = currentSellingPrice;
+                                    _track.PriceTo = newSellingPrice;
                                     _clPLTrack.Add(_track);
                                 }
                             }

@@ -75,13 +75,13 @@ namespace NorreLio.Integration
                                     if (childNode.InnerText.Length == 0)
                                         throw new Classes.InvalidUserOperationException("Document Date is required.");
 
-                                    // A date that does not parse leaves todate at
+                                    // A date that does not parse leaves documentDate at
                                     // DateTime.MinValue, because TryParse writes that value on
                                     // failure. The round trip through ToShortDateString then drops
                                     // the time part.
-                                    DateTime todate = Common.DefaultDate;
-                                    DateTime.TryParse(childNode.InnerText, out todate);
-                                    journal.DocumentDate = Convert.ToDateTime(todate.ToShortDateString());
+                                    DateTime documentDate = Common.DefaultDate;
+                                    DateTime.TryParse(childNode.InnerText, out documentDate);
+                                    journal.DocumentDate = Convert.ToDateTime(documentDate.ToShortDateString());
                                     break;
                                 case "accountnumber":
                                     if (childNode.InnerText.Length > 0)
