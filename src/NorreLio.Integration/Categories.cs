@@ -16,10 +16,10 @@ namespace NorreLio.Integration
         public static Category GetDetails(string name, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             Category cat = new Category(name);
-            bool cm = true;
+            bool close = true;
             try
             {
-                if (connection.State != ConnectionState.Open) connection.Open(); else cm = false;
+                if (connection.State != ConnectionState.Open) connection.Open(); else close = false;
                 SqlCommand cmd = new SqlCommand("select * from tblInvCat where strCategory = @strCategory", connection);
                 cmd.Parameters.AddWithValue("@strCategory", name);
                 if (transaction != null) cmd.Transaction = transaction;
@@ -52,7 +52,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (cm && connection.State != ConnectionState.Closed) connection.Close();
+                if (close && connection.State != ConnectionState.Closed) connection.Close();
             }
             return cat;
         }
@@ -88,10 +88,10 @@ namespace NorreLio.Integration
         public static Category GetFirstActiveCategory(ref SqlConnection connection, ref SqlTransaction transaction)
         {
             Category cat = new Category();
-            bool cm = true;
+            bool close = true;
             try
             {
-                if (connection.State != ConnectionState.Open) connection.Open(); else cm = false;
+                if (connection.State != ConnectionState.Open) connection.Open(); else close = false;
                 // Only the name is fetched here; the full row is loaded through GetDetails, which
                 // reuses this open connection and so leaves it open.
                 SqlCommand cmd = new SqlCommand("select top 1 strCategory from tblInvCat where bitInactive = 0", connection);
@@ -106,7 +106,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (cm && connection.State != ConnectionState.Closed) connection.Close();
+                if (close && connection.State != ConnectionState.Closed) connection.Close();
             }
             return cat;
         }
@@ -119,13 +119,11 @@ namespace NorreLio.Integration
         public static List<Category> GetAllItems(ref SqlConnection connection, ref SqlTransaction transaction)
         {
             List<Category> cats = new List<Category>();
-            bool cm = true;
+            bool close = true;
             try
             {
-                var queryWebCat = string.Empty;                
-                if (connection.State != ConnectionState.Open) connection.Open(); else cm = false;
-                queryWebCat = "select strCategory from tblInvCat";                
-                SqlCommand cmd = new SqlCommand(queryWebCat, connection);
+                if (connection.State != ConnectionState.Open) connection.Open(); else close = false;
+                SqlCommand cmd = new SqlCommand("select strCategory from tblInvCat", connection);
                 if (transaction != null) cmd.Transaction = transaction;
                 List<string> nm = new List<string>();
                 using (SqlDataReader sdr = cmd.ExecuteReader())
@@ -150,7 +148,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (cm && connection.State != ConnectionState.Closed) connection.Close();
+                if (close && connection.State != ConnectionState.Closed) connection.Close();
             }
             return cats;
         }
@@ -162,10 +160,10 @@ namespace NorreLio.Integration
         public static List<Category> GetWebstoreItems(ref SqlConnection connection, ref SqlTransaction transaction)
         {
             List<Category> cats = new List<Category>();
-            bool cm = true;
+            bool close = true;
             try
             {
-                if (connection.State != ConnectionState.Open) connection.Open(); else cm = false;
+                if (connection.State != ConnectionState.Open) connection.Open(); else close = false;
 
                 SqlCommand cmd = new SqlCommand("select strCategory from tblInvCat where strCategory in (select strCategory from tblInv where bitWebstoreItem = 1)", connection);
                 if (transaction != null) cmd.Transaction = transaction;
@@ -192,7 +190,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (cm && connection.State != ConnectionState.Closed) connection.Close();
+                if (close && connection.State != ConnectionState.Closed) connection.Close();
             }
             return cats;
         }

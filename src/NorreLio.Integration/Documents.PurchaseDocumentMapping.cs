@@ -471,7 +471,7 @@ public partial class Documents : BaseClass
                     SqlCommand selectCommand = new SqlCommand("SELECT strVendName, strShipTo, strBoughtFrom, bitIsForeign, dteRequired, strTerm FROM tblOrderDocP WHERE strOrdPDocID = @SQstrOrdPDocID", connection);
                     selectCommand.Parameters.AddWithValue("@SQstrOrdPDocID", purchaseDocument.ConvertingDocNumber);
 
-                    string vendorName = "";
+                    string vendorNumber = "";
                         string term = "";
                     using (SqlDataReader dr = selectCommand.ExecuteReader(CommandBehavior.SingleRow)) {
                         if (!dr.HasRows) {
@@ -480,7 +480,7 @@ public partial class Documents : BaseClass
                             throw new NorreLio.Classes.InvalidUserOperationException(string.Format(@"Purchase Order {0} does not exist.", purchaseDocument.ConvertingDocNumber));
                         }
                         while (dr.Read()) {
-                            vendorName = dr[@"strVendName"].ToString();
+                            vendorNumber = dr[@"strVendName"].ToString();
                             purchaseDocument.RequestedByDate = Convert.ToDateTime(dr[@"dteRequired"]);
                             purchaseDocument.BoughtFrom = dr[@"strBoughtFrom"].ToString();
                             purchaseDocument.ShipTo = dr[@"strShipTo"].ToString();
@@ -490,7 +490,7 @@ public partial class Documents : BaseClass
                         dr.Close();
                     }
 
-                    purchaseDocument.Vendor = Vendors.GetDetails(vendorName, ref connection, ref transaction);
+                    purchaseDocument.Vendor = Vendors.GetDetails(vendorNumber, ref connection, ref transaction);
 
                     purchaseDocument.Term = NorreLio.Integration.Terms.GetDetails(Module.AP, term, ref connection, ref transaction);
 

@@ -613,9 +613,9 @@ namespace NorreLio.Integration
                                 // customer comparison fails with the "may be reversed" message.
                                 // When several rows match, only the first customer name is
                                 // compared.
-                                SqlCommand ccom = new SqlCommand("SELECT DISTINCT tblCustTrans.strCustName FROM tblCustTrans INNER JOIN tblCustTransDT ON tblCustTrans.lngCustTrID = tblCustTransDT.lngCustTrID WHERE tblCustTrans.strInvDocID = @strInvDocID AND tblCustTransDT.bitReversed = 0", connection);
-                                ccom.Parameters.AddWithValue("@strInvDocID", objDoc.OriginalDocumentNumber);
-                                customerNo = (String)ccom.ExecuteScalar();
+                                SqlCommand customerCommand = new SqlCommand("SELECT DISTINCT tblCustTrans.strCustName FROM tblCustTrans INNER JOIN tblCustTransDT ON tblCustTrans.lngCustTrID = tblCustTransDT.lngCustTrID WHERE tblCustTrans.strInvDocID = @strInvDocID AND tblCustTransDT.bitReversed = 0", connection);
+                                customerCommand.Parameters.AddWithValue("@strInvDocID", objDoc.OriginalDocumentNumber);
+                                customerNo = (String)customerCommand.ExecuteScalar();
                                 if (objDoc.Customer.Number != customerNo)
                                 {
                                     throw new InvalidUserOperationException(string.Format("Credit Note:" + objDoc.DocumentNumber + " cannot be processed as original Document:" + objDoc.OriginalDocumentNumber + " does't belong to the customer specified (It may be reversed).", objDoc.DocumentNumber, objDoc.OriginalDocumentNumber));
@@ -940,9 +940,9 @@ namespace NorreLio.Integration
                             objLine.CurrencyCode = objDoc.CurrencyCode;
 
                             decimal docUnitPriceExcl = 0.00M;
-                            decimal docDocLineTaxAmt = 0.00M;
+                            decimal lineTaxAmount = 0.00M;
                             decimal docLineTotalExcl = 0.00M;
-                            string IsISTaxCode;
+                            string taxIncludedText;
 
                             for (int i = 0; i < sLineNode.ChildNodes.Count; i++)
                             {
@@ -1121,12 +1121,12 @@ namespace NorreLio.Integration
                                         // Line tax is parsed with the invariant culture, so a
                                         // decimal point is always ".". Other amounts use the
                                         // current culture. Unparsable text throws.
-                                        docDocLineTaxAmt = node.InnerText.Length > 0 ? Convert.ToDecimal(node.InnerText, CultureInfo.InvariantCulture) : decimal.Zero;
-                                        if (documentType == DocumentTypes.CN && docDocLineTaxAmt > 0)
+                                        lineTaxAmount = node.InnerText.Length > 0 ? Convert.ToDecimal(node.InnerText, CultureInfo.InvariantCulture) : decimal.Zero;
+                                        if (documentType == DocumentTypes.CN && lineTaxAmount > 0)
                                         {
                                             throw new InvalidUserOperationException("Line tax cannot be greater than zero.");
                                         }
-                                        discountAmtTax += docDocLineTaxAmt;
+                                        discountAmtTax += lineTaxAmount;
                                         break;
                                     case "linetotal":
                                         decimal.TryParse(node.InnerText, out docLineTotalExcl);
@@ -1335,16 +1335,16 @@ namespace NorreLio.Integration
                                                                 }
                                                                 break;
                                                             case "quantity":
-                                                                decimal doubBinQty = 0.0M;
+                                                                decimal binQuantity = 0.0M;
                                                                 if (!string.IsNullOrEmpty(Convert.ToString(binChildNodes[bin].InnerText)))
                                                                 {
-                                                                    decimal.TryParse(binChildNodes[bin].InnerText, out doubBinQty);
+                                                                    decimal.TryParse(binChildNodes[bin].InnerText, out binQuantity);
                                                                 }
                                                                 // Bin quantities are rounded to 4 places before
                                                                 // being added up. For example, 1.23456 counts as
                                                                 // 1.2346.
-                                                                binLocation.Quantity = Math.Round(doubBinQty, 4);
-                                                                TotalBinQty = TotalBinQty + Math.Round(doubBinQty, 4);
+                                                                binLocation.Quantity = Math.Round(binQuantity, 4);
+                                                                TotalBinQty = TotalBinQty + Math.Round(binQuantity, 4);
                                                                 if (documentType == DocumentTypes.CN && binLocation.Quantity > 0)
                                                                 {
                                                                     throw new InvalidUserOperationException("Quantity cannot be greater than zero.");
@@ -1640,16 +1640,16 @@ namespace NorreLio.Integration
                             {
                                 connection.Open();
                             }
-                            IsISTaxCode = Convert.ToString(taxCmd.ExecuteScalar());
+                            taxIncludedText = Convert.ToString(taxCmd.ExecuteScalar());
                             if (connection.State == ConnectionState.Open)
                             {
                                 connection.Close();                            
                             }
-                            objLine.IsPriceTaxInclusive = Common.GetBooleanValue(IsISTaxCode);
+                            objLine.IsPriceTaxInclusive = Common.GetBooleanValue(taxIncludedText);
 
 
 
-                            if (Common.GetBooleanValue(IsISTaxCode) != objLine.IsPriceTaxInclusive)
+                            if (Common.GetBooleanValue(taxIncludedText) != objLine.IsPriceTaxInclusive)
                             {
                                 throw new InvalidUserOperationException(string.Format("IsPriceTaxInclusive value for tax code {0} on line {1} for part {2} is not correct", (!string.IsNullOrEmpty(objLine.TaxCode) ? objLine.TaxCode : objDoc.Customer.TaxCode), objLine.LineNumber, objLine.Part.Number));
                             }
@@ -1660,7 +1660,7 @@ namespace NorreLio.Integration
                             // any linetotal from the XML.
                             if (objLine.IsPriceTaxInclusive)
                             {
-                                objLine.LineTotalExcl = (objLine.UnitPriceExcl * objLine.Quantity) + objLine.LineDiscountAmt - docDocLineTaxAmt;
+                                objLine.LineTotalExcl = (objLine.UnitPriceExcl * objLine.Quantity) + objLine.LineDiscountAmt - lineTaxAmount;
                             }
                             else
                             {

@@ -224,10 +224,10 @@ namespace NorreLio.Integration
                     // Sums the outstanding detail amounts of this customer's unsettled, non-zero
                     // invoices whose due date is before today. The base or foreign column is used
                     // according to each ledger row's own flag. Only the first result row is read.
-                    SqlCommand cdmOverDue = new SqlCommand(string.Format("SELECT CASE tblCustTrans.bitIsForeign WHEN 0 THEN SUM(tblCustTransDT.decAmount) ELSE SUM(tblCustTransDT.decAmountF) END FROM tblCustTrans INNER JOIN tblCustTransDT ON tblCustTransDT.lngCustTrID = tblCustTrans.lngCustTrID WHERE decInvAmount <> 0 AND bitSettled = 0 AND strCustName = @SQstrCustName AND dteDueDate < @SQAsAt GROUP BY tblCustTrans.bitIsForeign"), connection, transaction);
-                    cdmOverDue.Parameters.AddWithValue("@SQstrCustName", document.Customer.Number);
-                    cdmOverDue.Parameters.AddWithValue("@SQAsAt", DateTime.Today);
-                    using (SqlDataReader reader = cdmOverDue.ExecuteReader())
+                    SqlCommand overdueCommand = new SqlCommand(string.Format("SELECT CASE tblCustTrans.bitIsForeign WHEN 0 THEN SUM(tblCustTransDT.decAmount) ELSE SUM(tblCustTransDT.decAmountF) END FROM tblCustTrans INNER JOIN tblCustTransDT ON tblCustTransDT.lngCustTrID = tblCustTrans.lngCustTrID WHERE decInvAmount <> 0 AND bitSettled = 0 AND strCustName = @SQstrCustName AND dteDueDate < @SQAsAt GROUP BY tblCustTrans.bitIsForeign"), connection, transaction);
+                    overdueCommand.Parameters.AddWithValue("@SQstrCustName", document.Customer.Number);
+                    overdueCommand.Parameters.AddWithValue("@SQAsAt", DateTime.Today);
+                    using (SqlDataReader reader = overdueCommand.ExecuteReader())
                     {
                         if (reader.HasRows)
                         {
@@ -264,7 +264,7 @@ namespace NorreLio.Integration
                             DateTime dteExpiryDate = DateTime.Now;
                             decimal decBlockInvLimit;
                             decBlockInvLimit = 0;
-                            int intblockinv = 0;
+                            int blockOverCreditLimit = 0;
                             SqlCommand _SqlComd = new SqlCommand("SELECT decBlockOverCreditLimitINV , intBlockOverCreditLimitINV FROM tblCoOpts", connection, transaction);
                             using (SqlDataReader reader = _SqlComd.ExecuteReader())
                             {
@@ -272,7 +272,7 @@ namespace NorreLio.Integration
                                 {
                                     reader.Read();
                                     decBlockInvLimit = reader.GetDecimal(0);
-                                    intblockinv = reader.GetInt32(1);
+                                    blockOverCreditLimit = reader.GetInt32(1);
                                 }
                                 reader.Close();
                             }
@@ -304,7 +304,7 @@ namespace NorreLio.Integration
                             // selected credit limit, the company option must be set to 2, and the
                             // balance must also exceed the block limit. With any other option
                             // value, over-limit invoices still post.
-                            if (decSelectedBalance > decSelectedMaxCreditLimit && intblockinv == 2 && decSelectedBalance > decBlockInvLimit)
+                            if (decSelectedBalance > decSelectedMaxCreditLimit && blockOverCreditLimit == 2 && decSelectedBalance > decBlockInvLimit)
                             {
                                 throw new InvalidUserOperationException(string.Format("Processing this invoice will exceed this {0}'s credit limit. This transaction is cancelled.", mSystemVariables.PL_NameCustomer));
                             }
@@ -323,7 +323,7 @@ namespace NorreLio.Integration
                             DateTime dteExpiryDate = DateTime.Now;
                             decimal decBlockInvLimit;
                             decBlockInvLimit = 0;
-                            int intblockinv = 0;
+                            int blockOverCreditLimit = 0;
                             SqlCommand _SqlComd = new SqlCommand("SELECT decBlockOverCreditLimitINV , intBlockOverCreditLimitINV FROM tblCoOpts", connection, transaction);
                             using (SqlDataReader reader = _SqlComd.ExecuteReader())
                             {
@@ -331,7 +331,7 @@ namespace NorreLio.Integration
                                 {
                                     reader.Read();
                                     decBlockInvLimit = reader.GetDecimal(0);
-                                    intblockinv = reader.GetInt32(1);
+                                    blockOverCreditLimit = reader.GetInt32(1);
                                 }
                                 reader.Close();
                             }
@@ -354,7 +354,7 @@ namespace NorreLio.Integration
                             // For example, 800 plus 300 is 1100, which is compared against the
                             // limit.
                             decSelectedBalance = decCCBalance + document.Total;
-                            if (decSelectedBalance > decSelectedMaxCreditLimit && intblockinv == 2 && decSelectedBalance > decBlockInvLimit)
+                            if (decSelectedBalance > decSelectedMaxCreditLimit && blockOverCreditLimit == 2 && decSelectedBalance > decBlockInvLimit)
                             {
                                 throw new InvalidUserOperationException(string.Format("Processing this invoice will exceed this {0}'s credit limit. This transaction is cancelled.", mSystemVariables.PL_NameCustomer));
                             }

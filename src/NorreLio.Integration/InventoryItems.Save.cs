@@ -89,11 +89,11 @@ namespace NorreLio.Integration
                             // matches the item type. When no row matches, ExecuteScalar returns
                             // null and Convert.ToString turns it into an empty string, which the
                             // length check below rejects.
-                            SqlCommand userSet = new SqlCommand(
+                            SqlCommand accountSetCommand = new SqlCommand(
                                     "select top 1 strAcctSet from tblAccountSets where blnInactive = 0 and blnService = @blnService",
                                     connection, transaction);
-                            userSet.Parameters.AddWithValue("@blnService", inventoryItem.Type == ItemTypes.SERVICE);
-                            inventoryItem.AccountSet = Convert.ToString(userSet.ExecuteScalar());
+                            accountSetCommand.Parameters.AddWithValue("@blnService", inventoryItem.Type == ItemTypes.SERVICE);
+                            inventoryItem.AccountSet = Convert.ToString(accountSetCommand.ExecuteScalar());
                             if (inventoryItem.AccountSet.Length == 0)
                             {
                                 throw new InvalidUserOperationException("No Account Sets found in the system.");

@@ -422,35 +422,35 @@ namespace NorreLio.Integration
                     }
                 }
 
-                // itemType starts at 0, so a serial type name with no matching row in
+                // serialLotType starts at 0, so a serial type name with no matching row in
                 // tblInvSerialTypes is reported as "serial". An intType of 1 gives "lot". Any
                 // other value leaves ItemSerialOrLOTType unset.
-                int itemType = 0;
+                int serialLotType = 0;
                 // Only items with a serial type name get a lookup. Blank or whitespace-only names
                 // skip it and leave ItemSerialOrLOTType unset.
                 if (!string.IsNullOrWhiteSpace(item.SerialType))
                 {
-                    SqlCommand serialityp = new SqlCommand("select intType from tblInvSerialTypes where strInvSerialType = @strInvSerialType", connection);
-                    serialityp.Parameters.AddWithValue("@strInvSerialType", item.SerialType);
+                    SqlCommand serialTypeCommand = new SqlCommand("select intType from tblInvSerialTypes where strInvSerialType = @strInvSerialType", connection);
+                    serialTypeCommand.Parameters.AddWithValue("@strInvSerialType", item.SerialType);
 
                     if (transaction != null)
-                        serialityp.Transaction = transaction;
+                        serialTypeCommand.Transaction = transaction;
 
-                    using (SqlDataReader reader = serialityp.ExecuteReader())
+                    using (SqlDataReader reader = serialTypeCommand.ExecuteReader())
                     {
                         if (reader.HasRows)
                         {
                             reader.Read();
 
-                            itemType = Convert.ToInt32(reader[0]);
+                            serialLotType = Convert.ToInt32(reader[0]);
 
                             reader.Close(); //just to make sure its closed
                         }
                     }
 
-                    if (itemType == 0)
+                    if (serialLotType == 0)
                         item.ItemSerialOrLOTType = "serial";
-                    else if (itemType == 1)
+                    else if (serialLotType == 1)
                         item.ItemSerialOrLOTType = "lot";
                 }
 

@@ -300,7 +300,7 @@ namespace NorreLio.Integration
         /// </summary>
         internal void Save(long numberUsed, ref SqlConnection connection, ref SqlTransaction transaction, DocumentTypes documentType)
         {
-            bool createDBCn = true;
+            bool close = true;
 
             try
             {
@@ -313,7 +313,7 @@ namespace NorreLio.Integration
                 }
                 else
                 {
-                    createDBCn = false;
+                    close = false;
                 }
 
                 string fieldToUpdate = string.Empty;
@@ -411,7 +411,7 @@ namespace NorreLio.Integration
             {
                 try
                 {
-                    if (createDBCn && connection.State != ConnectionState.Closed)
+                    if (close && connection.State != ConnectionState.Closed)
                     {
                         connection.Close();
                     }

@@ -16,7 +16,7 @@ namespace NorreLio.Integration
         public static Location GetDetails(string name, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             Location location = new Location();
-            bool flag = true;
+            bool close = true;
 
             try
             {
@@ -25,12 +25,12 @@ namespace NorreLio.Integration
                 // open.
                 if (connection.State != ConnectionState.Open)
                 {
-                    flag = true;
+                    close = true;
                     connection.Open();
                 }
                 else
                 {
-                    flag = false;
+                    close = false;
                 }
 
                 SqlCommand command = new SqlCommand("select * from tblInvLoc where strLocName = @strLocName", connection);
@@ -72,7 +72,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (flag)
+                if (close)
                 {
                     if (connection.State != ConnectionState.Closed)
                     {
@@ -87,18 +87,18 @@ namespace NorreLio.Integration
         public static List<Location> GetAllLocations(ref SqlConnection connection, ref SqlTransaction transaction)
         {
             List<Location> locations = new List<Location>();
-            bool flag = true;
+            bool close = true;
 
             try
             {
                 if (connection.State != ConnectionState.Open)
                 {
-                    flag = true;
+                    close = true;
                     connection.Open();
                 }
                 else
                 {
-                    flag = false;
+                    close = false;
                 }
 
                 SqlCommand command = new SqlCommand("select strLocName from tblInvLoc", connection);
@@ -140,7 +140,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (flag)
+                if (close)
                 {
                     if (connection.State != ConnectionState.Closed)
                     {
@@ -159,18 +159,18 @@ namespace NorreLio.Integration
         public static List<Location> GetDefaultLocation(ref SqlConnection connection, ref SqlTransaction transaction)
         {
             List<Location> locations = new List<Location>();
-            bool flag = true;
+            bool close = true;
 
             try
             {
                 if (connection.State != ConnectionState.Open)
                 {
-                    flag = true;
+                    close = true;
                     connection.Open();
                 }
                 else
                 {
-                    flag = false;
+                    close = false;
                 }
 
                 SqlCommand command = new SqlCommand("select strLocName from tblInvLoc where bitDefault = 1", connection);
@@ -206,7 +206,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (flag)
+                if (close)
                 {
                     if (connection.State != ConnectionState.Closed)
                     {

@@ -262,16 +262,16 @@ namespace NorreLio.Integration
       ref System.Data.SqlClient.SqlTransaction transaction)
     {
       string str = string.Empty;
-      bool flag = true;
+      bool close = true;
       try
       {
         if (name.Length == 0)
           return "REGULAR";
-        // flag records who owns the connection. It becomes false when the caller passed an open
+        // close records who owns the connection. It becomes false when the caller passed an open
         // connection, so the finally block leaves that connection open for the caller's further
         // work or transaction.
         if (connection.State == System.Data.ConnectionState.Open)
-          flag = false;
+          close = false;
         else
           connection.Open();
         System.Data.SqlClient.SqlCommand sqlCommand = new System.Data.SqlClient.SqlCommand("select strPricelist from tblPricelists where strPricelist = @strPricelist", connection);
@@ -293,10 +293,10 @@ namespace NorreLio.Integration
       }
       finally
       {
-        // The empty-name early return leaves flag true even though this method never opened the
+        // The empty-name early return leaves close true even though this method never opened the
         // connection. The name length check keeps a connection the caller already had open from
         // being closed.
-        if (name.Length > 0 && flag && connection.State != System.Data.ConnectionState.Closed)
+        if (name.Length > 0 && close && connection.State != System.Data.ConnectionState.Closed)
           connection.Close();
       }
       return str;
@@ -313,13 +313,13 @@ namespace NorreLio.Integration
         public static string CheckIfTaxCodeExists(Module module, string taxCode, ref System.Data.SqlClient.SqlConnection connection, ref System.Data.SqlClient.SqlTransaction transaction)
         {
             string str = string.Empty;
-            var flag = true;
+            var close = true;
             try
             {
                 if (taxCode.Length == 0)
                     return ("01");
                 if (connection.State == System.Data.ConnectionState.Open)
-                    flag = false;
+                    close = false;
                 else
                     connection.Open();
                 var cmd = new System.Data.SqlClient.SqlCommand("select strTaxCode from tblTaxCodes where strTaxCode = @strTaxCode", connection);
@@ -341,7 +341,7 @@ namespace NorreLio.Integration
             {
                 // As in the price list lookup, the empty-code early return must not close a
                 // connection this method never opened.
-                if (taxCode.Length > 0 && flag && connection.State != System.Data.ConnectionState.Closed)
+                if (taxCode.Length > 0 && close && connection.State != System.Data.ConnectionState.Closed)
                     connection.Close();
             }
             return str;
@@ -355,11 +355,11 @@ namespace NorreLio.Integration
         public static string GetDefaultTaxCode(Module module, ref System.Data.SqlClient.SqlConnection connection, ref System.Data.SqlClient.SqlTransaction transaction)
         {
             string str = string.Empty;
-            var flag = true;
+            var close = true;
             try
             {
                 if (connection.State == System.Data.ConnectionState.Open)
-                    flag = false;
+                    close = false;
                 else
                     connection.Open();
                 var select = string.Empty;
@@ -381,7 +381,7 @@ namespace NorreLio.Integration
             }
             finally
             {
-                if (flag && connection.State != System.Data.ConnectionState.Closed)
+                if (close && connection.State != System.Data.ConnectionState.Closed)
                     connection.Close();
             }
             return str;
@@ -536,11 +536,11 @@ namespace NorreLio.Integration
       ref System.Data.SqlClient.SqlTransaction transaction)
     {
       TenderType details = new TenderType(name);
-      bool flag = true;
+      bool close = true;
       try
       {
         if (connection.State == System.Data.ConnectionState.Open)
-          flag = false;
+          close = false;
         else
           connection.Open();
         System.Data.SqlClient.SqlCommand sqlCommand = new System.Data.SqlClient.SqlCommand("select * from tblTenderTypes where strName = @strName", connection);
@@ -583,7 +583,7 @@ namespace NorreLio.Integration
       }
       finally
       {
-        if (flag && connection.State != System.Data.ConnectionState.Closed)
+        if (close && connection.State != System.Data.ConnectionState.Closed)
           connection.Close();
       }
       return details;
@@ -594,11 +594,11 @@ namespace NorreLio.Integration
       ref System.Data.SqlClient.SqlTransaction transaction)
     {
       System.Collections.Generic.List<TenderType> allItems = new System.Collections.Generic.List<TenderType>();
-      bool flag = true;
+      bool close = true;
       try
       {
         if (connection.State == System.Data.ConnectionState.Open)
-          flag = false;
+          close = false;
         else
           connection.Open();
         // The "Split Payment" tender is excluded from the list, and the rest come back in display
@@ -630,7 +630,7 @@ namespace NorreLio.Integration
       }
       finally
       {
-        if (flag && connection.State != System.Data.ConnectionState.Closed)
+        if (close && connection.State != System.Data.ConnectionState.Closed)
           connection.Close();
       }
       return allItems;
@@ -645,12 +645,12 @@ namespace NorreLio.Integration
       ref System.Data.SqlClient.SqlConnection connection,
       ref System.Data.SqlClient.SqlTransaction transaction)
     {
-      bool flag = true;
+      bool close = true;
       TenderType onAccount = new TenderType();
       try
       {
         if (connection.State == System.Data.ConnectionState.Open)
-          flag = false;
+          close = false;
         else
           connection.Open();
         System.Data.SqlClient.SqlCommand sqlCommand = new System.Data.SqlClient.SqlCommand("select top 1 strName from tblTenderTypes where bitAccount = 1", connection);
@@ -667,7 +667,7 @@ namespace NorreLio.Integration
       }
       finally
       {
-        if (flag && connection.State != System.Data.ConnectionState.Closed)
+        if (close && connection.State != System.Data.ConnectionState.Closed)
           connection.Close();
       }
       return onAccount;
@@ -862,11 +862,11 @@ namespace NorreLio.Integration
         public static Term GetDetails(Module module, string name, ref System.Data.SqlClient.SqlConnection connection, ref System.Data.SqlClient.SqlTransaction transaction)
     {
       Term details = new Term(name);
-      bool flag = true;
+      bool close = true;
       try
       {
         if (connection.State == System.Data.ConnectionState.Open)
-          flag = false;
+          close = false;
         else
           connection.Open();
         // The empty-name path leaves Exists false, so the check below asks for the default a
@@ -915,7 +915,7 @@ namespace NorreLio.Integration
       }
       finally
       {
-        if (flag && connection.State != System.Data.ConnectionState.Closed)
+        if (close && connection.State != System.Data.ConnectionState.Closed)
           connection.Close();
       }
       return details;
@@ -924,11 +924,11 @@ namespace NorreLio.Integration
     public static Term GetDefaultTerm(Module module, ref System.Data.SqlClient.SqlConnection connection, ref System.Data.SqlClient.SqlTransaction transaction)
     {
       Term defaultTerm = new Term();
-      bool flag = true;
+      bool close = true;
       try
       {
         if (connection.State == System.Data.ConnectionState.Open)
-          flag = false;
+          close = false;
         else
           connection.Open();
         // Any module other than AR is treated as vendors.
@@ -947,7 +947,7 @@ namespace NorreLio.Integration
       }
       finally
       {
-        if (flag && connection.State != System.Data.ConnectionState.Closed)
+        if (close && connection.State != System.Data.ConnectionState.Closed)
           connection.Close();
       }
       return defaultTerm;

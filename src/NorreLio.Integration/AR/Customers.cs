@@ -1817,16 +1817,16 @@ namespace NorreLio.Integration.AR
                     // quantity remaining, with each line rounded to 2 places. Example: line total
                     // 100.00, quantity 4, remaining 3 gives 75.00. No open lines gives 0 through
                     // ISNULL. A line with quantity 0 would divide by zero.
-                    SqlCommand getCurrOrders = new SqlCommand(
+                    SqlCommand updateOpenOrdersCommand = new SqlCommand(
                         "UPDATE tblCustomers SET decOpenOrders = ISNULL((SELECT SUM(ROUND((DTL.decLineTotExc / DTL.decQty) * DTL.decQtyRemaining, 2)) " +
                         "FROM tblOrderDoc HDR INNER JOIN tblOrderDocDT DTL ON HDR.strOrdDocID = DTL.strOrdDocID WHERE HDR.strCustName = @Cust1 AND (HDR.bitCleared = 0) and (HDR.intDocType = 1)), 0), " +
                         "decOpenOrdersF = ISNULL((SELECT SUM(ROUND((DTL.decLineTotExcF / DTL.decQty) * DTL.decQtyRemaining, 2)) " +
                         "FROM tblOrderDoc HDR INNER JOIN tblOrderDocDT DTL ON HDR.strOrdDocID = DTL.strOrdDocID WHERE HDR.strCustName = @Cust1 AND (HDR.bitCleared = 0) and (HDR.intDocType = 1)), 0) WHERE strCustName = @Cust2", connection, transaction);
                     // The same customer number is bound twice because the statement uses two
                     // parameter names for it.
-                    getCurrOrders.Parameters.AddWithValue("@Cust1", customer.Number);
-                    getCurrOrders.Parameters.AddWithValue("@Cust2", customer.Number);
-                    getCurrOrders.ExecuteNonQuery();
+                    updateOpenOrdersCommand.Parameters.AddWithValue("@Cust1", customer.Number);
+                    updateOpenOrdersCommand.Parameters.AddWithValue("@Cust2", customer.Number);
+                    updateOpenOrdersCommand.ExecuteNonQuery();
 
                     // Overwrites the balance and year-to-date values just saved from the object
                     // with sums from the transaction and invoice tables. The stored figures

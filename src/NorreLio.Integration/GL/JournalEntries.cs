@@ -26,13 +26,13 @@ namespace NorreLio.Integration.GL
             JournalEntry value = new JournalEntry();
             // Tracks whether this call opened the connection. Only then is it closed in finally,
             // so a caller's open connection and transaction stay usable.
-            bool sm = true;
+            bool close = true;
             try {
                 if (connection.State != ConnectionState.Open) {
                     connection.Open();
          }
                 else {
-                    sm=false;
+                    close=false;
          }
         
                 SqlCommand cmd = new SqlCommand("select * from tblJournalEntryDoc where strJEDocID = @strJEDocID", connection);
@@ -156,7 +156,7 @@ namespace NorreLio.Integration.GL
      }
             finally {
                 // The connection is closed only if this method opened it.
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
                 }
             }
@@ -170,13 +170,13 @@ namespace NorreLio.Integration.GL
         public static string GetCustomerExExemptions(string CustName, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             string taxName = string.Empty;
-            bool sm = true;
+            bool close = true;
             try {
                 if (connection.State != ConnectionState.Open) {
                     connection.Open();
                 }
                 else {
-                    sm = false;
+                    close = false;
                 }
 
                 SqlCommand cmd = new SqlCommand("SELECT strTaxName FROM tblCustomerEx WHERE strCustName = @SQCustName", connection);
@@ -198,7 +198,7 @@ namespace NorreLio.Integration.GL
                 throw ex;
          }
             finally {
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
                 }
             }
@@ -213,13 +213,13 @@ namespace NorreLio.Integration.GL
         public static string GetVendorExExemptions(string VendName, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             string taxName = string.Empty;
-            bool sm = true;
+            bool close = true;
             try {
                 if (connection.State != ConnectionState.Open) {
                     connection.Open();
                 }
                 else {
-                    sm = false;
+                    close = false;
                 }
 
                 SqlCommand cmd = new SqlCommand("SELECT strTaxName FROM tblVendorEx WHERE strVendName = @SQVendName", connection);
@@ -241,7 +241,7 @@ namespace NorreLio.Integration.GL
                 throw ex;
          }
             finally {
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
                 }
             }
@@ -257,13 +257,13 @@ namespace NorreLio.Integration.GL
         public static TaxDef GetTaxForGL(int LineAccountClass, string GLNumber, string ContraGLNumber, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             TaxDef ltax = new TaxDef();
-            bool sm = true;
+            bool close = true;
             try {
                 if (connection.State != ConnectionState.Open) {
                     connection.Open();
          }
                 else {
-                    sm = false;
+                    close = false;
          }
 
 
@@ -302,7 +302,7 @@ namespace NorreLio.Integration.GL
                 throw ex;
             }
             finally {
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
                 }
             }
@@ -317,14 +317,14 @@ namespace NorreLio.Integration.GL
         public static List<LineTaxCodes> GetGLTaxCodeListForAP(string taxName, int LineAccountClass, int LineAccountClassContra, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             List<LineTaxCodes> lItems = new List<LineTaxCodes>();
-            bool sm = true;
+            bool close = true;
             try {
                 if (connection.State != ConnectionState.Open) {
-                    sm = true;
+                    close = true;
                     connection.Open();
         }
                 else {
-                    sm = false;
+                    close = false;
                 }
 
                 SqlCommand cmd;
@@ -368,7 +368,7 @@ namespace NorreLio.Integration.GL
                 throw ex;
             }
             finally {
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
                 }
             }
@@ -383,14 +383,14 @@ namespace NorreLio.Integration.GL
         public static List<LineTaxCodes> GetGLTaxCodeListForAR(string taxName, int LineAccountClass, int LineAccountClassContra, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             List<LineTaxCodes> lItems = new List<LineTaxCodes>();
-            bool sm = true;
+            bool close = true;
             try {
                 if (connection.State != ConnectionState.Open) {
-                    sm = true;
+                    close = true;
                     connection.Open();
                 }
                 else {
-                    sm = false;
+                    close = false;
                 }
          
                 SqlCommand cmd;
@@ -430,7 +430,7 @@ namespace NorreLio.Integration.GL
                 throw ex;
             }
             finally {
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
                 }
             }
@@ -446,14 +446,14 @@ namespace NorreLio.Integration.GL
         public static long GetNextJENumber(ref SqlConnection connection, ref SqlTransaction transaction)
         {
             long jeNumber = 0;
-            bool sm = true;
+            bool close = true;
             try {
                 if (connection.State != ConnectionState.Open) {
-                    sm = true;
+                    close = true;
                     connection.Open();
          }
                 else {
-                    sm=false;
+                    close=false;
          }
         
                 SqlCommand cmd = new SqlCommand("SELECT ISNULL(MAX(lngJENumber), 0) + 1 FROM tblLastIDs", connection);
@@ -474,7 +474,7 @@ namespace NorreLio.Integration.GL
                 throw ex;
             }
             finally {
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
     }
             }
@@ -490,15 +490,15 @@ namespace NorreLio.Integration.GL
         public static bool GLAccountAccess(string glNumber, string userName, ref SqlConnection connection, ref SqlTransaction transaction)
         {
             int recordCount = 0;
-            bool sm = true;
+            bool close = true;
 
             try {
                 if (connection.State != ConnectionState.Open) {
-                    sm = true;
+                    close = true;
                     connection.Open();
                 }
                 else {
-                    sm = false;
+                    close = false;
                 }
 
                 SqlCommand cmd = new SqlCommand("SELECT COUNT(intGLNumber) FROM tblAccountsSec", connection);
@@ -554,7 +554,7 @@ namespace NorreLio.Integration.GL
                 throw ex;
             }
             finally {
-                if (sm && connection.State != ConnectionState.Closed) {
+                if (close && connection.State != ConnectionState.Closed) {
                     connection.Close();
                 }
             }
