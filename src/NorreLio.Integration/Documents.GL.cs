@@ -443,7 +443,7 @@ namespace NorreLio.Integration
                 glEntry.Source = journal.DocumentNumber;
                 glEntry.DBVersion = Common.DatabaseVersion;
 
-                bool detail = journal.UpdateMedhod == JournalUpdateMethod.DETAIL;
+                bool detail = journal.UpdateMethod == JournalUpdateMethod.DETAIL;
                 // Payments credit the bank (false = debit the line), receipts debit it.
                 foreach (bool isPayment in new bool[] { true, false })
                 {

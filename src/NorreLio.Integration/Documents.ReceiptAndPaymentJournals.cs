@@ -46,7 +46,7 @@ namespace NorreLio.Integration
                         journal.UserName = Common.Username;
                         // The update method starts from the company default and is replaced only
                         // when the XML has an updateMethod element.
-                        journal.UpdateMedhod = Common.CompanyOptions.DefaultUpdateBankInDetail ? JournalUpdateMethod.DETAIL : JournalUpdateMethod.SUMMARY;
+                        journal.UpdateMethod = Common.CompanyOptions.DefaultUpdateBankInDetail ? JournalUpdateMethod.DETAIL : JournalUpdateMethod.SUMMARY;
 
                         // These indexes stay at -1 when a section is missing. Indexing ChildNodes
                         // with -1 then throws, so both the paymentLines and receiptLines sections
@@ -144,15 +144,15 @@ namespace NorreLio.Integration
                                     // Enum.Parse throw, and the journal is rejected.
                                     if (childNode.InnerText.ToUpper().Trim().CompareTo("Update Bank in Detail".ToUpper()) == 0)
                                     {
-                                        journal.UpdateMedhod = (JournalUpdateMethod)Enum.Parse(typeof(JournalUpdateMethod), "DETAIL");
+                                        journal.UpdateMethod = (JournalUpdateMethod)Enum.Parse(typeof(JournalUpdateMethod), "DETAIL");
                                     }
                                     else if (childNode.InnerText.ToUpper().Trim().CompareTo("Update Bank in Summary".ToUpper()) == 0)
                                     {
-                                        journal.UpdateMedhod = (JournalUpdateMethod)Enum.Parse(typeof(JournalUpdateMethod), "SUMMARY");
+                                        journal.UpdateMethod = (JournalUpdateMethod)Enum.Parse(typeof(JournalUpdateMethod), "SUMMARY");
                                     }
                                     else
                                     {
-                                        journal.UpdateMedhod = (JournalUpdateMethod)Enum.Parse(typeof(JournalUpdateMethod), childNode.InnerText.ToUpper());
+                                        journal.UpdateMethod = (JournalUpdateMethod)Enum.Parse(typeof(JournalUpdateMethod), childNode.InnerText.ToUpper());
                                     }
                                     break;
                                 case "paymentlines":

@@ -439,11 +439,11 @@ namespace NorreLio.Integration
                                     {
                                         //Set Default Value as True
 
-                                        objDoc.IsBypassaalespersonvalidation = true;
+                                        objDoc.IsBypassSalesPersonValidation = true;
                                     }
                                     else
                                     {
-                                        objDoc.IsBypassaalespersonvalidation = Convert.ToBoolean(node.InnerText);
+                                        objDoc.IsBypassSalesPersonValidation = Convert.ToBoolean(node.InnerText);
                                     }
                                     break;
                                 case "salesname":
@@ -454,7 +454,7 @@ namespace NorreLio.Integration
                                     // The bypass flag read so far is passed to the lookup, so
                                     // bypasssalespersonvalidation must come before salesname to
                                     // take effect.
-                                    objDoc.SalesPerson = Integration.AR.SalesPersons.GetDetails(node.InnerText, ref connection, ref transaction, objDoc.IsBypassaalespersonvalidation);
+                                    objDoc.SalesPerson = Integration.AR.SalesPersons.GetDetails(node.InnerText, ref connection, ref transaction, objDoc.IsBypassSalesPersonValidation);
                                     break;
                                 case "currencycode":
                                     if (node.InnerText.Length > 3)

@@ -3907,10 +3907,10 @@ namespace NorreLio.Integration
 		/// <summary>
 		/// Build inventory locations xml.
 		/// </summary>
-		/// <param name="inventoryCategories">List of inventory locations.</param>
+		/// <param name="inventoryLocations">List of inventory locations.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
 		/// <returns>True if values are returned in xml; otherwise false.</returns>
-		private bool BuildInventoryLocationXML(List<Location> inventoryCategories, out string xmlString)
+		private bool BuildInventoryLocationXML(List<Location> inventoryLocations, out string xmlString)
 		{
 			bool result = false;
 			string resultXml = string.Empty;
@@ -3928,7 +3928,7 @@ namespace NorreLio.Integration
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
 
-				foreach (Location location in inventoryCategories)
+				foreach (Location location in inventoryLocations)
 				{
 					textWriter.WriteStartElement("inventoryLocation");
 					textWriter.WriteStartElement("name");

@@ -247,14 +247,12 @@ namespace NorreLio.Integration
 
                 // Cleaning runs before MapSalesPersons parses the string.
                 xmlString = Common.ReplaceUnwantedCharacters(xmlString);
-                List<SalesPerson> invItems = null;
-                // The invalid list is named invItems here, but it holds sales persons that were
-                // rejected while mapping.
-                List<SalesPerson> salesPersonList = MapSalesPersons(xmlString, out invItems);
+                List<SalesPerson> invalidSalesPersons = null;
+                List<SalesPerson> salesPersonList = MapSalesPersons(xmlString, out invalidSalesPersons);
 
                 // Sales persons are reported by salesName rather than by number. The success
                 // attribute holds a token until the saves finish.
-                resultStr = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><salesPersons success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), invItems.Count + salesPersonList.Count);
+                resultStr = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><salesPersons success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), invalidSalesPersons.Count + salesPersonList.Count);
                 bool success = false;
                 string errMessage = string.Empty;
                 int successCount = 0;
@@ -268,7 +266,7 @@ namespace NorreLio.Integration
 
                 // Rejected sales persons are listed after the saved ones with status "Invalid
                 // XML".
-                foreach (SalesPerson salesPerson in invItems)
+                foreach (SalesPerson salesPerson in invalidSalesPersons)
                 {
                     resultStr += string.Format("<salesPerson><salesName>{0}</salesName><status>{1}</status><errorMessage>{2}</errorMessage></salesPerson>", salesPerson.SalesName, "Invalid XML", salesPerson.ErrorMessage);
                 }
@@ -325,13 +323,13 @@ namespace NorreLio.Integration
 
                 // Cleaning runs before MapInventoryItems parses the string.
                 xmlString = Common.ReplaceUnwantedCharacters(xmlString);
-                List<InventoryItem> invItems = null;
-                // invItems holds the rejected items and invItemList holds the valid ones.
-                List<InventoryItem> invItemList = MapInventoryItems(xmlString, out invItems);
+                List<InventoryItem> invalidItems = null;
+                // invalidItems holds the rejected items and invItemList holds the valid ones.
+                List<InventoryItem> invItemList = MapInventoryItems(xmlString, out invalidItems);
 
                 // Items are reported under a partNumber element. The success attribute holds a
                 // token until the saves finish.
-                resultStr = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><inventoryItems success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), invItems.Count + invItemList.Count);
+                resultStr = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><inventoryItems success={0}successCount{0} total={0}{1}{0}>", Convert.ToChar(34), invalidItems.Count + invItemList.Count);
                 bool success = false;
                 string errMessage = string.Empty;
                 int successCount = 0;
@@ -344,7 +342,7 @@ namespace NorreLio.Integration
                 }
 
                 // Rejected items are listed after the saved ones with status "Invalid XML".
-                foreach (InventoryItem invItem in invItems)
+                foreach (InventoryItem invItem in invalidItems)
                 {
                     resultStr += string.Format("<inventoryItem><partNumber>{0}</partNumber><status>{1}</status><errorMessage>{2}</errorMessage></inventoryItem>", invItem.Number, "Invalid XML", invItem.ErrorMessage);
                 }
@@ -380,11 +378,11 @@ namespace NorreLio.Integration
                 Doc.LoadXml(xmlString);
                 // GetElementsByTagName matches "vendor" exactly, including case, and at any depth.
                 // The child elements, by contrast, are matched in lower case.
-                XmlNodeList contentA = Doc.GetElementsByTagName("vendor");
+                XmlNodeList vendorNodes = Doc.GetElementsByTagName("vendor");
                 Vendor vend = null;
                 try
                 {
-                    foreach (XmlNode nodeA in contentA)
+                    foreach (XmlNode nodeA in vendorNodes)
                     {
                         // A fresh Vendor is created for each vendor element, but the number case
                         // replaces it with the object returned by Vendors.GetDetails. Any field
@@ -1060,11 +1058,11 @@ namespace NorreLio.Integration
                 XmlDocument Doc = new XmlDocument();
                 Doc.LoadXml(xmlString);
                 // "customer" is matched exactly, including case, at any depth.
-                XmlNodeList contentA = Doc.GetElementsByTagName("customer");
+                XmlNodeList customerNodes = Doc.GetElementsByTagName("customer");
                 Customer cust = null;
                 try
                 {
-                    foreach (XmlNode nodeA in contentA)
+                    foreach (XmlNode nodeA in customerNodes)
                     {
                         cust = new Customer();
                         // Index of the shippinglocations child element, if there is one. -1 means
@@ -1946,11 +1944,11 @@ namespace NorreLio.Integration
                 Doc.LoadXml(xmlString);
                 // "salesPerson" is matched exactly, including the capital P. Its children are
                 // matched in lower case.
-                XmlNodeList contentA = Doc.GetElementsByTagName("salesPerson");
+                XmlNodeList salesPersonNodes = Doc.GetElementsByTagName("salesPerson");
                 SalesPerson salesPerson = null;
                 try
                 {
-                    foreach (XmlNode nodeA in contentA)
+                    foreach (XmlNode nodeA in salesPersonNodes)
                     {
                         // Replaced by the lookup in the salesname case, so fields from elements
                         // before <salesName> are not carried over.
@@ -2196,11 +2194,11 @@ namespace NorreLio.Integration
                 XmlDocument Doc = new XmlDocument();
                 Doc.LoadXml(xmlString);
                 // "inventoryItem" is matched exactly, including case.
-                XmlNodeList contentA = Doc.GetElementsByTagName("inventoryItem");
+                XmlNodeList itemNodes = Doc.GetElementsByTagName("inventoryItem");
                 InventoryItem invItem = null;
                 try
                 {
-                    foreach (XmlNode nodeA in contentA)
+                    foreach (XmlNode nodeA in itemNodes)
                     {
                         // Replaced by the lookup in the partnumber case, so fields from elements
                         // before <partNumber> are not carried over.

@@ -85,7 +85,7 @@ namespace NorreLio.Integration.AR
         /// <summary>
         /// Starts as true, so salesperson validation is bypassed unless a caller turns it off.
         /// </summary>
-        private bool isBypassaalespersonvalidation = true;      // 2012.06.23 Upgrade 2012.1
+        private bool isBypassSalesPersonValidation = true;      // 2012.06.23 Upgrade 2012.1
         private int sentDoc = 0;        // 2012.07.16 Upgrade 2012.1
         private decimal totalCost = 0;      // 2012.09.28 Upgrade 2012.1
         private decimal totalMarkup = 0;        // 2012.09.28 Upgrade 2012.1
@@ -138,7 +138,7 @@ namespace NorreLio.Integration.AR
         public bool IsCleared { get { return isCleared; } set { isCleared = value; } }
         public int? AccountNumber { get { return accountNumber; } set { accountNumber = value; } }
         public SalesPerson SalesPerson { get { return salesPerson; } set { salesPerson = value; } }
-        public bool IsBypassaalespersonvalidation { get { return isBypassaalespersonvalidation; } set { isBypassaalespersonvalidation = value; } }
+        public bool IsBypassSalesPersonValidation { get { return isBypassSalesPersonValidation; } set { isBypassSalesPersonValidation = value; } }
         public bool DoCreditCheck { get { return doCreditCheck; } set { doCreditCheck = value; } }
         public bool DoOverdueCheck { get { return doOverdueCheck; } set { doOverdueCheck = value; } }
         public string AdditionalInfo { get { return additionalInfo; } set { additionalInfo = value; } }

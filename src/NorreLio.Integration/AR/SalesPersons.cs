@@ -16,7 +16,7 @@ namespace NorreLio.Integration.AR
         /// holding only the name, with Exists set to false. The exception is when validation is not
         /// bypassed, in which case it throws.
         /// </summary>
-        public static SalesPerson GetDetails(string salesName, ref SqlConnection connection, ref SqlTransaction transaction, bool isBypassaalespersonvalidation = true)
+        public static SalesPerson GetDetails(string salesName, ref SqlConnection connection, ref SqlTransaction transaction, bool isBypassSalesPersonValidation = true)
         {
             SalesPerson salesPerson = new SalesPerson(salesName);
             // This method closes the connection only if it opened the connection itself. A
@@ -50,7 +50,7 @@ namespace NorreLio.Integration.AR
                     // object reflect what the lookup found.
                     salesPerson.Exists = reader.HasRows;
 
-                    if (!isBypassaalespersonvalidation)
+                    if (!isBypassSalesPersonValidation)
                     {
                         if (!salesPerson.Exists)
                         {

@@ -132,7 +132,7 @@ namespace NorreLio.Integration.GL
             set { totalCreditsF = value; }
         }
 
-        public JournalUpdateMethod UpdateMedhod
+        public JournalUpdateMethod UpdateMethod
         {
             get { return updateMethod; }
             set { updateMethod = value; }
