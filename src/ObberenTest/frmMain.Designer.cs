@@ -44,7 +44,7 @@ namespace ObberenTest
             this.lblDocumentTypes = new System.Windows.Forms.Label();
             this.cboDocumentTypes = new System.Windows.Forms.ComboBox();
             this.lblURL = new System.Windows.Forms.Label();
-            this.txtProtocal = new System.Windows.Forms.TextBox();
+            this.txtProtocol = new System.Windows.Forms.TextBox();
             this.txtURLDetail = new System.Windows.Forms.TextBox();
             this.txtService = new System.Windows.Forms.TextBox();
             this.chkAll = new System.Windows.Forms.CheckBox();
@@ -219,14 +219,14 @@ namespace ObberenTest
             this.lblURL.TabIndex = 12;
             this.lblURL.Text = "URL:";
             // 
-            // txtProtocal
+            // txtProtocol
             // 
-            this.txtProtocal.Location = new System.Drawing.Point(9, 53);
-            this.txtProtocal.Name = "txtProtocal";
-            this.txtProtocal.Size = new System.Drawing.Size(40, 22);
-            this.txtProtocal.TabIndex = 13;
-            this.txtProtocal.Text = "http://";
-            this.txtProtocal.Visible = false;
+            this.txtProtocol.Location = new System.Drawing.Point(9, 53);
+            this.txtProtocol.Name = "txtProtocol";
+            this.txtProtocol.Size = new System.Drawing.Size(40, 22);
+            this.txtProtocol.TabIndex = 13;
+            this.txtProtocol.Text = "http://";
+            this.txtProtocol.Visible = false;
             // 
             // txtURLDetail
             // 
@@ -401,7 +401,7 @@ namespace ObberenTest
             this.Controls.Add(this.chkAll);
             this.Controls.Add(this.txtService);
             this.Controls.Add(this.txtURLDetail);
-            this.Controls.Add(this.txtProtocal);
+            this.Controls.Add(this.txtProtocol);
             this.Controls.Add(this.lblURL);
             this.Controls.Add(this.cboDocumentTypes);
             this.Controls.Add(this.lblDocumentTypes);
@@ -446,7 +446,7 @@ namespace ObberenTest
         private System.Windows.Forms.Label lblDocumentTypes;
         private System.Windows.Forms.ComboBox cboDocumentTypes;
         private System.Windows.Forms.Label lblURL;
-        private System.Windows.Forms.TextBox txtProtocal;
+        private System.Windows.Forms.TextBox txtProtocol;
         private System.Windows.Forms.TextBox txtURLDetail;
         private System.Windows.Forms.TextBox txtService;
         private System.Windows.Forms.CheckBox chkAll;

@@ -95,9 +95,9 @@ namespace ObberenTest
                 // folder's last name is matched exactly against the type list. For example,
                 // "...\Sales Orders\a.xml" selects "Sales Orders". With no match, FindStringExact
                 // returns -1 and the selection is cleared.
-                DirectoryInfo fdi = new DirectoryInfo(openFileDialog.FileName.Replace(openFileDialog.SafeFileName, ""));
+                DirectoryInfo folder = new DirectoryInfo(openFileDialog.FileName.Replace(openFileDialog.SafeFileName, ""));
                 txtFileName.Text = openFileDialog.FileName;
-                cboDocumentTypes.SelectedIndex = cboDocumentTypes.FindStringExact(fdi.Name);
+                cboDocumentTypes.SelectedIndex = cboDocumentTypes.FindStringExact(folder.Name);
             }
 
             // This runs even when the dialog is cancelled, so the buttons reflect the current
