@@ -45,7 +45,7 @@ Public Class clGLEntry
     Public DBVersion As Integer
     Public LinkedAccounts As clLinkedAccounts
 
-    Private intPalEdition As Integer
+    Private intDatabaseEdition As Integer
     Private blnIsUpdate2 As Boolean = False
     Private cn As SqlConnection
 #End Region
@@ -355,7 +355,7 @@ Public Class clGLEntry
 
     Public Sub New(ByRef ACTIVETRNS As SqlTransaction, ByVal TransactionDate As Date, ByVal CurrencyCode As String, ByVal ExchangeRate As Decimal, ByVal JETypeForConsolidation As Boolean, ByVal connection As SqlConnection, Optional ByVal intEdition As Integer = 3, Optional ByVal isUpdate2 As Boolean = False)
 
-        intPalEdition = intEdition
+        intDatabaseEdition = intEdition
         blnIsUpdate2 = isUpdate2
         cn = connection
 

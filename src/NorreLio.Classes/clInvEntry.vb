@@ -192,16 +192,16 @@ Public Class clInvEntry
 
         'Calculate the amount variance for single stock transactions.
         If HasPriceChanged = True Then
-            Dim decPothersec As Decimal
-            decPothersec = Quantity * PurchTransBuyUnitCost - Entry.SpecifiedValue
-            Entry.AmountVariance = Math.Abs(decPothersec)
-            Entry.AmountVarianceIsCredit = IIf(decPothersec > 0, False, True)
+            Dim decCostVariance As Decimal
+            decCostVariance = Quantity * PurchTransBuyUnitCost - Entry.SpecifiedValue
+            Entry.AmountVariance = Math.Abs(decCostVariance)
+            Entry.AmountVarianceIsCredit = IIf(decCostVariance > 0, False, True)
         ElseIf AdditionalCost > 0 Then
-            Dim decPothersec As Decimal
-            decPothersec = AdditionalCost - Entry.SpecifiedValue
-            If decPothersec <> 0 Then
-                Entry.AmountVariance = Math.Abs(decPothersec)
-                Entry.AmountVarianceIsCredit = IIf(decPothersec > 0, False, True)
+            Dim decCostVariance As Decimal
+            decCostVariance = AdditionalCost - Entry.SpecifiedValue
+            If decCostVariance <> 0 Then
+                Entry.AmountVariance = Math.Abs(decCostVariance)
+                Entry.AmountVarianceIsCredit = IIf(decCostVariance > 0, False, True)
             End If
         End If
 
@@ -1068,17 +1068,17 @@ Public Class clInvEntry
 
                         decSale = Math.Round(decSale, 2)
 
-                        Dim decPOtherPer As Decimal
+                        Dim decNewOnHandQty As Decimal
 
                         ' On-hand quantity after this line.
-                        decPOtherPer = AddingEntries.Entry(iIndex1).OnHandQty + AddingEntries.Entry(iIndex1).Qty
+                        decNewOnHandQty = AddingEntries.Entry(iIndex1).OnHandQty + AddingEntries.Entry(iIndex1).Qty
 
                         If blnNegInvMovingAvg = False Then
                             ' Without moving average, a line that still leaves stock at or below
                             ' zero posts no asset amount. Other entry types, and lines flagged as
                             ' reversing a delivery advice, post the whole value to expense and
                             ' COGS. Sales and delivery advice returns post nothing here.
-                            If decPOtherPer <= 0 Then
+                            If decNewOnHandQty <= 0 Then
                                 'A Purchase always goes to expense if not auto-build.
                                 If (EntryType <> InvEntryType.Sales And EntryType <> InvEntryType.SalesDeliveryAdvice) Or AddingEntries.Entry(iIndex1).ReversingDeliveryAdvice = True Then
                                     AddingEntries.Entry(iIndex1).AmountExp = decSale
@@ -1142,7 +1142,7 @@ Public Class clInvEntry
                             End If
                         Else 'blnNegInvMovingAvg = True
 
-                            If decPOtherPer <= 0 Then
+                            If decNewOnHandQty <= 0 Then
 
                                 ' If adding still leaves stock at or below zero, the line is
                                 ' valued at the existing negative average so the average per unit
@@ -1617,15 +1617,15 @@ Public Class clInvEntry
                         End If
 
                         decSale = Math.Round(decSale, 2)
-                        Dim decMOtherPer As Decimal
+                        Dim decRemainingOnHandQty As Decimal
 
                         ' On-hand quantity after this removal.
-                        decMOtherPer = RemovingEntries.Entry(iIndex1).OnHandQty - RemovingEntries.Entry(iIndex1).Qty
+                        decRemainingOnHandQty = RemovingEntries.Entry(iIndex1).OnHandQty - RemovingEntries.Entry(iIndex1).Qty
 
                         ' Stock stays above zero. Without a specified value, the asset is credited
                         ' at average cost times quantity. With one, the credit is capped at the
                         ' current on-hand value and any excess goes to a variance credit.
-                        If decMOtherPer > 0 Then
+                        If decRemainingOnHandQty > 0 Then
                             ' Sales lines never reach the specified-value branches below, because
                             ' Add rejects SpecifyValue for Sales. Delivery advice lines can reach
                             ' them.
@@ -1682,7 +1682,7 @@ Public Class clInvEntry
                                 RemovingEntries.Entry(iIndex1).AmountAsset = RemovingEntries.Entry(iIndex1).OnHandValue
                                 RemovingEntries.Entry(iIndex1).AmountAssetIsCredit = True
                             End If
-                        ElseIf decMOtherPer = 0 Then
+                        ElseIf decRemainingOnHandQty = 0 Then
                             If RemovingEntries.Entry(iIndex1).SpecifyValue = False Then
                                 If EntryType <> InvEntryType.Sales Then
                                     If mSystemVariables.PL_NonIntegratedStock = True Then
@@ -1752,7 +1752,7 @@ Public Class clInvEntry
                                 RemovingEntries.Entry(iIndex1).AmountAsset = RemovingEntries.Entry(iIndex1).OnHandValue
                                 RemovingEntries.Entry(iIndex1).AmountAssetIsCredit = True
                             End If
-                        Else 'decMOtherPer < 0
+                        Else 'decRemainingOnHandQty < 0
 
                             'Warn if negative inventory is not allowed.
                             If blnAllowNegInv = False Then

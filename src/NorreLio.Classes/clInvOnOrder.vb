@@ -50,7 +50,7 @@ Public Class clInvOnOrder
             If UseDataSet = True Then
 
                 'add those keys specifies in the dataset to the where clause
-                Dim intV1 As Integer = 0
+                Dim intPartIndex As Integer = 0
                 ' Only the first table of the dataset is read. Column 0 must be the part number,
                 ' and column 1 the location used when zeroing parts below.
                 Dim dtr As Data.DataTableReader = myDataSet.CreateDataReader()
@@ -65,14 +65,14 @@ Public Class clInvOnOrder
                         ' by every query. For two parts it reads "(tblOrderDocPDT.strPartNumber =
                         ' @SQstrPartNumber0 OR tblOrderDocPDT.strPartNumber = @SQstrPartNumber1)
                         ' ".
-                        DocFilter &= "tblOrderDocPDT.strPartNumber = @SQstrPartNumber" & intV1 & " OR "
+                        DocFilter &= "tblOrderDocPDT.strPartNumber = @SQstrPartNumber" & intPartIndex & " OR "
 
-                        cmd1.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
-                        cmd5.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
-                        cmd1a.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
-                        cmd6.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
+                        cmd1.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
+                        cmd5.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
+                        cmd1a.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
+                        cmd6.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
 
-                        intV1 += 1
+                        intPartIndex += 1
                     Loop
                     ' Drops the trailing " OR " (4 characters) left by the last pass of the loop.
                     DocFilter = Mid(DocFilter, 1, Len(DocFilter) - 4)
@@ -321,7 +321,7 @@ Public Class clInvOnOrder
             If UseDataSet = True Then
 
                 'add those keys specifies in the dataset to the where clause
-                Dim intV1 As Integer = 0
+                Dim intPartIndex As Integer = 0
                 Dim dtr As Data.DataTableReader = myDataSet.CreateDataReader()
 
                 DocFilter = "("
@@ -329,17 +329,17 @@ Public Class clInvOnOrder
                 If dtr.HasRows Then
                     Do While dtr.Read = True
 
-                        DocFilter &= "tblOrderDocPDT.strPartNumber = @SQstrPartNumber" & intV1 & " OR "
+                        DocFilter &= "tblOrderDocPDT.strPartNumber = @SQstrPartNumber" & intPartIndex & " OR "
                         ' Same parameter names as DocFilter, so one parameter set serves both the
                         ' purchase order and transfer halves of each query.
-                        DocFilterIBT &= "tblInvTrfOrdDocDT.strPartNumber = @SQstrPartNumber" & intV1 & " OR "
+                        DocFilterIBT &= "tblInvTrfOrdDocDT.strPartNumber = @SQstrPartNumber" & intPartIndex & " OR "
 
-                        cmd1.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
-                        cmd5.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
-                        cmd1a.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
-                        cmd6.Parameters.AddWithValue("@SQstrPartNumber" & intV1, CStr(dtr.Item(0)))
+                        cmd1.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
+                        cmd5.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
+                        cmd1a.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
+                        cmd6.Parameters.AddWithValue("@SQstrPartNumber" & intPartIndex, CStr(dtr.Item(0)))
 
-                        intV1 += 1
+                        intPartIndex += 1
                     Loop
                     DocFilter = Mid(DocFilter, 1, Len(DocFilter) - 4)
                     DocFilterIBT = Mid(DocFilterIBT, 1, Len(DocFilterIBT) - 4)
