@@ -125,14 +125,14 @@ namespace NorreLio.Integration
                         {
                             message = string.Format("The database edition {0} is not supported by the API.", edition);
                         }
-                        else if (release != 0 && release != 1)
+                        else if (release != (int)Release.Update_1 && release != (int)Release.Update_2)
                         {
                             message = string.Format("The database release {0} is not supported by the API.", release);
                         }
                         else
                         {
                             Edition = (DatabaseEdition)edition;
-                            Release = release == 1 ? Release.Update_2 : Release.Update_1;
+                            Release = (Release)release;
                         }
                     }
                 }

@@ -311,7 +311,7 @@ namespace NorreLio.Integration
                                 // equal to the rate worked out from the line. If the query finds
                                 // no row, ExecuteScalar returns null and the next lookup runs.
                                 SqlCommand TaxCodeCommand = new SqlCommand(@"select strTaxCode from tblTaxCodes where intAllowedJournals in (0, @intAllowedJournals) and strTaxCode in (select strTaxCode from tblTaxCodeExt where decRate = @decRate) and strTaxCode = @strTaxCode", connection);
-                                TaxCodeCommand.Parameters.AddWithValue("@intAllowedJournals", 2);
+                                TaxCodeCommand.Parameters.AddWithValue("@intAllowedJournals", Convert.ToInt32(mEntEnums.PL_AllowedTaxcode.Purchases));
                                 TaxCodeCommand.Parameters.AddWithValue("@strTaxCode", paymentLineTaxCode);
                                 TaxCodeCommand.Parameters.AddWithValue("@decRate", TaxRate);
                                 // Each query opens the connection if it is closed and closes it
@@ -333,7 +333,7 @@ namespace NorreLio.Integration
                                 // allowed here whose rate is not tax-inclusive (bitIncluded false)
                                 // and matches the line rate.
                                 SqlCommand TaxCodeCommand = new SqlCommand(@"select strTaxCode from tblTaxCodes where intAllowedJournals in (0, @intAllowedJournals) and strTaxCode in (select strTaxCode from tblTaxCodeExt where bitIncluded = @bitIncluded and decRate = @decRate)", connection);
-                                TaxCodeCommand.Parameters.AddWithValue("@intAllowedJournals", 2);
+                                TaxCodeCommand.Parameters.AddWithValue("@intAllowedJournals", Convert.ToInt32(mEntEnums.PL_AllowedTaxcode.Purchases));
                                 TaxCodeCommand.Parameters.AddWithValue("@bitIncluded", false);
                                 TaxCodeCommand.Parameters.AddWithValue("@decRate", TaxRate);
                                 if (connection.State == ConnectionState.Closed)
@@ -361,7 +361,7 @@ namespace NorreLio.Integration
                                 // The last lookup tries tax-inclusive codes at the same rate, but
                                 // only the one marked as the default for cash book payments.
                                 SqlCommand TaxCodeCommand1 = new SqlCommand(@"select strTaxCode from tblTaxCodes where intAllowedJournals in (0, @intAllowedJournals) and strTaxCode in (select strTaxCode from tblTaxCodeExt where bitIncluded = @bitIncluded and decRate = @decRate)  and bitDefCBPayments=1", connection);
-                                TaxCodeCommand1.Parameters.AddWithValue("@intAllowedJournals", 2);
+                                TaxCodeCommand1.Parameters.AddWithValue("@intAllowedJournals", Convert.ToInt32(mEntEnums.PL_AllowedTaxcode.Purchases));
                                 TaxCodeCommand1.Parameters.AddWithValue("@bitIncluded", true);
                                 TaxCodeCommand1.Parameters.AddWithValue("@decRate", TaxRate);
                                 if (connection.State == ConnectionState.Closed)

@@ -85,7 +85,7 @@ namespace NorreLio.Integration
                                             documentNumber = string.Format("QU-{0}", node.InnerText);
                                         }
                                     }
-                                    else if ((int)documentType == 0)
+                                    else if (documentType == DocumentTypes.SFHQ)
                                     {
                                         if (!documentNumber.ToUpper().StartsWith("QS"))
                                         {
@@ -131,7 +131,7 @@ namespace NorreLio.Integration
                                 case "custnumber":
                                     // Customer number may be empty only for document type 0. Every
                                     // other type rejects the document here.
-                                    if ((int)documentType != 0 && node.InnerText.Length == 0)
+                                    if (documentType != DocumentTypes.SFHQ && node.InnerText.Length == 0)
                                     {
                                         throw new InvalidUserOperationException("Customer Number is required.");
                                     }
@@ -1694,7 +1694,7 @@ namespace NorreLio.Integration
                                     binLocation.Location = objLine.Location;
                                     binLocation.LineNumber = objLine.LineNumber;
                                     long binID = GetBinId(objLine.Location, string.Empty, objLine.Part.Number, ref connection, ref transaction);
-                                    if ((int)documentType != 0 && !isJournalItem)
+                                    if (documentType != DocumentTypes.SFHQ && !isJournalItem)
                                     {
                                         if (binID == 0)
                                         {

@@ -448,9 +448,9 @@ namespace NorreLio.Integration
                         }
                     }
 
-                    if (serialLotType == 0)
+                    if (serialLotType == (int)NorreLio.Classes.mEntEnums.PL_SerialLotType.SERIAL)
                         item.ItemSerialOrLOTType = "serial";
-                    else if (serialLotType == 1)
+                    else if (serialLotType == (int)NorreLio.Classes.mEntEnums.PL_SerialLotType.LOT)
                         item.ItemSerialOrLOTType = "lot";
                 }
 
