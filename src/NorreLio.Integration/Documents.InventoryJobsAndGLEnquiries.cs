@@ -301,7 +301,6 @@ namespace NorreLio.Integration
                         decimal decNetOpenBal = decOpenBal + decBF;
 
                         DataTable dtGL = new DataTable();
-                        dtGL = new DataTable();
                         DataColumn dc1 = new DataColumn("Group", System.Type.GetType("System.Int32"));
                         DataColumn dc2 = new DataColumn("AcctType", System.Type.GetType("System.String"));
                         DataColumn dc3 = new DataColumn("Account", System.Type.GetType("System.String"));
@@ -551,11 +550,9 @@ namespace NorreLio.Integration
                         }
                     }
                     string SQAcct = oGLA.AccountNew;
-                    string txt = string.Empty;
-                    txt = "select * from tblaccounts where bitbank = 1 and bitRecon = 1 and intGLNumber = @intGLNumber";
 
                     SqlCommand myCommand1 = new SqlCommand();
-                    myCommand1.CommandText = txt;
+                    myCommand1.CommandText = "select * from tblaccounts where bitbank = 1 and bitRecon = 1 and intGLNumber = @intGLNumber";
                     myCommand1.Connection = this.connection;
                     if (this.connection.State == ConnectionState.Closed)
                     {
@@ -566,7 +563,6 @@ namespace NorreLio.Integration
                     SqlDataReader dataReader = myCommand1.ExecuteReader();
 
                     DataTable dtga = new DataTable();
-                    dtga = new DataTable();
                     DataColumn dc1 = new DataColumn("AccountNo", System.Type.GetType("System.String"));
                     DataColumn dc2 = new DataColumn("AccountName", System.Type.GetType("System.String"));
                     DataColumn dc3 = new DataColumn("OpenBalance", System.Type.GetType("System.String"));

@@ -225,10 +225,8 @@ namespace NorreLio.Integration
 						// same number, the entry is given a freshly generated JE number instead.
 						if (journalEntry.ExistingJE != null)
 						{
-							JournalEntry existingJE = new JournalEntry();
-							existingJE = journalEntry;
-							string strNumber = existingJE.DocumentNumber;
-							existingJE = this.LoadDocument(strNumber);
+							string strNumber = journalEntry.DocumentNumber;
+							JournalEntry existingJE = this.LoadDocument(strNumber);
 							long lngNumber = 0;
 							if (strNumber == existingJE.DocumentNumber)
 							{

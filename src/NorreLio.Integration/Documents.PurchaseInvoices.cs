@@ -709,12 +709,12 @@ namespace NorreLio.Integration
                                         // For example, 12.375 becomes 12.38, and 12.38 / 0.05 =
                                         // 247.6 rounds to 248, which gives 12.40.
                                         newSellingPrice = Math.Round(newSellingPrice, 2);
-                                        newSellingPrice = (Math.Round(newSellingPrice / Convert.ToDecimal(0.05), 0)) * Convert.ToDecimal(0.05);
+                                        newSellingPrice = (Math.Round(newSellingPrice / 0.05m, 0)) * 0.05m;
                                         break;
                                     case Classes.mEnums.PL_InvPricelistRoundPrices.RoundTo2DecimalPlaces:
                                         // Rounds to 2 decimals, then to the nearest 0.005 step.
                                         newSellingPrice = Math.Round(newSellingPrice, 2);
-                                        newSellingPrice = (Math.Round(newSellingPrice / Convert.ToDecimal(0.005), 0)) * Convert.ToDecimal(0.005);
+                                        newSellingPrice = (Math.Round(newSellingPrice / 0.005m, 0)) * 0.005m;
                                         break;
                                     case Classes.mEnums.PL_InvPricelistRoundPrices.To2DecimalPlaces:
                                         newSellingPrice = Math.Round(newSellingPrice, 2);

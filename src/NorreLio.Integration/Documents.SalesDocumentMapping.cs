@@ -579,13 +579,12 @@ namespace NorreLio.Integration
 
                         #endregion Document Import
 
-                        DataTable dt = new DataTable();
                         Common obj = new Common();
                         // The LIKE pattern has a leading wildcard only. It rejects this number if
                         // any existing invoice ID ends with it. For example, importing "SO-10"
                         // would also clash with an existing "XSO-10". Single quotes are doubled so
                         // a number containing an apostrophe stays inside the string literal.
-                        dt = obj.GetDBRecordsasDataset("Select * from tblInvoiceDoc where strInvDocID like '%" + (objDoc.DocumentNumber ?? string.Empty).Replace("'", "''") + "'");
+                        DataTable dt = obj.GetDBRecordsasDataset("Select * from tblInvoiceDoc where strInvDocID like '%" + (objDoc.DocumentNumber ?? string.Empty).Replace("'", "''") + "'");
                         if (dt.Rows.Count > 0)
                         {
                             throw new InvalidUserOperationException(string.Format("Document No:" + objDoc.DocumentNumber + " cannot be in duplicate.", objDoc.DocumentNumber));
@@ -596,8 +595,7 @@ namespace NorreLio.Integration
                         // that exists and belongs to the same customer.
                         if ((objDoc.DocumentType == DocumentTypes.CN) && (objDoc.OriginalDocumentNumber.Length > 0))
                         {
-                            DataTable odt = new DataTable();
-                            odt = obj.GetDBRecordsasDataset("Select * from tblInvoiceDoc where strInvDocID = '" + objDoc.OriginalDocumentNumber.Replace("'", "''") + "'");
+                            DataTable odt = obj.GetDBRecordsasDataset("Select * from tblInvoiceDoc where strInvDocID = '" + objDoc.OriginalDocumentNumber.Replace("'", "''") + "'");
                             if (odt.Rows.Count == 0)
                             {
                                 throw new InvalidUserOperationException(string.Format("Original Document No:" + objDoc.OriginalDocumentNumber + " Does not exist.", objDoc.OriginalDocumentNumber));
@@ -607,7 +605,6 @@ namespace NorreLio.Integration
                                 
                                 if (connection.State == ConnectionState.Closed)
                                     connection.Open();
-                                String customerNo="";
                                 // Only transactions with bitReversed = 0 count. If the original
                                 // has been fully reversed, ExecuteScalar returns null and the
                                 // customer comparison fails with the "may be reversed" message.
@@ -615,7 +612,7 @@ namespace NorreLio.Integration
                                 // compared.
                                 SqlCommand customerCommand = new SqlCommand("SELECT DISTINCT tblCustTrans.strCustName FROM tblCustTrans INNER JOIN tblCustTransDT ON tblCustTrans.lngCustTrID = tblCustTransDT.lngCustTrID WHERE tblCustTrans.strInvDocID = @strInvDocID AND tblCustTransDT.bitReversed = 0", connection);
                                 customerCommand.Parameters.AddWithValue("@strInvDocID", objDoc.OriginalDocumentNumber);
-                                customerNo = (String)customerCommand.ExecuteScalar();
+                                String customerNo = (String)customerCommand.ExecuteScalar();
                                 if (objDoc.Customer.Number != customerNo)
                                 {
                                     throw new InvalidUserOperationException(string.Format("Credit Note:" + objDoc.DocumentNumber + " cannot be processed as original Document:" + objDoc.OriginalDocumentNumber + " does't belong to the customer specified (It may be reversed).", objDoc.DocumentNumber, objDoc.OriginalDocumentNumber));
@@ -904,7 +901,7 @@ namespace NorreLio.Integration
                         if (docTotal != (docSubTotal + docDelCost + discountAmt + docTaxAmt))
                         {
                             difference = docTotal - (docSubTotal + docDelCost + discountAmt + docTaxAmt);
-                            if (difference > Convert.ToDecimal(0.05))
+                            if (difference > 0.05m)
                             {
                                 throw new InvalidUserOperationException("Document Total does not match the sum of the subtotal, tax and discount.");
                             }

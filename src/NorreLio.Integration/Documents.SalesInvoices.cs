@@ -193,12 +193,9 @@ namespace NorreLio.Integration
                 #region OverDue Check
                 if (document.DoOverdueCheck && document.DocumentType == DocumentTypes.SI)
                 {
-                    decimal decOverDue;
-                    decOverDue = 0;
-                    decimal decOverDueMax;
-                    decOverDueMax = 0;
-                    decimal decBlockInvLimit;
-                    decBlockInvLimit = 0;
+                    decimal decOverDue = 0;
+                    decimal decOverDueMax = 0;
+                    decimal decBlockInvLimit = 0;
                     SqlCommand _SqlComd = new SqlCommand("SELECT intBlockOnOverdueINV , intBlockOnOverdueORD , bitBlockOnOverdueORDConvert , decCreditBlockSILimit FROM tblCoOpts", connection, transaction);
                     using (SqlDataReader reader = _SqlComd.ExecuteReader())
                     {
@@ -224,7 +221,7 @@ namespace NorreLio.Integration
                     // Sums the outstanding detail amounts of this customer's unsettled, non-zero
                     // invoices whose due date is before today. The base or foreign column is used
                     // according to each ledger row's own flag. Only the first result row is read.
-                    SqlCommand overdueCommand = new SqlCommand(string.Format("SELECT CASE tblCustTrans.bitIsForeign WHEN 0 THEN SUM(tblCustTransDT.decAmount) ELSE SUM(tblCustTransDT.decAmountF) END FROM tblCustTrans INNER JOIN tblCustTransDT ON tblCustTransDT.lngCustTrID = tblCustTrans.lngCustTrID WHERE decInvAmount <> 0 AND bitSettled = 0 AND strCustName = @SQstrCustName AND dteDueDate < @SQAsAt GROUP BY tblCustTrans.bitIsForeign"), connection, transaction);
+                    SqlCommand overdueCommand = new SqlCommand("SELECT CASE tblCustTrans.bitIsForeign WHEN 0 THEN SUM(tblCustTransDT.decAmount) ELSE SUM(tblCustTransDT.decAmountF) END FROM tblCustTrans INNER JOIN tblCustTransDT ON tblCustTransDT.lngCustTrID = tblCustTrans.lngCustTrID WHERE decInvAmount <> 0 AND bitSettled = 0 AND strCustName = @SQstrCustName AND dteDueDate < @SQAsAt GROUP BY tblCustTrans.bitIsForeign", connection, transaction);
                     overdueCommand.Parameters.AddWithValue("@SQstrCustName", document.Customer.Number);
                     overdueCommand.Parameters.AddWithValue("@SQAsAt", DateTime.Today);
                     using (SqlDataReader reader = overdueCommand.ExecuteReader())
@@ -255,15 +252,10 @@ namespace NorreLio.Integration
                     {
                         if (document.TotalF > 0 && document.Customer.CreditControl)
                         {
-                            decimal decSelectedMaxCreditLimit;
-                            decSelectedMaxCreditLimit = 0;
-                            decimal decThisCreditlimit;
-                            decThisCreditlimit = 0;
-                            decimal decCreditlimitoverride;
-                            decCreditlimitoverride = 0;
-                            DateTime dteExpiryDate = DateTime.Now;
-                            decimal decBlockInvLimit;
-                            decBlockInvLimit = 0;
+                            decimal decSelectedMaxCreditLimit = 0;
+                            decimal decThisCreditlimit = 0;
+                            decimal decCreditlimitoverride = 0;
+                            decimal decBlockInvLimit = 0;
                             int blockOverCreditLimit = 0;
                             SqlCommand _SqlComd = new SqlCommand("SELECT decBlockOverCreditLimitINV , intBlockOverCreditLimitINV FROM tblCoOpts", connection, transaction);
                             using (SqlDataReader reader = _SqlComd.ExecuteReader())
@@ -279,12 +271,10 @@ namespace NorreLio.Integration
                             // Converts the base-currency block limit the same way as the overdue
                             // limit. For example, 1000 at a rate of 4 gives 250.00.
                             decBlockInvLimit = Math.Round(decBlockInvLimit / document.ExchangeRate, 2);
-                            decimal decCCBalance;
-                            decCCBalance = document.Customer.BalanceDueF;
+                            decimal decCCBalance = document.Customer.BalanceDueF;
                             decThisCreditlimit = document.Customer.CreditLimit;
                             decCreditlimitoverride = document.Customer.CreditLimitOverride;
-                            DateTime dteCreditlimitoverride;
-                            dteCreditlimitoverride = document.Customer.CreditLimitExpiryDate;
+                            DateTime dteCreditlimitoverride = document.Customer.CreditLimitExpiryDate;
                             //compare the current limit and set the limit.
                             decSelectedMaxCreditLimit = decThisCreditlimit;
                             // The override replaces the normal limit only when it is above 0 and
@@ -314,15 +304,10 @@ namespace NorreLio.Integration
                     {
                         if (document.Total > 0 && document.Customer.CreditControl)
                         {
-                            decimal decSelectedMaxCreditLimit;
-                            decSelectedMaxCreditLimit = 0;
-                            decimal decThisCreditlimit;
-                            decThisCreditlimit = 0;
-                            decimal decCreditlimitoverride;
-                            decCreditlimitoverride = 0;
-                            DateTime dteExpiryDate = DateTime.Now;
-                            decimal decBlockInvLimit;
-                            decBlockInvLimit = 0;
+                            decimal decSelectedMaxCreditLimit = 0;
+                            decimal decThisCreditlimit = 0;
+                            decimal decCreditlimitoverride = 0;
+                            decimal decBlockInvLimit = 0;
                             int blockOverCreditLimit = 0;
                             SqlCommand _SqlComd = new SqlCommand("SELECT decBlockOverCreditLimitINV , intBlockOverCreditLimitINV FROM tblCoOpts", connection, transaction);
                             using (SqlDataReader reader = _SqlComd.ExecuteReader())
@@ -335,12 +320,10 @@ namespace NorreLio.Integration
                                 }
                                 reader.Close();
                             }
-                            decimal decCCBalance;
-                            decCCBalance = document.Customer.BalanceDue;
+                            decimal decCCBalance = document.Customer.BalanceDue;
                             decThisCreditlimit = document.Customer.CreditLimit;
                             decCreditlimitoverride = document.Customer.CreditLimitOverride;
-                            DateTime dteCreditlimitoverride;
-                            dteCreditlimitoverride = document.Customer.CreditLimitExpiryDate;
+                            DateTime dteCreditlimitoverride = document.Customer.CreditLimitExpiryDate;
                             //compare the current limit and set the limit.
                             decSelectedMaxCreditLimit = decThisCreditlimit;
                             // This uses the same override rule as the foreign branch: a positive
@@ -965,8 +948,7 @@ namespace NorreLio.Integration
                         }
                         if (Common.DatabaseVersion >= 1130)
                         {
-                            decimal _COGS;
-                            _COGS = 0;
+                            decimal _COGS = 0;
                             // Cost of goods is looked up by line number only for ITEM lines; all
                             // other types store 0.
                             if (line.Type == ItemTypes.ITEM)
@@ -1014,8 +996,7 @@ namespace NorreLio.Integration
                     }
                     else if (Common.Release == Release.ESK)
                     {
-                        decimal _COGS;
-                        _COGS = 0;
+                        decimal _COGS = 0;
                         if (line.Type == ItemTypes.ITEM)
                         {
                             _COGS = oInvEntries.ReturnCOGS(line.LineNumber);

@@ -56,7 +56,7 @@ namespace NorreLio.Integration
                     for (int i = 0; i < node.ChildNodes.Count; i++)
                     {
                         #region Transformation
-                        XmlNode node1 = (XmlNode)node.ChildNodes[i];
+                        XmlNode node1 = node.ChildNodes[i];
                         switch (node1.Name.ToLower())
                         {
                             // Element names are compared in lower case, so "TaxCode" and "taxcode"
@@ -82,20 +82,13 @@ namespace NorreLio.Integration
 
                     #region Tax Code Enquiry
 
-                    SqlCommand comm = new SqlCommand();
-
                     string taxcode = salesTaxEnquiry.TaxCode;
-
-                    string Query = string.Empty;
-
 
                     // Inner joins mean a tax code must exist in all three tables to return a row.
                     // The two bit columns come back as 'Yes' or 'No' text rather than 0 or 1.
-                    Query = "SELECT TD.strTaxName,TCE.strTaxCode,intStatus,CASE WHEN bitIncluded=1 then 'Yes' ELSE 'No' END AS bitIncluded,CASE WHEN bitRefundable=1 then 'Yes' ELSE 'No' END AS bitRefundable FROM tblTaxDef TD  INNER JOIN tblTaxCodeExt TCE ON TD.strTaxName=TCE.strTaxName INNER JOIN tblTaxCodes TC ON TCE.strTaxCode=TC.strTaxCode where TCE.strTaxCode=@TaxCode ORDER BY TD.strTaxName,TCE.strTaxCode";
+                    string Query = "SELECT TD.strTaxName,TCE.strTaxCode,intStatus,CASE WHEN bitIncluded=1 then 'Yes' ELSE 'No' END AS bitIncluded,CASE WHEN bitRefundable=1 then 'Yes' ELSE 'No' END AS bitRefundable FROM tblTaxDef TD  INNER JOIN tblTaxCodeExt TCE ON TD.strTaxName=TCE.strTaxName INNER JOIN tblTaxCodes TC ON TCE.strTaxCode=TC.strTaxCode where TCE.strTaxCode=@TaxCode ORDER BY TD.strTaxName,TCE.strTaxCode";
 
-                    SqlCommand SqlCo = new SqlCommand();
-
-                    SqlCo = new SqlCommand()
+                    SqlCommand SqlCo = new SqlCommand()
                     {
                         CommandText = Query,
                         Connection = connection
@@ -279,7 +272,7 @@ namespace NorreLio.Integration
                         {
                             #region Transformation
 
-                            XmlNode node1 = (XmlNode)node.ChildNodes[i];
+                            XmlNode node1 = node.ChildNodes[i];
                             switch (node1.Name.ToLower())
                             {
                                 case "docno":
@@ -462,7 +455,7 @@ namespace NorreLio.Integration
 
                             // Each child of the lines element is taken as one line, including any
                             // comment or whitespace nodes the document keeps.
-                            XmlNode node2 = (XmlNode)node.ChildNodes[lineNodeIndex].ChildNodes[j];
+                            XmlNode node2 = node.ChildNodes[lineNodeIndex].ChildNodes[j];
 
                             NorreLio.Integration.GL.JournalEntryLine journalEntryLine = new NorreLio.Integration.GL.JournalEntryLine();
 
@@ -475,7 +468,7 @@ namespace NorreLio.Integration
                             {
                                 #region Transformation
 
-                                XmlNode node3 = (XmlNode)node2.ChildNodes[k];
+                                XmlNode node3 = node2.ChildNodes[k];
                                 switch (node3.Name.ToLower())
                                 {
                                     case "lineno":
@@ -683,7 +676,7 @@ namespace NorreLio.Integration
                                 {
                                     #region Populate Profit Centers For Loop
 
-                                    XmlNode node4 = (XmlNode)node.ChildNodes[lineNodeIndex].ChildNodes[j].ChildNodes[profitCenterNodeIndex].ChildNodes[x];
+                                    XmlNode node4 = node.ChildNodes[lineNodeIndex].ChildNodes[j].ChildNodes[profitCenterNodeIndex].ChildNodes[x];
 
                                     NorreLio.Integration.GL.ProfitCenter profitCenter = new NorreLio.Integration.GL.ProfitCenter();
 
@@ -694,7 +687,7 @@ namespace NorreLio.Integration
                                     {
                                         #region Transformation
 
-                                        XmlNode node5 = (XmlNode)node4.ChildNodes[l];
+                                        XmlNode node5 = node4.ChildNodes[l];
                                         switch (node5.Name.ToLower())
                                         {
                                             case "name":

@@ -109,7 +109,7 @@ namespace NorreLio.Integration
                                             // This overwrites the tender type's account, so the
                                             // tendertype element must come before intaccount.
                                             payment.TenderType.AccountNumber = glAccount.GLNumber;
-                                            payment.TenderType.IsForeignAccount = (glAccount.CurrencyCode == mSystemVariables.PL_HomeCurrencyCode) ? false : true;
+                                            payment.TenderType.IsForeignAccount = glAccount.CurrencyCode != mSystemVariables.PL_HomeCurrencyCode;
                                             payment.TenderType.AccountCurrencyCode = glAccount.CurrencyCode;
                                         }
                                     }
@@ -181,7 +181,7 @@ namespace NorreLio.Integration
                             payment.CurrencyCode = payment.Vendor.CurrencyCode;
                         }
 
-                        payment.IsForeign = (payment.CurrencyCode != homeCurrency) ? true : false;
+                        payment.IsForeign = payment.CurrencyCode != homeCurrency;
 
                         if(payment.IsForeign)
                         {

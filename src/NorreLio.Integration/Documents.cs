@@ -214,7 +214,7 @@ namespace NorreLio.Integration
                                     if (oBin.BinID != Convert.ToInt32(reader[9]))
                                     {
                                         oBin = new NorreLio.Classes.clInvExtBin();
-                                        oBin.BinID = (long)Convert.ToInt32(reader[9]);
+                                        oBin.BinID = Convert.ToInt32(reader[9]);
                                         oBin.BinCode = Convert.ToString(reader[13]);
                                     }
                                 }

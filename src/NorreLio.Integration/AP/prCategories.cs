@@ -239,7 +239,7 @@ namespace NorreLio.Integration.AP
 
                 // An update that matches no row returns false and marks the category as not
                 // existing.
-                bool saved = command.ExecuteNonQuery() > 0 ? true : false;
+                bool saved = command.ExecuteNonQuery() > 0;
                 category.Exists = saved;
                 success = saved;
             }

@@ -23,11 +23,9 @@ namespace NorreLio.Integration.AR
                     connection.Open();
                 else
                     closeOnExit = false;
-                string qry = "";
-
                 // 2013.07.11 Upgrade 2012.1
                 // Also check that it has not yet been settled.
-                qry = "SELECT tblCustTrans.strCustName, tblCustTrans.strInvDepNumber, tblCustTrans.strInvDocID, ";
+                string qry = "SELECT tblCustTrans.strCustName, tblCustTrans.strInvDepNumber, tblCustTrans.strInvDocID, ";
                 qry += "tblCustTrans.dteJournalDate, tblCustTrans.strSoNumber, tblCustTrans.decInvAmount, tblCustTrans.decInvAmountF, ";
                 qry += "sum(tblCustTransDT.decAmount), sum(tblCustTransDT.decAmountF), tblCustTrans.intTransType, ";
                 qry += "tblCustTrans.decDiscAvail, tblCustTrans.decDiscAvailF, tblCustTrans.dteDiscExpires, ";
