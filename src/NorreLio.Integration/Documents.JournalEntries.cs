@@ -920,9 +920,6 @@ namespace NorreLio.Integration
 										custExemptions.Add(strCustExemptions);
 									}
 
-									List<LineTaxCodes> taxCodeList1 = new List<LineTaxCodes>();
-									taxCodeList1.Add(new LineTaxCodes() { Code = "<None>", Description = "Exclude VAT Transaction" });
-
 									for (int i = 0; i <= taxCodeCollection.Count - 1; i++)
 									{
 										NorreLio.Classes.clTaxLine taxCodeLine = new NorreLio.Classes.clTaxLine(ref taxCodeCollection, ref custExemptions, ref taxExclusions);
@@ -990,7 +987,7 @@ namespace NorreLio.Integration
 								else if (journalLine.Module == "AP")
 								{
 									NorreLio.Classes.clTaxCodes taxCodeCollection = new NorreLio.Classes.clTaxCodes(modTxFunctions.PL_TaxType.INPUTTYPE, ref connection);
-									NorreLio.Classes.clTaxExemptions custExemptions = new NorreLio.Classes.clTaxExemptions();
+									NorreLio.Classes.clTaxExemptions vendorExemptions = new NorreLio.Classes.clTaxExemptions();
 									NorreLio.Classes.clTaxExemptions taxExclusions = new NorreLio.Classes.clTaxExemptions();
 
 									List<LineTaxCodes> taxCodeList = new List<LineTaxCodes>();
@@ -998,19 +995,16 @@ namespace NorreLio.Integration
 
 									List<string> taxCodeListCheck = new List<string>();
 
-									string strCustExemptions = JournalEntries.GetVendorExExemptions(journalLine.APAccount.CustName, ref connection, ref transaction);
+									string strVendorExemptions = JournalEntries.GetVendorExExemptions(journalLine.APAccount.CustName, ref connection, ref transaction);
 
-									if (strCustExemptions != string.Empty)
+									if (strVendorExemptions != string.Empty)
 									{
-										custExemptions.Add(strCustExemptions);
+										vendorExemptions.Add(strVendorExemptions);
 									}
-
-									List<LineTaxCodes> taxCodeList1 = new List<LineTaxCodes>();
-									taxCodeList1.Add(new LineTaxCodes() { Code = "<None>", Description = "Exclude VAT Transaction" });
 
 									for (int i = 0; i <= taxCodeCollection.Count - 1; i++)
 									{
-										NorreLio.Classes.clTaxLine taxCodeLine = new NorreLio.Classes.clTaxLine(ref taxCodeCollection, ref custExemptions, ref taxExclusions);
+										NorreLio.Classes.clTaxLine taxCodeLine = new NorreLio.Classes.clTaxLine(ref taxCodeCollection, ref vendorExemptions, ref taxExclusions);
 										taxCodeLine.InputTaxCode = taxCodeCollection[i].Code;
 										if (!taxCodeLine.LineNotValid)
 										{
@@ -1031,7 +1025,7 @@ namespace NorreLio.Integration
 										}
 										journalLine.LineTaxType = (int)ReturnLineTaxType.LineTaxType.TaxHoldingAccGstInput;
 
-										NorreLio.Classes.clTaxLine taxCodeLine1 = new NorreLio.Classes.clTaxLine(ref taxCodeCollection, ref custExemptions, ref taxExclusions);
+										NorreLio.Classes.clTaxLine taxCodeLine1 = new NorreLio.Classes.clTaxLine(ref taxCodeCollection, ref vendorExemptions, ref taxExclusions);
 										taxCodeLine1.InputTaxCode = journalLine.TaxCode;
 										journalLine.TaxObject = taxCodeLine1;
 										if (journalLine.Debit == 0 && journalLine.Credit == 0 && journalLine.LineLocalAmount != 0)

@@ -366,7 +366,6 @@ namespace NorreLio.Integration
 
                         if(payment.IsForeign)
                         {
-                            decimal amountBalancing = 0;
                             // For foreign lines paid in full in foreign currency, the home amount
                             // is set to the home amount owing, which absorbs the cent drift from
                             // conversion. For example, 135.01 owing with 100.00 F at 1.35 gives
@@ -381,7 +380,6 @@ namespace NorreLio.Integration
 
                                 if (line.AmountF == tempAmountF)
                                 {
-                                    amountBalancing += amountToBalance;
                                     line.Amount = Math.Round(line.Amount + amountToBalance, 2);
                                 }
                             }
