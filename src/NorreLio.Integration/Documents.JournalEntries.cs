@@ -112,10 +112,7 @@ namespace NorreLio.Integration
 									// Blank text instead falls back to a rate lookup, which uses
 									// CurrencyCode and DocumentDate. Those values are only set if
 									// their elements come before exchangerate in the node.
-									if (!decimal.TryParse(detail.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(detail.InnerText))
-									{
-										throw new InvalidUserOperationException("Exchange Rate is not a valid number.");
-									}
+									if (!string.IsNullOrWhiteSpace(detail.InnerText)) exchangeRate = MapDecimal(detail.InnerText, "Exchange Rate");
 									if (string.IsNullOrWhiteSpace(detail.InnerText))
 									{
 										exchangeRate = Common.GetExchangeRate(journalEntry.CurrencyCode, NorreLio.Classes.mSystemVariables.PL_HomeCurrencyCode, journalEntry.DocumentDate, ref connection, ref transaction);

@@ -398,9 +398,7 @@ public partial class Documents : BaseClass
                             // A blank rate is looked up for the document's currency and date, so
                             // currencycode and docdate should come first. A non-numeric rate
                             // is rejected.
-                            if (!decimal.TryParse(node.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(node.InnerText)) {
-                                throw new NorreLio.Classes.InvalidUserOperationException("Exchange Rate is not a valid number.");
-                            }
+                            if (!string.IsNullOrWhiteSpace(node.InnerText)) exchangeRate = MapDecimal(node.InnerText, "Exchange Rate");
                             if (string.IsNullOrWhiteSpace(node.InnerText)) {
                                 exchangeRate = Common.GetExchangeRate(purchaseDocument.CurrencyCode, NorreLio.Classes.mSystemVariables.PL_HomeCurrencyCode, purchaseDocument.DocumentDate, ref connection, ref transaction);
                             }

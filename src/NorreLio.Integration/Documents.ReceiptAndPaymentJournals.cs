@@ -113,8 +113,7 @@ namespace NorreLio.Integration
                                     // An unparsable rate is rejected. Only a blank
                                     // element triggers the lookup, which uses whatever currency
                                     // code and document date were already read.
-                                    if (!decimal.TryParse(childNode.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(childNode.InnerText))
-                                        throw new Classes.InvalidUserOperationException("Exchange Rate is not a valid number.");
+                                    if (!string.IsNullOrWhiteSpace(childNode.InnerText)) exchangeRate = MapDecimal(childNode.InnerText, "Exchange Rate");
                                     if (string.IsNullOrWhiteSpace(childNode.InnerText))
                                     {
                                         exchangeRate = Common.GetExchangeRate(journal.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, journal.DocumentDate, ref connection, ref transaction);

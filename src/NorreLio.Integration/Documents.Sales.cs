@@ -1177,7 +1177,7 @@ namespace NorreLio.Integration
                                 receipt.CurrencyCode = Currencies.CheckIfCurrencyExists(tag.InnerText, ref connection, ref transaction);
                                 break;
                             case "exchangerate":
-                                if (!decimal.TryParse(tag.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(tag.InnerText)) { throw new InvalidUserOperationException("Exchange Rate is not a valid number."); }
+                                if (!string.IsNullOrWhiteSpace(tag.InnerText)) exchangeRate = MapDecimal(tag.InnerText, "Exchange Rate");
                                 if (string.IsNullOrWhiteSpace(tag.InnerText))
                                 {
                                     exchangeRate = Common.GetExchangeRate(receipt.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, receipt.DocumentDate, ref connection, ref transaction);

@@ -469,8 +469,7 @@ namespace NorreLio.Integration
                                     // Blank text fetches the rate from currency to home currency
                                     // on the document date. Non-blank text that fails to parse
                                     // is rejected.
-                                    if (!decimal.TryParse(node.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(node.InnerText))
-                                        throw new InvalidUserOperationException("Exchange Rate is not a valid number.");
+                                    if (!string.IsNullOrWhiteSpace(node.InnerText)) exchangeRate = MapDecimal(node.InnerText, "Exchange Rate");
                                     if (string.IsNullOrWhiteSpace(node.InnerText))
                                     {
                                         exchangeRate = Common.GetExchangeRate(objDoc.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, objDoc.DocumentDate, ref connection, ref transaction);

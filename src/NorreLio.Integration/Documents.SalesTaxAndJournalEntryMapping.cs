@@ -326,8 +326,7 @@ namespace NorreLio.Integration
                                     // Text that does not parse is rejected. Empty or
                                     // whitespace text fetches the rate for the entry's currency
                                     // and date instead.
-                                    if (!decimal.TryParse(node1.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(node1.InnerText))
-                                        throw new InvalidUserOperationException("Exchange Rate must be a number.");
+                                    if (!string.IsNullOrWhiteSpace(node1.InnerText)) exchangeRate = MapDecimal(node1.InnerText, "Exchange Rate");
 
                                     // The lookup uses CurrencyCode and DocumentDate as they stand
                                     // when this element is reached, so currencyCode and docDate

@@ -136,7 +136,7 @@ namespace NorreLio.Integration
                                     // An unparsable rate is rejected. A blank or
                                     // whitespace value instead looks up the rate for the currency
                                     // and document date, so both of those must already be set.
-                                    if (!decimal.TryParse(tag.InnerText, out exchangeRate) && !string.IsNullOrWhiteSpace(tag.InnerText)) { throw new InvalidUserOperationException("Exchange Rate is not a valid number."); }
+                                    if (!string.IsNullOrWhiteSpace(tag.InnerText)) exchangeRate = MapDecimal(tag.InnerText, "Exchange Rate");
                                     if(string.IsNullOrWhiteSpace(tag.InnerText))
                                     {
                                         exchangeRate = Common.GetExchangeRate(payment.CurrencyCode, mSystemVariables.PL_HomeCurrencyCode, payment.DocumentDate, ref connection, ref transaction);
