@@ -300,6 +300,7 @@ sealed class Database : IDisposable
     {
         code = Regex.Replace(code, @"\bdbo\.", "", I);
         code = Regex.Replace(code, @"\bisnull\s*\(", "ifnull(", I);
+        code = Regex.Replace(code, @"\bWITH\s*\(\s*\w*LOCK(\s*,\s*\w*LOCK)*\s*\)", "", I);
         code = Regex.Replace(code, @"\bAS\s+n?(?:var)?char\s*\(\s*(?:\d+|max)\s*\)", "AS TEXT", I);
         foreach (string view in views) code = Regex.Replace(code, $@"\b{view}\s*\(\s*\)", view, I);
         return Concatenation(Top(code), parameters);

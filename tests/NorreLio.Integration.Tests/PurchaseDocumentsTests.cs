@@ -216,6 +216,9 @@ namespace NorreLio.Integration.Tests
         {
             using (TestCompany company = NewCompany())
             {
+                // A selling pricelist that follows the purchase cost: P1 sells at 40.00 before it is bought at 50.00.
+                company.Execute("insert into tblPricelists (strPricelist, intPricelistType, intRoundPrices, bitUpdateSellingPrice, bitOnlySellingPriceIncrease) values ('Retail', 0, 0, 1, 0)");
+                company.Execute("insert into tblInvPrice (strPartNumber, strPricelist, decSelling) values ('P1', 'Retail', 40)");
                 PostAll(company, DocumentTypes.PI, Document("11", "<vendinvoicenbr>INV-A</vendinvoicenbr>") + Document("12", "<vendinvoicenbr>INV-B</vendinvoicenbr>", qty1: "1"), 2);
 
                 Assert.Equal(2, Convert.ToInt32(company.Scalar("select count(*) from tblInvoiceDocP where strVendName = 'V100'")));
@@ -224,6 +227,9 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(2, Convert.ToInt32(company.Scalar("select count(*) from tblVendTrans where strVendName = 'V100' and bitSettled = 0")));
                 Assert.Equal(3m, Decimal(company, "select sum(decOnHand) from tblInvExt where strPartNumber = 'P1'"));
                 Assert.Equal(218.5m, Credits(company, "PI-%", 2000));
+                // The first invoice raised the price; the second, at the same cost, left it.
+                Assert.Equal(50m, Decimal(company, "select decSelling from tblInvPrice where strPartNumber = 'P1'"));
+                Assert.Equal(1, Convert.ToInt32(company.Scalar("select count(*) from tblInvPriceTracking where decPriceFrom = 40 and decPriceTo = 50")));
 
                 // Purchase Invoice Enquiries, by date range and by list.
                 List<AP.Document> ranged = new Documents().GetPurchaseInvoicesOrDebitNotes(company.Connection, DocumentTypes.PI, DateTime.Today, DateTime.Today);
