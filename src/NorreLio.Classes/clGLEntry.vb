@@ -145,6 +145,9 @@ Public Class clGLEntry
             cx.AmountIsCredit = IsCredit
             cx.Comment = Comment
             cx.Source = Source
+            cx.IsVerified = IsVerified
+            cx.Formula = Formula
+            cx.m_IsRevaluated = IsRevaluated
             MyBase.InnerList.Add(cx)
         End Sub
 
@@ -166,9 +169,9 @@ Public Class clGLEntry
         End Property
         Private Sub Remove(ByVal GLNumber As String, ByVal Department As Integer)
             If Not blnConsolidateEntry Then Throw New InvalidOperationException("Non-Consolidated Entry cannot access consolidated methods.")
-            ' The scan runs from the end. If a pair holds more than one line, the last one is
-            ' removed, while Entry returns the first.
-            For i As Integer = MyBase.InnerList.Count - 1 To 0 Step -1
+            ' The scan runs from the start. If a pair holds more than one line, the first one is
+            ' removed, matching the line Entry returns.
+            For i As Integer = 0 To MyBase.InnerList.Count - 1
                 With CType(MyBase.InnerList.Item(i), cJournalEntry)
                     If .GLNumber = GLNumber And .Department = Department Then
                         MyBase.InnerList.Remove(CType(MyBase.InnerList.Item(i), cJournalEntry))
