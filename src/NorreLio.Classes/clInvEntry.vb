@@ -105,7 +105,7 @@ Public Class clInvEntry
         dteJournalDate = JournalDate
         ' The next tracking id is the highest existing id plus one, or 1 when the table is empty.
         ' It is held here and written only by uCommitInvTrans; every detail and bin row reuses it.
-        Dim sqcInvID As New SqlCommand("SELECT ISNULL(MAX(lngInvTrackID),0) + 1 FROM tblInvTracking", cn, TRANS)
+        Dim sqcInvID As New SqlCommand("SELECT ISNULL(MAX(lngInvTrackID),0) + 1 FROM tblInvTracking WITH (UPDLOCK, HOLDLOCK)", cn, TRANS)
         m_InvTrackID = CLng(sqcInvID.ExecuteScalar)
 
         ' Only the first row of tblCoOpts is read. bitNegInv allows removals to take stock below
@@ -248,7 +248,7 @@ Public Class clInvEntry
             Entry.Type = CType(DR.Item(0), mEnums.PL_InvItemType)
             If Entry.Type = mEnums.PL_InvItemType.Item Then
                 Entry.AutoBuild = CType(DR.Item(1), Boolean)
-                Entry.AutoBuildSameLoc = CType(DR.Item(3), Boolean)
+                Entry.AutoBuildSameLoc = If(DR.FieldCount > 3, CType(DR.Item(3), Boolean), False)
             Else
                 Entry.AutoBuild = False
                 Entry.AutoBuildSameLoc = False
@@ -970,7 +970,9 @@ Public Class clInvEntry
                                     DR.Read()
                                     AddingEntries.Entry(iIndex1).RevenueAccount = CStr(DR.Item(0))
                                     AddingEntries.Entry(iIndex1).ExpenseAccount = CStr(DR.Item(1))
-                                    AddingEntries.Entry(iIndex1).AssetAccount = CStr(DR.Item(2))
+                                    If comGetLatest.Version >= 1205 Then
+                                        AddingEntries.Entry(iIndex1).AssetAccount = CStr(DR.Item(2))
+                                    End If
 
                                     DR.Close()
                                 End Using
@@ -989,7 +991,9 @@ Public Class clInvEntry
                                     DR.Read()
                                     AddingEntries.Entry(iIndex1).RevenueAccount = CStr(DR.Item(0))
                                     AddingEntries.Entry(iIndex1).ExpenseAccount = CStr(DR.Item(1))
-                                    AddingEntries.Entry(iIndex1).AssetAccount = CStr(DR.Item(2))
+                                    If comGetLatest.Version >= 1205 Then
+                                        AddingEntries.Entry(iIndex1).AssetAccount = CStr(DR.Item(2))
+                                    End If
 
                                     DR.Close()
                                 End Using
@@ -1052,7 +1056,7 @@ Public Class clInvEntry
                         ' above zero, and otherwise the last purchase cost per stock unit.
                         Dim decPPPerUnit As Decimal
                         If AddingEntries.Entry(iIndex1).SpecifyValue = True Then
-                            decPPPerUnit = AddingEntries.Entry(iIndex1).SpecifiedValue / AddingEntries.Entry(iIndex1).Qty
+                            decPPPerUnit = If(AddingEntries.Entry(iIndex1).Qty <> 0, AddingEntries.Entry(iIndex1).SpecifiedValue / AddingEntries.Entry(iIndex1).Qty, 0D)
                             decSale = AddingEntries.Entry(iIndex1).SpecifiedValue
                         Else
                             If AddingEntries.Entry(iIndex1).OnHandQty > 0 Then
@@ -1604,7 +1608,7 @@ Public Class clInvEntry
 
                         Dim decPPPerUnit As Decimal
                         If RemovingEntries.Entry(iIndex1).SpecifyValue = True Then
-                            decPPPerUnit = RemovingEntries.Entry(iIndex1).SpecifiedValue / RemovingEntries.Entry(iIndex1).Qty
+                            decPPPerUnit = If(RemovingEntries.Entry(iIndex1).Qty <> 0, RemovingEntries.Entry(iIndex1).SpecifiedValue / RemovingEntries.Entry(iIndex1).Qty, 0D)
                             decSale = RemovingEntries.Entry(iIndex1).SpecifiedValue
                         Else
                             If RemovingEntries.Entry(iIndex1).OnHandQty > 0 Then

@@ -104,6 +104,12 @@ Public Class CompanyDatabaseTests
             entry.Add("P1", "MAIN", 2D, 1)
             Assert.Throws(Of InventoryNotFoundException)(Sub() entry.Add("P2", "MAIN", 2D, 2))
             trans.Rollback()
+            ' Below 1205 the query holds no same-location flag, and the item is still added.
+            Execute(cn, "UPDATE tblVersion SET intVersion = @p0", 1204)
+            trans = cn.BeginTransaction()
+            entry = New clInvEntry(trans, clInvEntry.InvEntryType.Adjustments, #6/1/2026#, cn)
+            entry.Add("P1", "MAIN", 2D, 1)
+            trans.Rollback()
         End Using
     End Sub
 
