@@ -77,6 +77,8 @@ Public Class clInvOnOrder
                     ' Drops the trailing " OR " (4 characters) left by the last pass of the loop.
                     DocFilter = Mid(DocFilter, 1, Len(DocFilter) - 4)
 
+                Else
+                    DocFilter &= "1 = 0"
                 End If
                 dtr.Close()
                 DocFilter &= ") "
@@ -344,6 +346,9 @@ Public Class clInvOnOrder
                     DocFilter = Mid(DocFilter, 1, Len(DocFilter) - 4)
                     DocFilterIBT = Mid(DocFilterIBT, 1, Len(DocFilterIBT) - 4)
 
+                Else
+                    DocFilter &= "1 = 0"
+                    DocFilterIBT &= "1 = 0"
                 End If
                 dtr.Close()
                 DocFilter &= ") "
