@@ -59,17 +59,26 @@ Public Class clLinkedAccounts
             cmd = New SqlCommand("SELECT dteEarliestTran, dteYearEnds, dteYearStarts, dteLYStarted, dteLYEnded, strName, ISNULL(strCountry,'') FROM tblCompany", cn, trans)
         End If
 
-        Using reader = cmd.ExecuteReader
-            If reader.HasRows = True Then
-                reader.Read()
-                dteEarliestAllowed = reader.Item(0)
-                dteCurrentYearEnds = reader.Item(1)
-                dteCurrentYearBegan = reader.Item(2)
-                dteLYStarted = reader.Item(3)
-                dteLYEnded = reader.Item(4)
-                reader.Close()
-            End If
-        End Using
+        Dim blnOpened As Boolean = False
+        If cn.State <> ConnectionState.Open Then
+            cn.Open()
+            blnOpened = True
+        End If
+        Try
+            Using reader = cmd.ExecuteReader
+                If reader.HasRows = True Then
+                    reader.Read()
+                    dteEarliestAllowed = reader.Item(0)
+                    dteCurrentYearEnds = reader.Item(1)
+                    dteCurrentYearBegan = reader.Item(2)
+                    dteLYStarted = reader.Item(3)
+                    dteLYEnded = reader.Item(4)
+                    reader.Close()
+                End If
+            End Using
+        Finally
+            If blnOpened Then cn.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -526,6 +535,7 @@ Public Class clLinkedAccounts
             End If
             Throw ex
         Finally
+            If trancreated = True Then Trans = Nothing
             Try
                 If sqlcon = False Then
                     If cn.State <> ConnectionState.Closed Then cn.Close()

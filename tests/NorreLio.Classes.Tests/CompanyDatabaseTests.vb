@@ -78,12 +78,12 @@ Public Class CompanyDatabaseTests
     <Fact>
     Public Sub LinkedAccountsRefuseDatesOutsideBothYears()
         Using cn = NewCompany()
-            ' The year dates are read before the connection is checked, so it comes open.
-            cn.Open()
+            ' A closed connection is opened to read the year dates.
             Assert.Throws(Of DateOutOfRangeException)(Function() New clLinkedAccounts(#3/1/2027#, cn))
             Assert.Throws(Of DateOutOfRangeException)(Function() New clLinkedAccounts(#2/28/2025#, cn))
             ' Last year is in range only when tblAccountsLY holds accounts.
             Assert.Throws(Of DateOutOfRangeException)(Function() New clLinkedAccounts(#6/1/2025#, cn))
+            cn.Open()
             Execute(cn, "INSERT INTO tblAccountsLY (intGLNumber, strDesc, bitLinkREarnings, bitLinkCEarnings, bitLinkAP, bitLinkPurDisc, bitLinkAR, bitLinkSalesDisc, bitLinkAssCosts, bitLinkAdjWriteOff, bitIsLinkedAccount, bitDefBank, bitLinkDeposit, bitLinkPrePay, bitLinkExc, bitLinkGRV) VALUES (@p0, @p1, 0, 0, 0, 0, 0, 0, 0, 0, 1, 1, 0, 0, 0, 0)",
                     900, "Old Bank")
             Dim linked As New clLinkedAccounts(#6/1/2025#, cn)
