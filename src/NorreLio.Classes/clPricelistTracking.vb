@@ -32,7 +32,7 @@ Public Class clPricelistTracking
         Try
             ' The next ID is MAX + 1, or 1 on an empty table. Trans must be passed because ADO.NET
             ' rejects a command without it while the connection has a pending local transaction.
-            lngInvPriceTrackID = CType(New SqlCommand("SELECT ISNULL(MAX(lngInvPriceTrackID),0) + 1 FROM tblInvPriceTracking", cn, Trans).ExecuteScalar, Long)
+            lngInvPriceTrackID = CType(New SqlCommand("SELECT ISNULL(MAX(lngInvPriceTrackID),0) + 1 FROM tblInvPriceTracking WITH (UPDLOCK, HOLDLOCK)", cn, Trans).ExecuteScalar, Long)
 
             ' GetDate() stamps the database server's clock, not the client's.
             Dim cmd As New SqlCommand("INSERT INTO tblInvPriceTracking VALUES (@SQlngInvPriceTrackID,@SQstrPartNumber,GetDate(),@SQstrUserName,@SQstrSource,@SQstrPricelist,@SQdecPriceFrom,@SQdecPriceTo)", cn, Trans)
@@ -71,7 +71,7 @@ Public Class clPricelistTracking
         Dim lngInvPriceTrackID As Long = 0
 
         Try
-            lngInvPriceTrackID = CType(New SqlCommand("SELECT ISNULL(MAX(lngInvPriceTrackID),0) + 1 FROM tblInvPriceTracking", cn, Trans).ExecuteScalar, Long)
+            lngInvPriceTrackID = CType(New SqlCommand("SELECT ISNULL(MAX(lngInvPriceTrackID),0) + 1 FROM tblInvPriceTracking WITH (UPDLOCK, HOLDLOCK)", cn, Trans).ExecuteScalar, Long)
 
             ' The column order must end with the uid column. Any change to the table layout breaks
             ' this unnamed-column insert.
