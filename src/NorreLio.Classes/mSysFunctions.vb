@@ -65,7 +65,11 @@ Public Module mSysFunctions
 
   Try
 
-   If AccountNumber >= 10000000 And AccountNumber < 20000000 Then
+   If AccountNumber < 10000000 Then
+
+    Throw New ArgumentException("GL Account class type could not be found.")
+
+   ElseIf AccountNumber < 20000000 Then
 
     Return False
 
