@@ -132,6 +132,8 @@ Public Class clInvAllocated
                     ' row. With two parts the text ends in "= @SQstrPartNumber1", and the
                     ' closing ") " is appended after the reader is closed.
                     strWhere = Mid(strWhere, 1, Len(strWhere) - 4)
+                Else
+                    strWhere = strWhere & "1 = 0"
                 End If
                 TDR.Close()
                 strWhere = strWhere & ") "
@@ -429,6 +431,10 @@ Public Class clInvAllocated
                     strWhere = Mid(strWhere, 1, Len(strWhere) - 4)
                     strWhereIRD = Mid(strWhereIRD, 1, Len(strWhereIRD) - 4)
                     strWhereWSP = Mid(strWhereWSP, 1, Len(strWhereWSP) - 4)
+                Else
+                    strWhere = strWhere & "1 = 0"
+                    strWhereIRD = strWhereIRD & "1 = 0"
+                    strWhereWSP = strWhereWSP & "1 = 0"
                 End If
                 TDR.Close()
                 strWhere = strWhere & ") "
@@ -898,6 +904,11 @@ Public Class clInvAllocated
                     strWhereIRD = Mid(strWhereIRD, 1, Len(strWhereIRD) - 4)
                     strWhereITOD = Mid(strWhereITOD, 1, Len(strWhereITOD) - 4)
                     strWhereWSP = Mid(strWhereWSP, 1, Len(strWhereWSP) - 4)
+                Else
+                    strWhere = strWhere & "1 = 0"
+                    strWhereIRD = strWhereIRD & "1 = 0"
+                    strWhereITOD = strWhereITOD & "1 = 0"
+                    strWhereWSP = strWhereWSP & "1 = 0"
                 End If
                 TDR.Close()
                 strWhere = strWhere & ") "
