@@ -196,13 +196,14 @@ namespace NorreLio.Integration
                     decimal decOverDue = 0;
                     decimal decOverDueMax = 0;
                     decimal decBlockInvLimit = 0;
+                    int blockOnOverdue = 0;
                     SqlCommand _SqlComd = new SqlCommand("SELECT intBlockOnOverdueINV , intBlockOnOverdueORD , bitBlockOnOverdueORDConvert , decCreditBlockSILimit FROM tblCoOpts", connection, transaction);
                     using (SqlDataReader reader = _SqlComd.ExecuteReader())
                     {
                         if (reader.HasRows)
                         {
                             reader.Read();
-                            reader.GetInt32(0);
+                            blockOnOverdue = reader.GetInt32(0);
                             decBlockInvLimit = reader.GetDecimal(3);
                         }
                         reader.Close();
@@ -233,10 +234,10 @@ namespace NorreLio.Integration
                         }
                         reader.Close();
                     }
-                    // Blocks only when something is overdue and the overdue amount is at or above
-                    // the limit. With a limit of 0, any positive overdue amount blocks the
-                    // invoice.
-                    if (decOverDue > 0 && decOverDue >= decOverDueMax && document.DocumentType == DocumentTypes.SI)
+                    // Blocks only when the company option is on, something is overdue and the
+                    // overdue amount is at or above the limit. With a limit of 0, any positive
+                    // overdue amount blocks the invoice.
+                    if (blockOnOverdue != (int)mEnums.PL_ARCreditBlockOnOverdueINV.PL_ARCreditBlockOnOverdueINV_NoBlock && decOverDue > 0 && decOverDue >= decOverDueMax && document.DocumentType == DocumentTypes.SI)
                     {
                         throw new InvalidUserOperationException(string.Format("{0} has Overdue Invoices.", mSystemVariables.PL_NameCustomer));
                     }

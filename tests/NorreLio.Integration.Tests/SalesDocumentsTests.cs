@@ -327,6 +327,14 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(3, Convert.ToInt32(company.Scalar("select count(*) from tblInvoiceDocDT where strInvDocID = 'IN-6'")));
                 Assert.Equal(138.03m, Decimal(company, "select sum(decLineTotInc) from tblInvoiceDocDT where strInvDocID = 'IN-6'"));
 
+                // An invoice 50.00 overdue blocks a new invoice only with the company option on.
+                company.Execute("insert into tblCustTrans (lngCustTrID, strCustName, decInvAmount, bitIsForeign, bitSettled, dteDueDate) values (900, 'C100', 50, 0, 0, '2026-01-01')");
+                company.Execute("insert into tblCustTransDT (lngCustTrID, decAmount, bitIsForeign) values (900, 50, 0)");
+                PostAll(company, DocumentTypes.SI, Document("7", "<dooverduecheck>True</dooverduecheck>"), 1);
+                company.Execute("update tblCoOpts set intBlockOnOverdueINV = 1");
+                Assert.Equal(0, Post(company, DocumentTypes.SI, Document("8", "<dooverduecheck>True</dooverduecheck>"), out total, out errors));
+                Assert.Contains("has Overdue Invoices", errors.Single());
+
                 // Receipts: an unknown customer, more than the invoice owes, a total that is not
                 // the amount plus the deposit.
                 Assert.Equal(0, PostReceipts(company, Receipt("", "10.00", customer: "C999"), out errors));
