@@ -146,7 +146,10 @@ namespace NorreLio.Integration.Tests
             {
                 MaintainAll<Customer>(company, "<customers>" + Customer("C1", "Red Rock", "<city>Pretoria</city><category>RET</category><email>red@example.com</email><creditlimit>500</creditlimit>") +
                                                Customer("C2", "Yellow Sun", "<contactname>Bob</contactname><field12>Twelve</field12>") + "</customers>", 2);
+                // What the update leaves out is kept as stored.
+                company.Execute("update tblCustomers set bitInvWorkflowSO = 1, intNAPrintMethod = 2, strDelMethodCode = 'ROAD', intGLNumberAR = 1100 where strCustName = 'C2'");
                 MaintainAll<Customer>(company, "<customers>" + Customer("C2", "Yellow Sun Holdings", "<city>Polokwane</city>") + "</customers>", 1);
+                Assert.Equal(new object[] { true, 2, "ROAD", 1100 }, company.Query("select bitInvWorkflowSO, intNAPrintMethod, strDelMethodCode, intGLNumberAR from tblCustomers where strCustName = 'C2'").Rows[0].ItemArray);
 
                 DataTable rows = company.Query("select strCustName, strCustDesc, strCity, strTerm, strCustCategory, strTaxCode, strEmail from tblCustomers order by strCustName");
                 Assert.Equal(2, rows.Rows.Count);

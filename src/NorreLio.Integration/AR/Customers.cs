@@ -197,6 +197,13 @@ namespace NorreLio.Integration.AR
                                 // ContractPricingName back to DBNull.
                                 customer.ContractPricingName = reader[64] != DBNull.Value ? Convert.ToString(reader[64]) : null;
                             }
+
+                            if (Common.DatabaseVersion >= 1159)
+                            {
+                                customer.InvoiceWorkflowNew = Convert.ToBoolean(reader[65]);
+                                customer.InvoiceWorkflowDA = Convert.ToBoolean(reader[66]);
+                                customer.InvoiceWorkflowSO = Convert.ToBoolean(reader[67]);
+                            }
                             // Ordinals 70 and 71 come before 68 here. The order of reads does not
                             // matter for a SqlDataReader in default sequential-by-row mode.
                             if (Common.DatabaseVersion >= 1176)
@@ -213,6 +220,31 @@ namespace NorreLio.Integration.AR
                             if (Common.DatabaseVersion >= 1179)
                             {
                                 customer.EmailOso = Convert.ToString(reader[72]);
+                            }
+
+                            // Print method, delivery method code and GL accounts may be NULL; a
+                            // NULL leaves the default value, as for the department.
+                            if (Common.DatabaseVersion >= 1206 && !reader.IsDBNull(73))
+                            {
+                                customer.NAPrintMethod = Convert.ToInt32(reader[73]);
+                            }
+
+                            if (Common.DatabaseVersion >= 1221 && !reader.IsDBNull(74))
+                            {
+                                customer.DeliveryMethodCode = Convert.ToString(reader[74]);
+                            }
+
+                            if (Common.DatabaseVersion >= 1356)
+                            {
+                                if (!reader.IsDBNull(87))
+                                {
+                                    customer.AccountGLNumberAR = Convert.ToString(reader[87]);
+                                }
+
+                                if (!reader.IsDBNull(88))
+                                {
+                                    customer.AccountGLNumberDeposit = Convert.ToString(reader[88]);
+                                }
                             }
                         }
 
