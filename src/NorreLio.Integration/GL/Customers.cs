@@ -240,8 +240,7 @@ namespace NorreLio.Integration.GL
 				
 				#region GET CUSTOMER SALESPERSON OVERRIDE
 				
-				// The salesperson query runs, but its result is not stored anywhere on the
-				// customer.
+				// With no link row the customer gets an empty SalesPerson, as AR Customers does.
 				command = new SqlCommand("select strSalesName from tblCustomerSales where strCustName = @strCustName", connection);
 				command.Parameters.AddWithValue("@strCustName", customerNumber);
 
@@ -249,7 +248,8 @@ namespace NorreLio.Integration.GL
 				if (transaction != null) { command.Transaction = transaction; }
 
 				// Execute the command
-				command.ExecuteScalar();
+				object salesName = command.ExecuteScalar();
+				result.SalesPerson = (salesName != null) ? SalesPersons.GetDetails(salesName.ToString(), ref connection, ref transaction, true) : new SalesPerson();
 
 				#endregion
 			}
