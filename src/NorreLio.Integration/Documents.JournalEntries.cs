@@ -69,10 +69,9 @@ namespace NorreLio.Integration
 										throw new InvalidUserOperationException("Document Date is required.");
 									}
 									DateTime dtDate = Common.DefaultDate;
-									DateTime.TryParse(detail.InnerText, out dtDate);
-									// A failed parse leaves DateTime.MinValue, because TryParse
-									// overwrites the out value. The round trip through the short
-									// date string drops the time of day.
+									dtDate = MapDate(detail.InnerText);
+									// Text that does not parse is rejected. The round trip through
+									// the short date string drops the time of day.
 									journalEntry.DocumentDate = Convert.ToDateTime(dtDate.ToShortDateString());
 									break;
 								case "comment":
@@ -556,11 +555,11 @@ namespace NorreLio.Integration
 							else
 							{
 
-								// Foreign lines use the line's own exchange rate, not the header
-								// rate. For example, a debit of 50 at a line rate of 2 gives Debit
-								// 100 and DebitF 50.
-								journalLine.Debit = lineDebit * journalLine.LineExchangeRate; // Foreign to home
-								journalLine.Credit = lineCredit * journalLine.LineExchangeRate;
+								// Foreign lines are GL lines, which take no line rate, so they
+								// convert at the header rate. For example, a debit of 50 at a rate
+								// of 2 gives Debit 100 and DebitF 50.
+								journalLine.Debit = lineDebit * journalEntry.ExchangeRate; // Foreign to home
+								journalLine.Credit = lineCredit * journalEntry.ExchangeRate;
 								journalLine.DebitF = lineDebit;
 								journalLine.CreditF = lineCredit;
 							}

@@ -142,6 +142,8 @@ namespace NorreLio.Integration.Tests
 
                 // A date outside the current and the last financial year is refused at posting.
                 Assert.Contains("out of range", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-C", "5000", "1000", "100", "100", "2020-06-30")), "ProcessJournalEntry"));
+                // A date that is not a date is refused by the mapper.
+                Assert.Contains("Document Date", DocumentJob.Error(DocumentJob.Open(company), "MapJournalEntriesNew", JournalArgs(JournalEntry("JE-D", "5000", "1000", "100", "100", "soon")), "ProcessJournalEntry"));
                 Assert.Equal(0m, DocumentJob.Decimal(company, "select count(*) from tblJournalEntryDoc"));
 
                 // An exchange rate that is not a number is refused, and the entries after it are still posted.
@@ -165,6 +167,13 @@ namespace NorreLio.Integration.Tests
                 PostJournals(company, "<journalEntry><docno>JE-T</docno><docdate>" + Today + "</docdate><comment>Tax on sales</comment><currencycode>USD</currencycode><exchangerate>1</exchangerate><lines>" +
                                       "<line><module>GL</module><lineno>1</lineno><accountnumber>2300</accountnumber><debit>0</debit><credit>30</credit><glaccountnumber>4000</glaccountnumber><taxcode>01</taxcode><amountexcl>200</amountexcl></line></lines></journalEntry>", 1);
                 Assert.Equal(30m, DocumentJob.Net(company, "JE-T", 4000));
+
+                // The lines of an entry in euro at 2 are 2 to 1 at home, as its totals are.
+                Documents documents = DocumentJob.Open(company);
+                company.Execute("insert into tblCurrency (strCurrency, strCurrencyName, strSymbol, strThousandsSep, strDecimalSymbol, intDecimals, strCentsName) values ('EUR', 'Euro', 'E', ',', '.', 2, 'Cent')");
+                object[] euro = JournalArgs(JournalEntry("JE-E", "5000", "1000", "5", "5").Replace("USD</currencycode><exchangerate>1<", "EUR</currencycode><exchangerate>2<"));
+                GL.JournalEntry entry = ((List<GL.JournalEntry>)Private.Call(documents, "MapJournalEntriesNew", euro)).Single();
+                Assert.Equal(new[] { 10m, 10m }, new[] { entry.Lines[0].Debit, entry.Lines[1].Credit });
             }
         }
 
