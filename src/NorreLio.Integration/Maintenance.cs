@@ -380,9 +380,9 @@ namespace NorreLio.Integration
                 // The child elements, by contrast, are matched in lower case.
                 XmlNodeList vendorNodes = Doc.GetElementsByTagName("vendor");
                 Vendor vend = null;
-                try
+                foreach (XmlNode nodeA in vendorNodes)
                 {
-                    foreach (XmlNode nodeA in vendorNodes)
+                    try
                     {
                         // A fresh Vendor is created for each vendor element, but the number case
                         // replaces it with the object returned by Vendors.GetDetails. Any field
@@ -963,13 +963,13 @@ namespace NorreLio.Integration
                         // elements has passed.
                         vendList.Add(vend);
                     }
-                }
-                catch (Exception ex)
-                {
-                    // Only the vendor in progress when the exception was thrown is moved to the
-                    // invalid list, with the exception's message.
-                    vend.ErrorMessage = ex.Message;
-                    inValidVendList.Add(vend);
+                    catch (Exception ex)
+                    {
+                        // Only the vendor in progress when the exception was thrown is moved to the
+                        // invalid list, with the exception's message.
+                        vend.ErrorMessage = ex.Message;
+                        inValidVendList.Add(vend);
+                    }
                 }
             }
             catch (Exception ex)
@@ -1060,9 +1060,9 @@ namespace NorreLio.Integration
                 // "customer" is matched exactly, including case, at any depth.
                 XmlNodeList customerNodes = Doc.GetElementsByTagName("customer");
                 Customer cust = null;
-                try
+                foreach (XmlNode nodeA in customerNodes)
                 {
-                    foreach (XmlNode nodeA in customerNodes)
+                    try
                     {
                         cust = new Customer();
                         // Index of the shippinglocations child element, if there is one. -1 means
@@ -1857,13 +1857,13 @@ namespace NorreLio.Integration
                         // valid list.
                         custList.Add(cust);
                     }
-                }
-                catch (Exception ex)
-                {
-                    // Only the customer in progress when the exception was thrown is moved to the
-                    // invalid list.
-                    cust.ErrorMessage = ex.Message;
-                    inValidCustList.Add(cust);
+                    catch (Exception ex)
+                    {
+                        // Only the customer in progress when the exception was thrown is moved to the
+                        // invalid list.
+                        cust.ErrorMessage = ex.Message;
+                        inValidCustList.Add(cust);
+                    }
                 }
             }
             catch (Exception ex)
@@ -1946,9 +1946,9 @@ namespace NorreLio.Integration
                 // matched in lower case.
                 XmlNodeList salesPersonNodes = Doc.GetElementsByTagName("salesPerson");
                 SalesPerson salesPerson = null;
-                try
+                foreach (XmlNode nodeA in salesPersonNodes)
                 {
-                    foreach (XmlNode nodeA in salesPersonNodes)
+                    try
                     {
                         // Replaced by the lookup in the salesname case, so fields from elements
                         // before <salesName> are not carried over.
@@ -2108,13 +2108,13 @@ namespace NorreLio.Integration
                         // Only a sales person whose fields all passed reaches the valid list.
                         salesPersonList.Add(salesPerson);
                     }
-                }
-                catch (Exception ex)
-                {
-                    // Only the sales person in progress when the exception was thrown is moved to
-                    // the invalid list.
-                    salesPerson.ErrorMessage = ex.Message;
-                    invalidSalesPersonList.Add(salesPerson);
+                    catch (Exception ex)
+                    {
+                        // Only the sales person in progress when the exception was thrown is moved to
+                        // the invalid list.
+                        salesPerson.ErrorMessage = ex.Message;
+                        invalidSalesPersonList.Add(salesPerson);
+                    }
                 }
             }
             catch (Exception ex)
@@ -2196,9 +2196,9 @@ namespace NorreLio.Integration
                 // "inventoryItem" is matched exactly, including case.
                 XmlNodeList itemNodes = Doc.GetElementsByTagName("inventoryItem");
                 InventoryItem invItem = null;
-                try
+                foreach (XmlNode nodeA in itemNodes)
                 {
-                    foreach (XmlNode nodeA in itemNodes)
+                    try
                     {
                         // Replaced by the lookup in the partnumber case, so fields from elements
                         // before <partNumber> are not carried over.
@@ -2715,13 +2715,13 @@ namespace NorreLio.Integration
                         // Only an item whose fields all passed reaches the valid list.
                         invItemList.Add(invItem);
                     }
-                }
-                catch (Exception ex)
-                {
-                    // Only the item in progress when the exception was thrown is moved to the
-                    // invalid list.
-                    invItem.ErrorMessage = ex.Message;
-                    invalidItemsList.Add(invItem);
+                    catch (Exception ex)
+                    {
+                        // Only the item in progress when the exception was thrown is moved to the
+                        // invalid list.
+                        invItem.ErrorMessage = ex.Message;
+                        invalidItemsList.Add(invItem);
+                    }
                 }
             }
             catch (Exception ex)

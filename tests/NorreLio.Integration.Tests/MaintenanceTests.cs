@@ -230,6 +230,24 @@ namespace NorreLio.Integration.Tests
         }
 
         [Fact]
+        public void ARefusedRecordLeavesTheRestOfItsBatch()
+        {
+            using (TestCompany company = NewCompany())
+            {
+                int total;
+                List<string> errors;
+                Assert.Equal(1, Maintain<Vendor>(company, "<vendors>" + Vendor("V1", new string('n', 201)) + Vendor("V2", "Green Leaf") + "</vendors>", out total, out errors));
+                Assert.Equal(2, total);
+                Assert.Equal(1, Maintain<Customer>(company, "<customers>" + Customer("C1", "Red Rock", "<email>" + new string('e', 251) + "</email>") + Customer("C2", "Yellow Sun") + "</customers>", out total, out errors));
+                Assert.Equal(2, total);
+                Assert.Equal(1, Maintain<SalesPerson>(company, "<salesPersons><salesPerson><salesName>" + new string('s', 51) + "</salesName></salesPerson><salesPerson><salesName>Ben</salesName></salesPerson></salesPersons>", out total, out errors));
+                Assert.Equal(2, total);
+                Assert.Equal(1, Maintain<InventoryItem>(company, "<inventoryItems>" + Item("P1", new string('d', 501), "ITEM") + Item("P2", "Widget", "ITEM") + "</inventoryItems>", out total, out errors));
+                Assert.Equal(2, total);
+            }
+        }
+
+        [Fact]
         public void UnknownCodesFallBackOrAreRefused()
         {
             using (TestCompany company = NewCompany())
