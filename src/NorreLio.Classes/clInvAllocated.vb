@@ -687,6 +687,21 @@ Public Class clInvAllocated
                                         "GROUP BY tblOrderDocDT.strPartNumber "
 
                 SQLAlloc = SQLAlloc & "UNION ALL "
+                SQLAlloc = SQLAlloc & "SELECT tblInvIntReqDocDT.strPartNumber, sum(tblInvIntReqDocDT.decQty) AS decQty from tblInvIntReqDocDT INNER JOIN tblInvIntReqDoc " & _
+                    "on tblInvIntReqDocDT.strInvIntReqDocID = tblInvIntReqDoc.strInvIntReqDocID " & _
+                    "WHERE (tblInvIntReqDocDT.strPartNumber IN ("
+
+                If allocationSource = mEnums.PL_AllocationSource.OpenOrder Then
+                    SQLAlloc = SQLAlloc & "SELECT strPartNumber FROM tblOrderDocDT " & _
+                    "WHERE strOrdDocID = @SQstrOrdDocID"
+                ElseIf allocationSource = mEnums.PL_AllocationSource.OpenRequistion Then
+                    SQLAlloc = SQLAlloc & "SELECT strPartNumber FROM tblInvIntReqDocDT " & _
+                                        "WHERE strInvIntReqDocID = @SQstrOrdDocID"
+                End If
+
+                SQLAlloc = SQLAlloc & ")) AND (tblInvIntReqDoc.bitCleared = 0) GROUP BY tblInvIntReqDocDT.strPartNumber "
+
+                SQLAlloc = SQLAlloc & "UNION ALL "
                 SQLAlloc = SQLAlloc & "SELECT tblWSProcessDocDT.PartNumber, sum(tblWSProcessDocDT.QtyRemaining) AS decQty from tblWSProcessDocDT INNER JOIN tblWSProcessDoc " & _
                     "ON tblWSProcessDoc.ProcessDocID = tblWSProcessDocDT.ProcessDocID " & _
                     "WHERE (tblWSProcessDocDT.PartNumber IN ("
@@ -699,7 +714,7 @@ Public Class clInvAllocated
                                         "WHERE strInvIntReqDocID = @SQstrOrdDocID"
                 End If
 
-                SQLAlloc = SQLAlloc & ")) AND (tblWSProcessDoc.Cleared = 0) GROUP BY tblWSProcessDocDT.PartNumber"
+                SQLAlloc = SQLAlloc & ")) AND (tblWSProcessDoc.Cleared = 0) AND (tblWSProcessDoc.JobStatusType = 2) GROUP BY tblWSProcessDocDT.PartNumber"
 
                 SQLAlloc = SQLAlloc & ") Z GROUP BY Z.strPartNumber"
             End If
@@ -838,7 +853,7 @@ Public Class clInvAllocated
 
         ' Schema 1325 and above. It counts the same sources as 1324 plus open transfer orders
         ' (tblInvTrfOrdDoc) and order BOM component lines (tblOrderDocDTBOM). Parts with
-        ' bitAutoBuild set are left out of the order-line leg of the per-location query.
+        ' bitAutoBuild set are left out of the order-line leg of both queries.
         ' Unlike the two earlier branches, this path runs no statement that resets decAlloc or
         ' decSumAlloc before writing.
         If DatabaseVersion >= 1325 Then
@@ -1152,8 +1167,10 @@ Public Class clInvAllocated
                 SQLAlloc = SQLAlloc & strWhere
                 SQLAlloc = SQLAlloc & " AND (tblOrderDoc.bitCleared = 0) AND (tblOrderDoc.intDocType in (1,3)) " & _
                                         "AND (tblOrderDocDT.strPartNumber IN (SELECT strPartNumber FROM tblInv " & _
-                                    "WHERE intType = 1 AND bitOtherCmp = 0)) " & _
+                                    "WHERE intType = 1 AND bitOtherCmp = 0 AND bitAutoBuild = 0)) " & _
                                         "GROUP BY tblOrderDocDT.strPartNumber "
+                SQLAlloc = SQLAlloc & "UNION ALL "
+                SQLAlloc = SQLAlloc & "SELECT tblOrderDocDTBOM.strPartItemNumber,SUM(tblOrderDocDTBOM.decQty) AS decQty FROM tblOrderDoc inner join tblOrderDocDT on tblOrderDoc.strOrdDocID = tblOrderDocDT.strOrdDocID inner join tblOrderDocDTBOM on tblOrderDocDTBOM.strOrdDocID = tblOrderDocDT.strOrdDocID AND tblOrderDocDTBOM.intMainLineNo = tblOrderDocDT.intLineNo WHERE tblOrderDoc.bitCleared = 0 and tblOrderDoc.strOrdDocID = @SQstrOrdDocID GROUP BY tblOrderDocDTBOM.strPartItemNumber "
                 SQLAlloc = SQLAlloc & "UNION ALL "
                 SQLAlloc = SQLAlloc & "SELECT tblInvIntReqDocDT.strPartNumber, SUM(tblInvIntReqDocDT.decQty) AS decQty FROM tblInvIntReqDocDT INNER JOIN tblInvIntReqDoc " & _
                     "ON tblInvIntReqDocDT.strInvIntReqDocID = tblInvIntReqDoc.strInvIntReqDocID " & _
@@ -1261,14 +1278,14 @@ Public Class clInvAllocated
                     End If
                 End If
 
-                SQLAlloc = SQLAlloc & ")) AND (tblWSProcessDoc.Cleared = 0) GROUP BY tblWSProcessDocDT.PartNumber"
+                SQLAlloc = SQLAlloc & ")) AND (tblWSProcessDoc.Cleared = 0) AND (tblWSProcessDoc.JobStatusType = 2) GROUP BY tblWSProcessDocDT.PartNumber"
 
                 SQLAlloc = SQLAlloc & ") Z GROUP BY Z.strPartNumber"
             End If
 
             cmdAllocated.CommandText = SQLAlloc
-            ' The only place @SQstrOrdDocID is bound on cmdAllocated in this branch. The
-            ' part-set SQL built above does not reference it.
+            ' The only place @SQstrOrdDocID is bound on cmdAllocated in this branch. Both
+            ' paths reference it in their BOM leg.
             cmdAllocated.Parameters.AddWithValue("@SQstrOrdDocID", DocNumber)
 
             Using drOO As SqlDataReader = cmdAllocated.ExecuteReader

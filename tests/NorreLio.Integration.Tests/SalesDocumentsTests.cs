@@ -213,6 +213,36 @@ namespace NorreLio.Integration.Tests
                 XmlDocument reply = new XmlDocument();
                 reply.LoadXml("<documentEnquiries>" + (string)build[2] + "</documentEnquiries>");
                 Assert.Equal(new[] { "SO-1", "SO-2" }, reply.SelectNodes("//document/docNo").Cast<XmlNode>().Select(n => n.InnerText));
+
+                // Older schemas: the part total counts what the location total counts, an open
+                // requisition of 3 but not a workshop job of 5 that is not yet in status 2.
+                company.Execute("insert into tblInvIntReqDoc (strLocName, strInvIntReqDocID, bitCleared) values ('MAIN', 'RQ-1', 0)");
+                company.Execute("insert into tblInvIntReqDocDT (strPartNumber, decQty, strInvIntReqDocID) values ('P1', 3, 'RQ-1')");
+                company.Execute("insert into tblWSProcessDoc (ProcessDocID, Cleared, JobStatusType) values ('WS-1', 0, 1)");
+                company.Execute("insert into tblWSProcessDocDT (PartNumber, Location, QtyRemaining, ProcessDocID) values ('P1', 'MAIN', 5, 'WS-1')");
+                SqlConnection connection = company.Connection;
+                connection.Open();
+                SqlTransaction transaction;
+                foreach (int version in new[] { 1324, 1325 })
+                {
+                    transaction = connection.BeginTransaction();
+                    new clInvAllocated().SyncAllocated(ref connection, ref transaction, false, "SO-1", null, version);
+                    transaction.Commit();
+                    Assert.Equal(7m, Decimal(company, "select decAlloc from tblInvExt where strPartNumber = 'P1' and strLocName = 'MAIN'"));
+                    Assert.Equal(7m, Decimal(company, "select decSumAlloc from tblInv where strPartNumber = 'P1'"));
+                }
+                // A part set: auto-build P2 is left out, and a component of 2 on SO-1 counts.
+                company.Execute("update tblInv set bitAutoBuild = 1 where strPartNumber = 'P2'");
+                company.Execute("insert into tblOrderDocDTBOM (strPartItemNumber, strLocName, decQty, strOrdDocID, intMainLineNo) values ('P1', 'MAIN', 2, 'SO-1', 2)");
+                DataSet parts = new DataSet();
+                parts.Tables.Add().Columns.AddRange(new[] { new DataColumn(), new DataColumn() });
+                parts.Tables[0].Rows.Add("P1", "MAIN");
+                parts.Tables[0].Rows.Add("P2", "MAIN");
+                transaction = connection.BeginTransaction();
+                new clInvAllocated().SyncAllocated(ref connection, ref transaction, true, "SO-1", parts, 1325);
+                transaction.Commit();
+                Assert.Equal(9m, Decimal(company, "select decSumAlloc from tblInv where strPartNumber = 'P1'"));
+                Assert.Equal(0m, Decimal(company, "select decSumAlloc from tblInv where strPartNumber = 'P2'"));
             }
         }
 
