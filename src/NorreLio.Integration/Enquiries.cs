@@ -31,8 +31,8 @@ namespace NorreLio.Integration
 		/// <returns>The vendors xml string.</returns>
 		public string GetVendors(string settingName, string xmlString)
 		{
-			// SettingName is static and shared, and so are connection and transaction. Calls on
-			// different threads use the same values.
+			// SettingName is static and shared, so calls on different threads use the same value.
+			// Connection and transaction are kept per thread.
 			Common.SettingName = settingName;
 			string resultXmlString = string.Empty;
 			try
@@ -43,7 +43,7 @@ namespace NorreLio.Integration
 				{
 					return resultXmlString;
 				}
-				// The static connection field is replaced on every call and passed by ref to the
+				// The thread's connection field is replaced on every call and passed by ref to the
 				// lookup helpers.
 				connection = Common.GetSqlConnection();
 				if (!Common.CheckAPICompatibility(connection, out resultXmlString))
@@ -1733,6 +1733,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -1745,7 +1746,7 @@ namespace NorreLio.Integration
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_VEND_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
 				// The XmlTextWriter writes no root element and no declaration. The caller wraps
 				// these fragments in its own header and closing tag.
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -1901,7 +1902,11 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
-				// Runs on success and on failure, so a half-written file is also removed.
+				// Runs on success and on failure, so a half-written file is also closed and removed.
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -1922,6 +1927,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -1932,7 +1938,7 @@ namespace NorreLio.Integration
 				// The document type is part of the file name, so the purchase and sales builders
 				// write to different files for each type.
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), documentType.ToString(), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -2031,7 +2037,7 @@ namespace NorreLio.Integration
 					textWriter.WriteEndElement();
 					textWriter.WriteStartElement("department");
 					// A database lookup is made for each document while it is written, using the
-					// shared connection.
+					// thread's connection.
 					textWriter.WriteValue(Departments.GetDepartmentName(document.Department, ref connection, ref transaction));
 					textWriter.WriteEndElement();
 					textWriter.WriteStartElement("field01");
@@ -2356,6 +2362,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -2701,6 +2711,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -2709,7 +2720,7 @@ namespace NorreLio.Integration
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -2966,6 +2977,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -3214,6 +3229,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -3222,7 +3238,7 @@ namespace NorreLio.Integration
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), documentType.ToString(), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -3688,6 +3704,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -3707,6 +3727,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -3715,7 +3736,7 @@ namespace NorreLio.Integration
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_CAT_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -3771,6 +3792,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -3824,6 +3849,12 @@ namespace NorreLio.Integration
 				}
 				catch (Exception exception)
 				{
+					// Before the first category is read there is nothing to hold the message, so the
+					// error goes to the caller.
+					if (category == null)
+					{
+						throw;
+					}
 					category.ErrorMessage = exception.Message;
 				}
 			}
@@ -3844,6 +3875,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -3852,7 +3884,7 @@ namespace NorreLio.Integration
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_CAT_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -3896,6 +3928,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -3915,6 +3951,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -3923,7 +3960,7 @@ namespace NorreLio.Integration
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_LOC_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -3970,6 +4007,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -4021,6 +4062,12 @@ namespace NorreLio.Integration
 				}
 				catch (Exception exception)
 				{
+					// Before the first item is read there is nothing to hold the message, so the
+					// error goes to the caller.
+					if (inventoryItem == null)
+					{
+						throw;
+					}
 					inventoryItem.ErrorMessage = exception.Message;
 				}
 			}
@@ -4213,16 +4260,6 @@ namespace NorreLio.Integration
 							textWriter.WriteEndElement();
 						}
 						textWriter.WriteEndElement();
-						textWriter.WriteStartElement("images");
-						foreach (ItemImage image in item.ItemImages)
-						{
-							textWriter.WriteStartElement("image");
-							textWriter.WriteElementString("id", image.ID.ToString());
-							textWriter.WriteElementString("data", image.Data.ToString());
-							textWriter.WriteElementString("isDefault", image.IsDefault.ToString());
-							textWriter.WriteEndElement();
-						}
-						textWriter.WriteEndElement();
 						textWriter.WriteEndElement();
 					}
 					textWriter.WriteEndElement();
@@ -4290,6 +4327,12 @@ namespace NorreLio.Integration
 				}
 				catch (Exception exception)
 				{
+					// Before the first adjustment is read there is nothing to hold the message, so the
+					// error goes to the caller.
+					if (adjustment == null)
+					{
+						throw;
+					}
 					adjustment.ErrorMessage = exception.Message;
 				}
 			}
@@ -4310,6 +4353,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -4320,7 +4364,7 @@ namespace NorreLio.Integration
 				// This uses the same ENQUIRIES_INV_ file name pattern as the inventory items
 				// builder.
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -4388,6 +4432,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -4407,6 +4455,7 @@ namespace NorreLio.Integration
 			bool result = false;
 			string resultXml = string.Empty;
 			string tempFilePath = string.Empty;
+			XmlTextWriter textWriter = null;
 			try
 			{
 				string xmlDirectoryPath = string.Format("{0}\\Obberen\\XML\\", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData));
@@ -4415,7 +4464,7 @@ namespace NorreLio.Integration
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
 				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_TENDERTYPES_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
-				XmlTextWriter textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
+				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
 				textWriter.IndentChar = '\t';
@@ -4457,6 +4506,10 @@ namespace NorreLio.Integration
 			}
 			finally
 			{
+				if (textWriter != null)
+				{
+					textWriter.Close();
+				}
 				if (File.Exists(tempFilePath))
 				{
 					File.Delete(tempFilePath);
@@ -4466,11 +4519,14 @@ namespace NorreLio.Integration
 			return result;
 		}
 		/// <summary>
-		/// These are static fields, so every instance and every thread shares one connection and
-		/// transaction. Each enquiry overwrites the connection, and transaction is only ever passed
-		/// by ref to the helpers.
+		/// These are static fields kept per thread, so every instance on a thread shares one
+		/// connection and transaction, and enquiries on other threads do not touch them. Each
+		/// enquiry overwrites the connection, and transaction is only ever passed by ref to the
+		/// helpers.
 		/// </summary>
+		[ThreadStatic]
 		private static SqlConnection connection = null;
+		[ThreadStatic]
 		private static SqlTransaction transaction = null;
 	}
 }

@@ -1,8 +1,11 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Data.SqlClient;
+using System.IO;
 using System.Linq;
 using System.Xml;
+using NorreLio.Classes;
 using NorreLio.Integration.Inv;
 using Xunit;
 
@@ -75,6 +78,11 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(new[] { "V2" }, Values(listed, "//vendor/number"));
                 listed = Reply(enquiries, "vendorEnquiries", "BuildVendorsXML", Map(enquiries, "MapVendors", "<vendors><vendor><city>Durban</city></vendor></vendors>"));
                 Assert.Equal("2", listed.DocumentElement.GetAttribute("total"));
+
+                // A vendor without its term fails the build, and the writer's file is closed.
+                int openFiles = Directory.GetFiles("/proc/self/fd").Length;
+                Assert.False((bool)Private.Call(enquiries, "BuildVendorsXML", new List<AP.Vendor> { new AP.Vendor() }, null));
+                Assert.Equal(openFiles, Directory.GetFiles("/proc/self/fd").Length);
             }
         }
 
@@ -180,6 +188,7 @@ namespace NorreLio.Integration.Tests
             using (TestCompany company = CompanyWithItems())
             {
                 company.Execute("update tblInv set decSumValue = 67.5 where strPartNumber = 'P2'");
+                company.Execute("insert into tblInvImg values (1, 'P2', @p0, 1)", new byte[] { 1, 2, 3 });
                 Enquiries enquiries = company.Attach(new Enquiries());
                 SqlConnection connection = company.Connection;
                 SqlTransaction transaction = null;
@@ -193,6 +202,8 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(new[] { "Gadget" }, Values(listed, "//inventoryItem/description"));
                 Assert.Equal(12.5m, decimal.Parse(listed.SelectSingleNode("//pricelist[name='Retail']/sellingPrice").InnerText));
                 Assert.Equal(67.5m, decimal.Parse(listed.SelectSingleNode("//sumOnHandValue").InnerText));
+                Assert.Equal(new[] { "AQID" }, Values(listed, "//images/image/data"));
+                Assert.Equal("Part Number is required.", Assert.Throws<InvalidUserOperationException>(() => Map(enquiries, "MapInventoryItems", "<inventoryItems><inventoryItem><partNumber /></inventoryItem></inventoryItems>")).Message);
 
                 XmlDocument webstore = Reply(enquiries, null, "BuildInventoryItemsXML", InventoryItems.GetWebstoreItems(ref connection, ref transaction));
                 Assert.Equal(new[] { "P2" }, Values(webstore, "//inventoryItem/partNumber"));
@@ -212,6 +223,7 @@ namespace NorreLio.Integration.Tests
 
                 XmlDocument byCategory = Reply(enquiries, null, "BuildInventoryItemsXML", InventoryItems.GetItemsByCategories(Map(enquiries, "MapInventoryCategories", request).Cast<Category>().ToList(), ref connection, ref transaction));
                 Assert.Equal(new[] { "P1", "P2" }, Values(byCategory, "//inventoryItem/partNumber").OrderBy(n => n).ToArray());
+                Assert.Equal("Category Name is required.", Assert.Throws<InvalidUserOperationException>(() => Map(enquiries, "MapInventoryCategories", "<categories><category><categoryName /></category></categories>")).Message);
 
                 XmlDocument webstore = Reply(enquiries, null, "BuildInventoryItemsXML", InventoryItems.GetWebstoreItemsByCategories(Map(enquiries, "MapInventoryCategories", request).Cast<Category>().ToList(), ref connection, ref transaction));
                 Assert.Equal(new[] { "P2" }, Values(webstore, "//inventoryItem/partNumber"));
@@ -242,6 +254,7 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(new[] { "Damage" }, Values(listed, "//comment"));
                 Assert.Equal(new[] { "P1", "P2" }, Values(listed, "//line/partNumber"));
                 Assert.Equal("2", listed.SelectSingleNode("//department").InnerText);
+                Assert.Equal("Document Number is required.", Assert.Throws<InvalidUserOperationException>(() => Map(enquiries, "MapInventoryAjustments", "<inventoryAdjustments><inventoryAdjustment><docNumber /></inventoryAdjustment></inventoryAdjustments>")).Message);
             }
         }
 
