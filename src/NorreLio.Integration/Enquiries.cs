@@ -301,6 +301,7 @@ namespace NorreLio.Integration
 				{
 					document.ErrorMessage = exception.Message;
 					invalidDocuments.Add(document);
+					throw;
 				}
 			}
 			catch (Exception ex)
@@ -1574,8 +1575,8 @@ namespace NorreLio.Integration
 									}
 									if (nestedXmlNode.InnerText.Length > 0)
 									{
-										// Vendor terms are looked up with Module.AR.
-										vendor.Term = Terms.GetDetails(Module.AR, nestedXmlNode.InnerText, ref connection, ref transaction);
+										// Vendor terms are looked up with Module.AP.
+										vendor.Term = Terms.GetDetails(Module.AP, nestedXmlNode.InnerText, ref connection, ref transaction);
 									}
 									break;
 								case "category":
@@ -1714,6 +1715,7 @@ namespace NorreLio.Integration
 				catch (Exception exception)
 				{
 					vendor.ErrorMessage = exception.Message;
+					throw;
 				}
 			}
 			catch (Exception ex)
@@ -2692,6 +2694,7 @@ namespace NorreLio.Integration
 				catch (Exception exception)
 				{
 					customer.ErrorMessage = exception.Message;
+					throw;
 				}
 			}
 			catch (Exception ex)
@@ -3208,6 +3211,7 @@ namespace NorreLio.Integration
 				{
 					document.ErrorMessage = exception.Message;
 					invalidDocuments.Add(document);
+					throw;
 				}
 			}
 			catch (Exception ex)

@@ -83,6 +83,15 @@ namespace NorreLio.Integration.Tests
                 int openFiles = Directory.GetFiles("/proc/self/fd").Length;
                 Assert.False((bool)Private.Call(enquiries, "BuildVendorsXML", new List<AP.Vendor> { new AP.Vendor() }, null));
                 Assert.Equal(openFiles, Directory.GetFiles("/proc/self/fd").Length);
+
+                // An unknown term searches by the vendors' default term, not the customers'.
+                company.Execute("insert into tblTerms values ('N30', 0, 30, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0)");
+                company.Execute("insert into tblTerms values ('N60', 0, 60, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0)");
+                company.Execute("update tblVendors set strTerm = case strVendName when 'V1' then 'N60' else 'N30' end");
+                Assert.Equal(new[] { "V1" }, Values(Reply(enquiries, "vendorEnquiries", "BuildVendorsXML", Map(enquiries, "MapVendors", "<vendors><vendor><term>N90</term></vendor></vendors>")), "//vendor/number"));
+
+                // A vendor that fails a field check fails the enquiry with its message.
+                Assert.Equal("The max length for city is 50.", Assert.Throws<NorreLio.Classes.InvalidUserOperationException>(() => Map(enquiries, "MapVendors", "<vendors><vendor><city>" + new string('x', 51) + "</city></vendor><vendor><number>V1</number></vendor></vendors>")).Message);
             }
         }
 
@@ -105,6 +114,7 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(new[] { "C1" }, Values(listed, "//customer/number"));
                 listed = Reply(enquiries, "customerEnquiries", "BuildCustomersXML", Map(enquiries, "MapCustomers", "<customers><customer><city>Polokwane</city></customer></customers>"));
                 Assert.Equal(new[] { "C2" }, Values(listed, "//customer/number"));
+                Assert.Equal("The max length for city is 50.", Assert.Throws<NorreLio.Classes.InvalidUserOperationException>(() => Map(enquiries, "MapCustomers", "<customers><customer><city>" + new string('x', 51) + "</city></customer><customer><number>C1</number></customer></customers>")).Message);
             }
         }
 

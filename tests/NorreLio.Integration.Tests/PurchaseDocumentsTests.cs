@@ -166,6 +166,9 @@ namespace NorreLio.Integration.Tests
                 List<AP.Document> listed = new Documents().GetPurchaseQuotesOrOrders(company.Connection, (List<AP.Document>)Private.Call(enquiries, "MapPurchaseDocuments", args));
                 Assert.Equal("PO-2", listed.Single().DocumentNumber);
                 Assert.Equal(220m, listed[0].SubTotal);
+                // A document that fails a field check fails the enquiry with its message.
+                args[0] = "<documents><document><docno>1</docno><reference>" + new string('x', 51) + "</reference></document><document><docno>2</docno></document></documents>";
+                Assert.Equal("The max length for reference is 50.", Assert.Throws<InvalidUserOperationException>(() => Private.Call(enquiries, "MapPurchaseDocuments", args)).Message);
 
                 List<AP.Document> ranged = new Documents().GetPurchaseQuotesOrOrders(company.Connection, DocumentTypes.PO, DateTime.Today, DateTime.Today);
                 object[] build = { ranged, DocumentTypes.PO, null };

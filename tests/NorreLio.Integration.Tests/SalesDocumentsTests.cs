@@ -206,6 +206,9 @@ namespace NorreLio.Integration.Tests
                 List<AR.Document> listed = new Documents().GetSalesQuotesOrOrders(company.Connection, (List<AR.Document>)Private.Call(enquiries, "MapSalesDocuments", args));
                 Assert.Equal("SO-2", listed.Single().DocumentNumber);
                 Assert.Equal(120m, listed[0].SubTotal);
+                // A document that fails a field check fails the enquiry with its message.
+                args[0] = "<documents><document><docno>1</docno><reference>" + new string('x', 51) + "</reference></document><document><docno>2</docno></document></documents>";
+                Assert.Equal("The max length for reference is 50.", Assert.Throws<InvalidUserOperationException>(() => Private.Call(enquiries, "MapSalesDocuments", args)).Message);
 
                 List<AR.Document> ranged = new Documents().GetSalesQuotesOrOrders(company.Connection, DocumentTypes.SO, DateTime.Today, DateTime.Today);
                 object[] build = { ranged, DocumentTypes.SO, null };
