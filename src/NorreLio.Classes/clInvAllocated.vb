@@ -854,8 +854,8 @@ Public Class clInvAllocated
         ' Schema 1325 and above. It counts the same sources as 1324 plus open transfer orders
         ' (tblInvTrfOrdDoc) and order BOM component lines (tblOrderDocDTBOM). Parts with
         ' bitAutoBuild set are left out of the order-line leg of both queries.
-        ' Unlike the two earlier branches, this path runs no statement that resets decAlloc or
-        ' decSumAlloc before writing.
+        ' For a single document, decAlloc and decSumAlloc of its parts are reset before the
+        ' totals are written, as in the earlier branches.
         If DatabaseVersion >= 1325 Then
             cn = connection
 
@@ -1086,9 +1086,7 @@ Public Class clInvAllocated
             cmdOOLS.CommandText = SQL
             Using drOOLS As SqlDataReader = cmdOOLS.ExecuteReader()
                 Do While drOOLS.Read
-                    ' A row that fails conversion is skipped. Because this branch does not
-                    ' reset decAlloc, that part and location keeps whatever value it held
-                    ' before the call.
+                    ' A row that fails conversion is skipped.
                     Try
                         Dim objInvOnOrderDet As New clInvOnOrderDet
                         objInvOnOrderDet.PartNumber = CStr(drOOLS(0))
@@ -1100,6 +1098,23 @@ Public Class clInvAllocated
                 Loop
                 drOOLS.Close()
             End Using
+
+            ' A part or location with no open quantity returns no row above, so without this
+            ' reset it would keep its earlier figure.
+            If UseDataSet = False Then
+                SQLZero = "SELECT strPartNumber FROM tblOrderDocDT WHERE strOrdDocID = @SQstrOrdDocID UNION ALL SELECT strPartItemNumber FROM tblOrderDocDTBOM WHERE strOrdDocID = @SQstrOrdDocID"
+                If allocationSource = mEnums.PL_AllocationSource.OpenRequistion And IsFromIBT Then
+                    SQLZero = "SELECT strPartNumber FROM tblInvTrfOrdDocDT WHERE strInvTrfOrdDocID = @SQstrOrdDocID"
+                ElseIf allocationSource = mEnums.PL_AllocationSource.OpenRequistion Then
+                    SQLZero = "SELECT strPartNumber FROM tblInvIntReqDocDT WHERE strInvIntReqDocID = @SQstrOrdDocID"
+                End If
+                cmdZero.CommandText = "UPDATE tblInvExt SET decAlloc = 0 WHERE strPartNumber IN (" & SQLZero & ")"
+                cmdZero.Parameters.AddWithValue("@SQstrOrdDocID", DocNumber)
+                cmdZero.ExecuteNonQuery()
+                cmdAllocateOO.CommandText = "UPDATE tblInv SET decSumAlloc = 0 WHERE strPartNumber IN (" & SQLZero & ")"
+                cmdAllocateOO.Parameters.AddWithValue("@SQstrOrdDocID", DocNumber)
+                cmdAllocateOO.ExecuteNonQuery()
+            End If
 
             For Each objInvOnOrderDet As clInvOnOrderDet In objInvOnOrderHead
                 ' The query above already totals every open source of the part and location,

@@ -274,6 +274,12 @@ namespace NorreLio.Integration.Tests
                 List<AR.Document> listed = new Documents().GetSalesInvoicesOrCreditNotes(company.Connection, (List<AR.Document>)Private.Call(enquiries, "MapSalesDocuments", args));
                 Assert.Equal(18m, listed.Single().VAT);
                 Assert.Equal(2, listed[0].Lines.Count);
+
+                // An invoice made from an order releases what the order allocated.
+                PostAll(company, DocumentTypes.SO, Document("9"), 1);
+                PostAll(company, DocumentTypes.SI, Document("3", "<orderorquotedocnumber>SO-9</orderorquotedocnumber>"), 1);
+                Assert.Equal(0m, Decimal(company, "select decAlloc from tblInvExt where strPartNumber = 'P1' and strLocName = 'MAIN'"));
+                Assert.Equal(0m, Decimal(company, "select decSumAlloc from tblInv where strPartNumber = 'P1'"));
             }
         }
 
