@@ -3853,13 +3853,13 @@ namespace NorreLio.Integration
 				}
 				catch (Exception exception)
 				{
-					// Before the first category is read there is nothing to hold the message, so the
-					// error goes to the caller.
-					if (category == null)
+					// The error goes to the caller, as in the other mappers; before the first
+					// category is read there is nothing else to hold the message.
+					if (category != null)
 					{
-						throw;
+						category.ErrorMessage = exception.Message;
 					}
-					category.ErrorMessage = exception.Message;
+					throw;
 				}
 			}
 			catch (Exception ex)
@@ -4066,13 +4066,13 @@ namespace NorreLio.Integration
 				}
 				catch (Exception exception)
 				{
-					// Before the first item is read there is nothing to hold the message, so the
-					// error goes to the caller.
-					if (inventoryItem == null)
+					// The error goes to the caller, as in the other mappers; before the first
+					// item is read there is nothing else to hold the message.
+					if (inventoryItem != null)
 					{
-						throw;
+						inventoryItem.ErrorMessage = exception.Message;
 					}
-					inventoryItem.ErrorMessage = exception.Message;
+					throw;
 				}
 			}
 			catch (Exception ex)
@@ -4331,13 +4331,13 @@ namespace NorreLio.Integration
 				}
 				catch (Exception exception)
 				{
-					// Before the first adjustment is read there is nothing to hold the message, so the
-					// error goes to the caller.
-					if (adjustment == null)
+					// The error goes to the caller, as in the other mappers; before the first
+					// adjustment is read there is nothing else to hold the message.
+					if (adjustment != null)
 					{
-						throw;
+						adjustment.ErrorMessage = exception.Message;
 					}
-					adjustment.ErrorMessage = exception.Message;
+					throw;
 				}
 			}
 			catch (Exception ex)
