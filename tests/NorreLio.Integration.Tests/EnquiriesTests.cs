@@ -91,7 +91,7 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(new[] { "V1" }, Values(Reply(enquiries, "vendorEnquiries", "BuildVendorsXML", Map(enquiries, "MapVendors", "<vendors><vendor><term>N90</term></vendor></vendors>")), "//vendor/number"));
 
                 // A vendor that fails a field check fails the enquiry with its message.
-                Assert.Equal("The max length for city is 50.", Assert.Throws<NorreLio.Classes.InvalidUserOperationException>(() => Map(enquiries, "MapVendors", "<vendors><vendor><city>" + new string('x', 51) + "</city></vendor><vendor><number>V1</number></vendor></vendors>")).Message);
+                Assert.Equal("The max length for city is 50.", Assert.Throws<InvalidUserOperationException>(() => Map(enquiries, "MapVendors", "<vendors><vendor><city>" + new string('x', 51) + "</city></vendor><vendor><number>V1</number></vendor></vendors>")).Message);
             }
         }
 
@@ -114,7 +114,7 @@ namespace NorreLio.Integration.Tests
                 Assert.Equal(new[] { "C1" }, Values(listed, "//customer/number"));
                 listed = Reply(enquiries, "customerEnquiries", "BuildCustomersXML", Map(enquiries, "MapCustomers", "<customers><customer><city>Polokwane</city></customer></customers>"));
                 Assert.Equal(new[] { "C2" }, Values(listed, "//customer/number"));
-                Assert.Equal("The max length for city is 50.", Assert.Throws<NorreLio.Classes.InvalidUserOperationException>(() => Map(enquiries, "MapCustomers", "<customers><customer><city>" + new string('x', 51) + "</city></customer><customer><number>C1</number></customer></customers>")).Message);
+                Assert.Equal("The max length for city is 50.", Assert.Throws<InvalidUserOperationException>(() => Map(enquiries, "MapCustomers", "<customers><customer><city>" + new string('x', 51) + "</city></customer><customer><number>C1</number></customer></customers>")).Message);
             }
         }
 
