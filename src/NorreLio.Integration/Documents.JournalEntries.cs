@@ -68,8 +68,7 @@ namespace NorreLio.Integration
 									{
 										throw new InvalidUserOperationException("Document Date is required.");
 									}
-									DateTime dtDate = Common.DefaultDate;
-									dtDate = MapDate(detail.InnerText);
+									DateTime dtDate = MapDate(detail.InnerText);
 									// Text that does not parse is rejected. The round trip through
 									// the short date string drops the time of day.
 									journalEntry.DocumentDate = Convert.ToDateTime(dtDate.ToShortDateString());
