@@ -76,8 +76,8 @@ namespace NorreLio.Integration
 				}
 
 				// The header is built by hand, and Convert.ToChar(34) supplies the double quote.
-				// The total is the list count before building. If BuildVendorsXML fails, the body
-				// is left out but the total keeps that count.
+				// The total is the list count before building. If BuildVendorsXML fails, its error
+				// is passed on.
 				resultXmlString = string.Format("<?xml version={0}1.0{0} encoding={0}utf-8{0} ?><vendorEnquiries total={0}{1}{0}>", Convert.ToChar(34), vendorList.Count);
 				string vendorsString = string.Empty;
 				if (this.BuildVendorsXML(vendorList, out vendorsString))
@@ -1729,7 +1729,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="vendors">List of vendors.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildVendorsXML(List<Vendor> vendors, out string xmlString)
 		{
 			bool result = false;
@@ -1743,9 +1743,10 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				// The file name carries only the current second. The file is read back and then
-				// deleted in finally, so nothing stays on disk after a call.
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_VEND_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				// The file name carries the current second and a new Guid, so calls made at once each
+				// write their own file. The file is read back and then deleted in finally, so nothing
+				// stays on disk after a call.
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_VEND_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				// The XmlTextWriter writes no root element and no declaration. The caller wraps
 				// these fragments in its own header and closing tag.
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
@@ -1901,6 +1902,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -1923,7 +1925,7 @@ namespace NorreLio.Integration
 		/// <param name="documents">List of documents.</param>
 		/// <param name="documentType">The document type.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildPurchaseDocumentsXML(List<NorreLio.Integration.AP.Document> documents, DocumentTypes documentType, out string xmlString)
 		{
 			bool result = false;
@@ -1939,7 +1941,7 @@ namespace NorreLio.Integration
 				}
 				// The document type is part of the file name, so the purchase and sales builders
 				// write to different files for each type.
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), documentType.ToString(), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_{1}_{2}_{3}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), documentType.ToString(), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -2361,6 +2363,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -2708,7 +2711,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="customers">List of customers.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildCustomersXML(List<Customer> customers, out string xmlString)
 		{
 			bool result = false;
@@ -2722,7 +2725,7 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -2977,6 +2980,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -3227,7 +3231,7 @@ namespace NorreLio.Integration
 		/// <param name="documents">List of documents.</param>
 		/// <param name="documentType">The document type.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildSalesDocumentsXML(List<NorreLio.Integration.AR.Document> documents, DocumentTypes documentType, out string xmlString)
 		{
 			bool result = false;
@@ -3241,7 +3245,7 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), documentType.ToString(), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_{1}_{2}_{3}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), documentType.ToString(), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -3705,6 +3709,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -3725,7 +3730,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="customerCategories">List of customer categories.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildCustomerCategoriesXML(List<NorreLio.Integration.AR.Category> customerCategories, out string xmlString)
 		{
 			bool result = false;
@@ -3739,7 +3744,7 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_CAT_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_CAT_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -3793,6 +3798,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -3873,7 +3879,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="inventoryCategories">List of inventory categories.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildInventoryCategoriesXML(List<Category> inventoryCategories, out string xmlString)
 		{
 			bool result = false;
@@ -3887,7 +3893,7 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_CAT_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_CAT_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -3929,6 +3935,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -3949,7 +3956,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="inventoryLocations">List of inventory locations.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildInventoryLocationXML(List<Location> inventoryLocations, out string xmlString)
 		{
 			bool result = false;
@@ -3963,7 +3970,7 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_LOC_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_LOC_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -4008,6 +4015,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -4086,7 +4094,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="inventoryItems">List of inventory items.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildInventoryItemsXML(List<InventoryItem> inventoryItems, out string xmlString)
 		{
 			bool result = false;
@@ -4099,7 +4107,7 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 
 				XmlWriterSettings settings = new XmlWriterSettings();
 				settings.Indent = true;
@@ -4277,6 +4285,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -4351,7 +4360,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="inventoryAdjustments">List of inventory adjustments.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildInventoryAdjustmentsXML(List<Adjustment> inventoryAdjustments, out string xmlString)
 		{
 			bool result = false;
@@ -4367,7 +4376,7 @@ namespace NorreLio.Integration
 				}
 				// This uses the same ENQUIRIES_INV_ file name pattern as the inventory items
 				// builder.
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_INV_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -4433,6 +4442,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{
@@ -4453,7 +4463,7 @@ namespace NorreLio.Integration
 		/// </summary>
 		/// <param name="tenderTypes">List of tender types.</param>
 		/// <param name="xmlString">The resultant xml string.</param>
-		/// <returns>True if values are returned in xml; otherwise false.</returns>
+		/// <returns>True if values are returned in xml; an error while building is passed on.</returns>
 		private bool BuildTenderTypesXML(List<TenderType> tenderTypes, out string xmlString)
 		{
 			bool result = false;
@@ -4467,7 +4477,7 @@ namespace NorreLio.Integration
 				{
 					Directory.CreateDirectory(xmlDirectoryPath);
 				}
-				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_TENDERTYPES_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+				tempFilePath = string.Format("{0}\\Obberen\\XML\\ENQUIRIES_TENDERTYPES_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 				textWriter = new XmlTextWriter(tempFilePath, Encoding.UTF8);
 				textWriter.Formatting = Formatting.Indented;
 				textWriter.Indentation = 1;
@@ -4507,6 +4517,7 @@ namespace NorreLio.Integration
 			{
 				result = false;
 				resultXml = string.Empty;
+				throw;
 			}
 			finally
 			{

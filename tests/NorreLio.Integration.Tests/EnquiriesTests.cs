@@ -79,10 +79,15 @@ namespace NorreLio.Integration.Tests
                 listed = Reply(enquiries, "vendorEnquiries", "BuildVendorsXML", Map(enquiries, "MapVendors", "<vendors><vendor><city>Durban</city></vendor></vendors>"));
                 Assert.Equal("2", listed.DocumentElement.GetAttribute("total"));
 
-                // A vendor without its term fails the build, and the writer's file is closed.
+                // A vendor without its term fails the build with its error, and the writer's file is closed.
                 int openFiles = Directory.GetFiles("/proc/self/fd").Length;
-                Assert.False((bool)Private.Call(enquiries, "BuildVendorsXML", new List<AP.Vendor> { new AP.Vendor() }, null));
+                Assert.Throws<NullReferenceException>(() => Private.Call(enquiries, "BuildVendorsXML", new List<AP.Vendor> { new AP.Vendor() }, null));
                 Assert.Equal(openFiles, Directory.GetFiles("/proc/self/fd").Length);
+
+                // Builds made at once, within the same second, each read back their own file.
+                IList vendors = AP.Vendors.GetAllVendors(ref connection, ref transaction);
+                string[] replies = Enumerable.Range(0, 40).AsParallel().WithDegreeOfParallelism(4).Select(i => Reply(enquiries, "vendorEnquiries", "BuildVendorsXML", vendors).OuterXml).ToArray();
+                Assert.Equal(new[] { all.OuterXml }, replies.Distinct());
 
                 // An unknown term searches by the vendors' default term, not the customers'.
                 company.Execute("insert into tblTerms values ('N30', 0, 30, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0)");
