@@ -154,10 +154,10 @@ namespace NorreLio.Integration
                     if (!Directory.Exists(xmlFolder))
                         Directory.CreateDirectory(xmlFolder);
 
-                    // The file name carries a timestamp to the second, for example
-                    // ENQUIRIES_CUST_2020-01-31 142530.xml, so two enquiries in the same second
-                    // share one name.
-                    filenameXML = String.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+                    // The file name carries a timestamp to the second and a new Guid, for example
+                    // ENQUIRIES_CUST_2020-01-31 142530_<guid>.xml, so two enquiries in the same
+                    // second each write their own file.
+                    filenameXML = String.Format("{0}\\Obberen\\XML\\ENQUIRIES_CUST_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
 
                     // The writer emits sibling elements with no single root, so with more than one
                     // row the file is an XML fragment rather than a well-formed document.

@@ -281,6 +281,17 @@ namespace NorreLio.Integration.Tests
                 Assert.Contains("<TaxName>VAT</TaxName>", (string)args[1]);
                 Assert.Contains("<TaxCode>01</TaxCode>", (string)args[1]);
                 Assert.Contains("<Refundable>Yes</Refundable>", (string)args[1]);
+
+                // Two enquiries made at once, in the same second, each write their own file.
+                Documents documents = company.Attach(new Documents());
+                Documents other = new Documents();
+                Private.SetField(other, "connection", new SqlConnection(company.Connection.ConnectionString));
+                for (int i = 0; i < 30; i++)
+                {
+                    bool[] found = new bool[2];
+                    System.Threading.Tasks.Parallel.Invoke(() => found[0] = Private.Call<bool>(documents, "MapSalesTax", args[0], null, DocumentTypes.JE), () => found[1] = Private.Call<bool>(other, "MapSalesTax", args[0], null, DocumentTypes.JE));
+                    Assert.Equal(new[] { true, true }, found);
+                }
             }
         }
     }
