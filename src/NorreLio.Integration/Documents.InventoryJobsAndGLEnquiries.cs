@@ -435,7 +435,7 @@ namespace NorreLio.Integration
                         if (!System.IO.Directory.Exists(Filepath))
                             System.IO.Directory.CreateDirectory(Filepath);
 
-                        Filepath = string.Format(@"{0}\Obberen\XML\ENQUIRIES_CUST_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+                        Filepath = string.Format(@"{0}\Obberen\XML\ENQUIRIES_CUST_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
                         XmlTextWriter m_xmlw = new XmlTextWriter(Filepath, System.Text.Encoding.UTF8);
                         m_xmlw.Formatting = Formatting.Indented;
                         m_xmlw.Indentation = 1;
@@ -593,7 +593,7 @@ namespace NorreLio.Integration
                         if (!System.IO.Directory.Exists(Filepath))
                             System.IO.Directory.CreateDirectory(Filepath);
 
-                        Filepath = string.Format(@"{0}\Obberen\XML\ENQUIRIES_CUST_{1}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"));
+                        Filepath = string.Format(@"{0}\Obberen\XML\ENQUIRIES_CUST_{1}_{2}.xml", Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), DateTime.Now.ToString("yyyy-MM-dd HHmmss"), Guid.NewGuid().ToString("N"));
                         XmlTextWriter m_xmlw = new XmlTextWriter(Filepath, System.Text.Encoding.UTF8);
                         m_xmlw.Formatting = Formatting.Indented;
                         m_xmlw.Indentation = 1;

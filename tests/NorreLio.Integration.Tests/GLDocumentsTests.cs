@@ -246,6 +246,9 @@ namespace NorreLio.Integration.Tests
                 // The running amount starts from the balance forward: the bank's last row is its balance.
                 string lastAmount = reply.Substring(reply.LastIndexOf("<Amount>") + 8).Split('<')[0];
                 Assert.Equal(DocumentJob.Decimal(company, "select decBalance from tblAccounts where intGLNumber = 1000"), decimal.Parse(lastAmount));
+
+                // Enquiries made at once, in the same second, each write their own file.
+                AtOnce(company, "MapGeneralLedgerBalance", args[0]);
             }
         }
 
@@ -262,6 +265,7 @@ namespace NorreLio.Integration.Tests
                 Assert.NotEqual(0m, balance);
                 Assert.Contains("<AccountNo>1000</AccountNo>", (string)args[1]);
                 Assert.Contains("<Balance>" + company.Scalar("select decBalance from tblAccounts where intGLNumber = 1000") + "</Balance>", (string)args[1]);
+                AtOnce(company, "MapGeneralLedgerAccount", args[0]);
 
                 // An account that is not a reconciled bank account gives no report.
                 args = new object[] { "<generalAccountmaster><accountnumber>5000</accountnumber><description>Cost of Sales</description></generalAccountmaster>", null, DocumentTypes.JE };
@@ -281,17 +285,28 @@ namespace NorreLio.Integration.Tests
                 Assert.Contains("<TaxName>VAT</TaxName>", (string)args[1]);
                 Assert.Contains("<TaxCode>01</TaxCode>", (string)args[1]);
                 Assert.Contains("<Refundable>Yes</Refundable>", (string)args[1]);
+                AtOnce(company, "MapSalesTax", args[0]);
+            }
+        }
 
-                // Two enquiries made at once, in the same second, each write their own file.
-                Documents documents = company.Attach(new Documents());
-                Documents other = new Documents();
-                Private.SetField(other, "connection", new SqlConnection(company.Connection.ConnectionString));
-                for (int i = 0; i < 30; i++)
+        /// <summary>
+        /// Runs the enquiry four times at once, each on its own connection as each public call has,
+        /// in rounds: each call in the same second must still find its own reply.
+        /// </summary>
+        private static void AtOnce(TestCompany company, string enquiry, object request)
+        {
+            Func<bool> enquire = () =>
+            {
+                using (SqlConnection connection = new SqlConnection(company.Connection.ConnectionString))
                 {
-                    bool[] found = new bool[2];
-                    System.Threading.Tasks.Parallel.Invoke(() => found[0] = Private.Call<bool>(documents, "MapSalesTax", args[0], null, DocumentTypes.JE), () => found[1] = Private.Call<bool>(other, "MapSalesTax", args[0], null, DocumentTypes.JE));
-                    Assert.Equal(new[] { true, true }, found);
+                    Documents documents = new Documents();
+                    Private.SetField(documents, "connection", connection);
+                    return Private.Call<bool>(documents, enquiry, request, null, DocumentTypes.JE);
                 }
+            };
+            for (int i = 0; i < 30; i++)
+            {
+                Assert.Equal(new[] { true, true, true, true }, Enumerable.Range(0, 4).AsParallel().WithDegreeOfParallelism(4).Select(n => enquire()).ToArray());
             }
         }
     }
